@@ -4,7 +4,7 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 
 Public Module SqlDialect
-  Private ReadOnly NamePart As New Regex("(\w+)\.(?:dbo)?\.(\w+)|\[([^\]]*)\]", RegexOptions.IgnoreCase)
+  Private ReadOnly NamePart As New Regex("(?<=[\w\]])\.(?:dbo)?\.(?=[\w\[])|\[([^\]]*)\]", RegexOptions.IgnoreCase)
   Private ReadOnly ProcedureName As New Regex("^\s*[\w`]+(\.[\w`]+)?\s*$")
 
   ''' <summary>db..name and db.dbo.name become db.name, [name] becomes `name`, outside quotes.</summary>
@@ -40,8 +40,7 @@ Public Module SqlDialect
   End Function
 
   Private Function Rename(m As Match) As String
-    If m.Groups(3).Success Then Return "`" & m.Groups(3).Value & "`"
-    Return m.Groups(1).Value & "." & m.Groups(2).Value
+    Return If(m.Groups(1).Success, "`" & m.Groups(1).Value & "`", ".")
   End Function
 
   ''' <summary>True when a text command is only a procedure's name, as SQL Server runs it.</summary>

@@ -28,6 +28,13 @@ Namespace DataServices
       End Get
     End Property
 
+    ''' <summary>The database that the configured connection string names.</summary>
+    Public Shared ReadOnly Property DefaultDatabase As String
+      Get
+        Return CStr(New DbConnectionStringBuilder With {.ConnectionString = Settings.ConnectionString}("Database"))
+      End Get
+    End Property
+
     Private Shared ReadOnly Property Factory As DbProviderFactory
       Get
         Return DbProviderFactories.GetFactory(Settings.ProviderName)
