@@ -3,7 +3,7 @@
 CREATE TABLE IF NOT EXISTS Entities (
   ID BIGINT AUTO_INCREMENT PRIMARY KEY,
   Name VARCHAR(100) NOT NULL UNIQUE, DisplayName VARCHAR(100),
-  BaseTable VARCHAR(100) NOT NULL, BaseDatabase VARCHAR(64)
+  BaseTable VARCHAR(100) NOT NULL, BaseDatabase VARCHAR(64), FormTemplateID BIGINT
 );
 
 CREATE TABLE IF NOT EXISTS EntityFields (
@@ -42,3 +42,19 @@ CREATE TABLE IF NOT EXISTS ProcessFlowStepProperties (
 );
 
 INSERT IGNORE INTO Entities (Name, DisplayName, BaseTable) VALUES ('Wizards', 'Wizards', 'Wizards');
+
+-- Localised strings: one text per string and culture, found by its ID or by its key.
+CREATE TABLE IF NOT EXISTS CultureStrings (
+  CultureStringID BIGINT NOT NULL, CultureID INT NOT NULL, StringKey VARCHAR(200), Text VARCHAR(2000) NOT NULL,
+  PRIMARY KEY (CultureStringID, CultureID), KEY (StringKey, CultureID)
+);
+
+-- A form template lays out one field control per row, in sequence, bound to the record's fields.
+CREATE TABLE IF NOT EXISTS FormTemplates (
+  ID BIGINT AUTO_INCREMENT PRIMARY KEY, Name VARCHAR(100) NOT NULL, EntityID BIGINT
+);
+
+CREATE TABLE IF NOT EXISTS FormTemplateFields (
+  ID BIGINT AUTO_INCREMENT PRIMARY KEY, FormTemplateID BIGINT NOT NULL, FieldName VARCHAR(100) NOT NULL,
+  Sequence INT NOT NULL DEFAULT 0
+);

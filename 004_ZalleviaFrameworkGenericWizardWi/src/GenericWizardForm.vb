@@ -328,14 +328,14 @@ Public Class GenericWizardForm
             'limit size of picturebox
             If nPictureHeight > 250 Then nPictureHeight = 250
 
-            If _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnAllPages Then
+            If _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.AllPages Then
                 GWPictureBox.Visible = True
                 GWPictureBox.Image = _oWizard.WizardImageObject
                 GWPictureBox.Height = nPictureHeight
                 If _oWizard.ShowStepList Then
                     StepList1.Top = nPictureHeight + 10
                 End If
-            ElseIf _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnlyOnFirstPage AndAlso _
+            ElseIf _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.FirstPageOnly AndAlso _
                 pageID <= 0 Then
                 GWPictureBox.Visible = True
                 GWPictureBox.Image = _oWizard.WizardImageObject
@@ -483,8 +483,8 @@ Public Class GenericWizardForm
 
             End If
 
-        ElseIf (Wizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnAllPages Or _
-             Wizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnlyOnFirstPage) AndAlso _
+        ElseIf (Wizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.AllPages Or _
+             Wizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.FirstPageOnly) AndAlso _
             Wizard.Width <= 0 _
          Then
 
@@ -665,7 +665,7 @@ Public Class GenericWizardForm
 
                 ' Only Next and Finish validate; Back, Cancel and Help transfer the data
                 ' without checks.
-                If Type = WizardPage.PageMovementType.MoveNext OrElse Type = WizardPage.PageMovementType.Finish Then
+                If Type = WizardPage.PageMovementType.[Next] OrElse Type = WizardPage.PageMovementType.Finish Then
                     Dim strValidationMsg As String = ""
 
                     ' Only direct children of the layout are checked; field controls inside
@@ -812,7 +812,7 @@ Public Class GenericWizardForm
     ''' will be canceled automatically otherwise not</param>
     ''' <remarks></remarks>
     Protected Overridable Sub HandleWizard_BeforeBack(ByRef Cancel As Boolean) Handles WizMain.BeforeBack
-        HandleEvent(WizardPage.PageMovementType.MoveBack, Cancel)
+        HandleEvent(WizardPage.PageMovementType.Back, Cancel)
     End Sub
     ''' <summary>
     ''' Sets the current step of the wizard with the step number specified in the parameter passed
@@ -876,7 +876,7 @@ Public Class GenericWizardForm
 
         ' Codes not listed here act only through the display flags below.
         Select Case Result.Result
-            Case ResultCode.GoToPage
+            Case ResultCode.ContinueToSpecifiedPage
                 ' make sure we're not just in the process of setting everything up
                 If Not GoToPage Is Nothing Then
                     ' directly go to the page specified, regardless of anything else.
@@ -895,24 +895,24 @@ Public Class GenericWizardForm
                 End If
 
 
-            Case ResultCode.CallHelp
+            Case ResultCode.ShowHelp
                 WizMain.DoHelp()
 
             Case ResultCode.FinishWizard
                 HandleResultFinishWizard(Result, MovementType, Cancel)
             ' FinishWizardAndDisplay and FinishWizardAndStay differ from FinishWizard only in
             ' forcing the entity display or the user message.
-            Case ResultCode.FinishWizardAndDisplay
+            Case ResultCode.FinishWizardAndDisplayEntityRecord
                 HandleResultFinishWizard(Result, MovementType, Cancel)
                 bDisplayEntity = True
-            Case ResultCode.FinishWizardAndStay
+            Case ResultCode.FinishWizardAndDisplayUserMessage
                 HandleResultFinishWizard(Result, MovementType, Cancel)
                 bDisplayUserMsg = True
-            Case ResultCode.DisplayUserMessageOnly
+            Case ResultCode.DisplayUserMessage
                 bDisplayUserMsg = True
-            Case ResultCode.DisplayEntityOnly
+            Case ResultCode.DisplayEntityRecord
                 bDisplayEntity = True
-            Case ResultCode.Failure
+            Case ResultCode.InternalError
                 ZalleviaMessageBox.CultureMsgBox("WizardProcessingErrorUI", "An error occurred while processing this wizard step." & vbCrLf & vbCrLf & Result.UserMessage, _
                                                _dk, MsgBoxStyle.Information, "Generic Wizard", "StrZallevia")
 
@@ -995,21 +995,21 @@ Public Class GenericWizardForm
         End If
 
         Select Case objUserMessageParameters.MessageBoxStyle
-            Case UserMessageBoxStyle.mbOK
+            Case UserMessageBoxStyle.OkOnly
                 mboxStyle = MsgBoxStyle.OkOnly
-            Case UserMessageBoxStyle.mbOKCancel
+            Case UserMessageBoxStyle.OkCancel
                 mboxStyle = MsgBoxStyle.OkCancel
-            Case UserMessageBoxStyle.mbYesNo
+            Case UserMessageBoxStyle.YesNo
                 mboxStyle = MsgBoxStyle.YesNo
-            Case UserMessageBoxStyle.mbYesNoCancel
+            Case UserMessageBoxStyle.YesNoCancel
                 mboxStyle = MsgBoxStyle.YesNoCancel
         End Select
 
         ' Only the info and question icons are mapped; any other value shows no icon.
         Select Case objUserMessageParameters.MessageBoxIcon
-            Case UserMessageBoxIcon.mbInfo
+            Case UserMessageBoxIcon.Information
                 mboxStyle = mboxStyle Or MsgBoxStyle.Information
-            Case UserMessageBoxIcon.mbQuestion
+            Case UserMessageBoxIcon.Confirmation
                 mboxStyle = mboxStyle Or MsgBoxStyle.Question
         End Select
 
@@ -1019,13 +1019,13 @@ Public Class GenericWizardForm
         ' value.
         Select Case mBoxReply
             Case MsgBoxResult.Ok
-                wmboxButtonClicked = WizardMessageBoxButton.mbOK
+                wmboxButtonClicked = WizardMessageBoxButton.Ok
             Case MsgBoxResult.Cancel
-                wmboxButtonClicked = WizardMessageBoxButton.mbCancel
+                wmboxButtonClicked = WizardMessageBoxButton.Cancel
             Case MsgBoxResult.Yes
-                wmboxButtonClicked = WizardMessageBoxButton.mbYes
+                wmboxButtonClicked = WizardMessageBoxButton.Yes
             Case MsgBoxResult.No
-                wmboxButtonClicked = WizardMessageBoxButton.mbNo
+                wmboxButtonClicked = WizardMessageBoxButton.No
         End Select
 
         HandleMessageBoxButtonClick(objUserMessageParameters.Actions, MovementType, wmboxButtonClicked, Cancel)
@@ -1060,7 +1060,7 @@ Public Class GenericWizardForm
                     Dim action As UserMessageAction = Actions(ClickedButton)
                     Select Case action.Action.Result
 
-                        Case ResultCode.CallHandler
+                        Case ResultCode.RunProcessFlow
 
                             'Send Selected items if there are any to process
                             If (SelectedItems IsNot Nothing) Then
@@ -1136,13 +1136,13 @@ Public Class GenericWizardForm
 #Region "Setup Wizard Steps"
 
     Protected Overridable Sub HandleWizard_BeforeCancel(ByRef Cancel As Boolean) Handles WizMain.BeforeCancel
-        HandleEvent(WizardPage.PageMovementType.MoveCancel, Cancel)
+        HandleEvent(WizardPage.PageMovementType.Cancel, Cancel)
     End Sub
     Protected Overridable Sub HandleWizard_BeforeFinish(ByRef Cancel As Boolean) Handles WizMain.BeforeFinish
         HandleEvent(WizardPage.PageMovementType.Finish, Cancel)
     End Sub
     Protected Overridable Sub HandleWizard_BeforeNext(ByRef Cancel As Boolean) Handles WizMain.BeforeNext
-        HandleEvent(WizardPage.PageMovementType.MoveNext, Cancel)
+        HandleEvent(WizardPage.PageMovementType.[Next], Cancel)
 
     End Sub
 
@@ -1204,9 +1204,9 @@ Public Class GenericWizardForm
             If _oWizard.ShowStepList Then
                 myPanel.Left = StepList1.Left + StepList1.Width + 3
             Else
-                If _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnAllPages Then 'Add the Picture box capability to this branch
+                If _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.AllPages Then 'Add the Picture box capability to this branch
                     myPanel.Left = GWPictureBox.Right + 3
-                ElseIf _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.DisplayOnlyOnFirstPage AndAlso Not bFirstImage Then
+                ElseIf _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.FirstPageOnly AndAlso Not bFirstImage Then
                     'we only want to set the left=GWpicturebox.right for the first time thru. afterwards 
                     'the left of the picturebox will be changing but no the panel. We needed the right of the
                     'picturebox to calculate the width of the "StepList1" so we have space 
@@ -1290,7 +1290,7 @@ Public Class GenericWizardForm
     Private Sub HandleMessageAction(ByVal pmt As WizardPage.PageMovementType, ByRef Cancel As Boolean) Handles m_oProcessor.ProcessGUIEvent
 
         Select Case pmt
-            Case WizardPage.PageMovementType.MoveCancel
+            Case WizardPage.PageMovementType.Cancel
                 'If the flag is clear, confirm the cancel action from the end user
                 If Me._bVerifyCancel Then
                     Me._CancelOk = True

@@ -1,5 +1,6 @@
 Imports Zallevia.Framework.BusinessLogic.GenericEntity
 Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.WindowsControls
 
 Namespace Application
 
@@ -60,6 +61,22 @@ Namespace Application
       Dim record As New ZalleviaGenericEntityBase(Me, info)
       If id > 0 Then record.Load(id)
       Return record
+    End Function
+
+    ''' <summary>Opens the record in its form, modeless.</summary>
+    Public Sub DisplayEntityRecord(record As ZalleviaGenericEntityBase)
+      Call New EntityRecordForm(Me, record).Show()
+    End Sub
+
+    Public Sub DisplayEntityRecord(entityName As String, id As Long)
+      DisplayEntityRecord(GetEntityObject(entityName, id))
+    End Sub
+
+    ''' <summary>Opens the record in its form, modal over the owner.</summary>
+    Public Function DisplayEntityRecordDialog(record As ZalleviaGenericEntityBase, readOnlyRecord As Boolean, owner As Form) As DialogResult
+      Using form As New EntityRecordForm(Me, record)
+        Return form.ShowDialog(owner)
+      End Using
     End Function
   End Class
 
