@@ -20,7 +20,7 @@ INSERT IGNORE INTO FormTemplateFields (ID, FormTemplateID, FieldName, Sequence) 
 
 INSERT IGNORE INTO CultureStrings (CultureStringID, CultureID, StringKey, Text) VALUES
   (1, 1033, 'ValueIsRequired', 'is required.'), (2, 1033, 'IsInvalid', 'is invalid.'),
-  (3, 1033, 'FieldValidationMsgUI', 'Please correct these fields:{0}'), (4, 1033, 'StrZallevia', 'Generic Wizard'),
+  (3, 1033, 'FieldValidationMsgUI', 'Please correct these fields:\n{0}'), (4, 1033, 'StrZallevia', 'Generic Wizard'),
   (5, 1033, 'RecordAsNotCompleteUI', 'The record is not complete. Close the wizard?'),
   (6, 1033, 'WizardProcessingErrorUI', 'An error occurred while processing this wizard step.');
 
