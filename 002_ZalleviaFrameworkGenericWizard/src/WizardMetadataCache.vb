@@ -176,7 +176,9 @@ Public Class WizardMetadataCache
                     Return oWizard
                 End If
                 ' An ID not found in the loaded rows forces a reload and a new lookup.
-                Return Wizards(WizardID, True)
+                LoadWizardData()
+                If WizardsTable.Rows.Find(WizardID) IsNot Nothing Then Return Wizards(WizardID)
+                Return Nothing
             End SyncLock
         Catch ex As Exception
             ExceptionManager.Publish(ex)
