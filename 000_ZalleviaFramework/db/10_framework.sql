@@ -3,14 +3,24 @@
 CREATE TABLE IF NOT EXISTS Entities (
   ID BIGINT AUTO_INCREMENT PRIMARY KEY,
   Name VARCHAR(100) NOT NULL UNIQUE, DisplayName VARCHAR(100),
-  BaseTable VARCHAR(100) NOT NULL, BaseDatabase VARCHAR(64), FormTemplateID BIGINT
+  BaseTable VARCHAR(100) NOT NULL, BaseDatabase VARCHAR(64), FormTemplateID BIGINT,
+  BaseView VARCHAR(100), IsSubType BOOLEAN NOT NULL DEFAULT 0, NameField VARCHAR(100), spAddToList VARCHAR(100),
+  EnableMRU BOOLEAN NOT NULL DEFAULT 0, FieldLevelSecurity BOOLEAN NOT NULL DEFAULT 0, AllowInPlaceEditing BOOLEAN NOT NULL DEFAULT 1,
+  EnableRecordsetQueryLimitation BOOLEAN NOT NULL DEFAULT 0, DefaultPreviewPaneTemplateID BIGINT
 );
 
+-- A field's links: LinkedEntity/LinkedEntityField look its value up in another entity; JoinedEntity/
+-- JoinedField show a field of the record that the foreign key field JoinForeignKey points at.
 CREATE TABLE IF NOT EXISTS EntityFields (
   ID BIGINT AUTO_INCREMENT PRIMARY KEY,
   EntityID BIGINT NOT NULL, Name VARCHAR(100) NOT NULL, DisplayName VARCHAR(100),
-  SQLDataType VARCHAR(30) NOT NULL DEFAULT 'varchar', IsRequired BOOLEAN NOT NULL DEFAULT 0,
-  InTable BOOLEAN NOT NULL DEFAULT 1, Sequence INT NOT NULL DEFAULT 0,
+  SQLDataType VARCHAR(30) NOT NULL DEFAULT 'varchar', SQLFieldScale INT, ExtendedType VARCHAR(30),
+  IsRequired BOOLEAN NOT NULL DEFAULT 0, InTable BOOLEAN NOT NULL DEFAULT 1, Updateable BOOLEAN NOT NULL DEFAULT 1,
+  EncryptData BOOLEAN NOT NULL DEFAULT 0, DefaultInView BOOLEAN NOT NULL DEFAULT 1, IsSequence BOOLEAN NOT NULL DEFAULT 0,
+  AllowInPlaceEditing BOOLEAN NOT NULL DEFAULT 1, AllowSorting BOOLEAN NOT NULL DEFAULT 1, Sequence INT NOT NULL DEFAULT 0,
+  LinkedEntity VARCHAR(100), LinkedEntityField VARCHAR(100), JoinedEntity VARCHAR(100), JoinedField VARCHAR(100),
+  JoinForeignKey VARCHAR(100), LinkType INT NOT NULL DEFAULT 0, ParentLinkedValue VARCHAR(100), GUITypeSingleSelect INT NOT NULL DEFAULT 0,
+  SupportsMultipleCurrencies BOOLEAN NOT NULL DEFAULT 0, CurrencyTypeField VARCHAR(200),
   UNIQUE (EntityID, Name)
 );
 

@@ -18,6 +18,10 @@ Namespace Application
       Return Activator.CreateInstance(type)
     End Function
 
+    Public Function CreateInstance(assemblyName As String, typeName As String) As Object
+      Return CreateInstanceFromName(assemblyName, typeName)
+    End Function
+
   End Module
 
 End Namespace

@@ -6,6 +6,11 @@ Namespace Application
 
     Public Event MessageReceived(Filter As String, Message As String)
 
+    Public NotInheritable Class ZalleviaMessagingConstants
+      ''' <summary>Sent, as filter and message, when the user logs out.</summary>
+      Public Const LOGOUT As String = "LOGOUT"
+    End Class
+
     Public Sub AddFilter(filter As String)
       SyncLock _filters
         _filters.Add(filter)

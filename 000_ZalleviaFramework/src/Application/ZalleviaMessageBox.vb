@@ -12,6 +12,18 @@ Namespace Application
       Return MsgBox(message, style, caption)
     End Function
 
+    Public Shared Function ShowMsgBox(credentials As UserCredentials, message As String, style As MsgBoxStyle, caption As String) As MsgBoxResult
+      Return MsgBox(message, style, caption)
+    End Function
+
+    Public Shared Function ShowInputBox(credentials As UserCredentials, prompt As String, title As String, defaultText As String) As String
+      Return InputBox(prompt, title, defaultText)
+    End Function
+
+    Public Shared Sub Show(message As String)
+      MsgBox(message)
+    End Sub
+
     Public Shared Function CultureMsgBox(message As String, credentials As UserCredentials, style As MsgBoxStyle, caption As String) As MsgBoxResult
       Return MsgBox(message, style, caption)
     End Function

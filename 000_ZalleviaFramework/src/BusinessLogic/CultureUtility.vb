@@ -21,6 +21,11 @@ Namespace BusinessLogic
       Return If(Lookup("StringKey", key, credentials.CultureID, credentials), defaultText)
     End Function
 
+    ''' <summary>The text for the key (the text itself) in that culture, else the text.</summary>
+    Public Shared Function GetCultureLocal(text As String, cultureID As Integer, credentials As UserCredentials) As String
+      Return If(Lookup("StringKey", text, cultureID, credentials), text)
+    End Function
+
     ''' <summary>The culture string's text in that culture; empty when it has none.</summary>
     Public Shared Function GetCultureLocal(cultureStringID As Long, cultureID As Integer, credentials As UserCredentials) As String
       Return If(Lookup("CultureStringID", cultureStringID, cultureID, credentials), "")

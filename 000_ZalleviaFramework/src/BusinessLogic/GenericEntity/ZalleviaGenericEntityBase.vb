@@ -6,7 +6,7 @@ Imports Zallevia.Framework.ExceptionManagement
 Namespace BusinessLogic.GenericEntity
 
   ''' <summary>A record of any entity, read and saved through the entity's metadata.</summary>
-  Public Class ZalleviaGenericEntityBase
+  Partial Public Class ZalleviaGenericEntityBase
     Private ReadOnly _app As ZalleviaApplication
     Private ReadOnly _entity As EntityInfo
 
@@ -84,6 +84,7 @@ Namespace BusinessLogic.GenericEntity
           Dim sql = "UPDATE " & TableName & " SET " & String.Join(", ", stored.Select(Function(f, i) "[" & f.Name & "] = @p" & i)) & " WHERE [ID] = @ID"
           data.ExecuteNonQueryParametrized(sql, CommandType.Text, parameters.ToArray())
         End If
+        AfterSave(adding)
         IsDirty = False
         LastError = ""
         _app.GlobalMessageCoordinator.SendMessage(EntityName, EntityName & ":" & RecordID & ":" & If(adding, "ADD", "UPDATE"))
