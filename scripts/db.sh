@@ -16,7 +16,7 @@ if ! mariadb-admin --protocol=socket -S "$sock" ping >/dev/null 2>&1; then
     --user=root --skip-log-bin --log-error="$data/error.log" >/dev/null 2>&1 &
   for _ in $(seq 60); do mariadb-admin --protocol=socket -S "$sock" ping >/dev/null 2>&1 && break; sleep 1; done
 fi
-mariadb -S "$sock" -e "CREATE DATABASE IF NOT EXISTS \`$db\`;
+mariadb -S "$sock" -e "CREATE DATABASE IF NOT EXISTS \`$db\` CHARACTER SET utf8mb4 COLLATE utf8mb4_general_ci;
   CREATE USER IF NOT EXISTS '$user'@'127.0.0.1' IDENTIFIED BY '$pass';
   GRANT ALL ON \`$db\`.* TO '$user'@'127.0.0.1';"
 for f in "$root"/000_ZalleviaFramework/db/*.sql "$@"; do mariadb -S "$sock" "$db" < "$f"; done

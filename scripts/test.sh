@@ -5,5 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 scripts/install.sh
 scripts/db.sh
-export MONO_IOMAP=all
+# Mono: backslash paths as they are, and ordinal text comparison (its own collation ignores some
+# characters, so IndexOf would find them anywhere).
+export MONO_IOMAP=all MONO_DISABLE_MANAGED_COLLATION=yes
 xvfb-run -a dotnet test Zallevia.slnx "$@"

@@ -50,6 +50,43 @@ Public Class ELVConstants
     Public Const ELV_EDIT_EXIT_CONFIRMATION As String = "ELV_EDIT_EXIT_CONFIRMATION"
     Public Const ELV_VIEW_EXTENSION_MENU_TEXT As String = "ELV_VIEW_EXTENSION_MENU_TEXT"
 
+    ' Keys, column names and numbers used by the list view (.10) and DeleteFailureDialog. Hidden values are the
+    ' same literals that the other pieces use for the same setting, view field or status panel (Designer).
+    Public Shared ReadOnly ELVExtendScreenWidth As String = StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ")
+    Public Shared ReadOnly ELVDelimeter As String = StringLookup.Decode("ᓈ")
+    Public Shared ReadOnly ELViewCategory As String = StringLookup.Decode("ᒽᒻᒾᒮ")
+    Public Shared ReadOnly ELVFalseString As String = StringLookup.Decode("ᒯᒪᒵᒼᒮ")
+    Public Shared ReadOnly StartWithRecordID As String = StringLookup.Decode("ᒽᓘᓙᒻᓘᓠ")
+    Public Shared ReadOnly lMessage As String = StringLookup.Decode("ᒶᓎᓜᓜᓊᓐᓎ")
+    Public Shared ReadOnly lCount As String = StringLookup.Decode("ᒯᓒᓛᓜᓝ")
+    Public Shared ReadOnly lPageNumber As String = StringLookup.Decode("ᒫᓊᓌᓔ")
+    Public Shared ReadOnly lTotalRecords As String = StringLookup.Decode("ᒬᓞᓛᓛᓎᓗᓝᒹᓊᓐᓎ")
+    Public Shared ReadOnly lLabel As String = StringLookup.Decode("ᒷᓎᓡᓝ")
+    Public Shared ReadOnly lPageCount As String = StringLookup.Decode("ᒵᓊᓜᓝ")
+    Public Shared ReadOnly lGrandTotal As String = StringLookup.Decode("ᒽᓘᓝᓊᓕᒹᓊᓐᓎᓜ")
+    Public Shared ReadOnly lRowCount As String = StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ")
+    Public Const Binding As String = "Binding"
+    Public Const RetrievingData As String = "RetrievingData"
+    Public Const maxRecordsLoaded_FMT As String = "maxRecordsLoaded_FMT"
+    Public Const ResultsFromResourceFile As String = "ResultsFromResourceFile"
+    Public Const Record As String = "Record"
+    Public Const Records As String = "Records"
+    Public Const KeyELVRecordID As String = "ID"
+    Public Const KeyELVImage As String = "KeyELVImage"
+    Public Const Bit As String = "BIT"
+    Public Const ELVRelIsByte As String = "BYTE[]"
+    Public Const CountQueryPrefix As String = "SELECT COUNT(*) FROM ("
+    Public Const CountQuerySuffix As String = ") AS ELVCount"
+    Public Const ELVEmptyStr As String = " "
+    Public Const ELVEmptyStrSeparated As String = " - "
+    Public Const iConst0 As Integer = 0
+    Public Const iConst1 As Integer = 1
+    Public Const iConst2 As Integer = 2
+    Public Const iConst1900 As Integer = 1900
+    Public Const ELVDeleteErrorsVisibleIndexColumn As String = "ELVDeleteErrorsVisibleIndexColumn"
+    Public Const ELVDeleteErrorsRecordID As String = "ELVDeleteErrorsRecordID"
+    Public Const ELVDeleteErrorsError As String = "ELVDeleteErrorsError"
+
     ''' <summary>
     ''' Setting this turns on translation for every later lookup by any caller.
     ''' </summary>

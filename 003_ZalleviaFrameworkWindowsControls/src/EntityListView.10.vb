@@ -48,6 +48,11 @@ Private Sub ResetViewExtension()
 
 End Sub
 
+' New rows are about to be bound: the waiting panel covers the whole control while they load.
+Private Sub sbAdjustWaitingForNewData()
+    pnlWaiting.Size = Me.Size
+    If pnlWaiting.Visible Then pnlWaiting.BringToFront()
+End Sub
 ''' <summary>
 ''' Bind data to the grid
 ''' </summary>

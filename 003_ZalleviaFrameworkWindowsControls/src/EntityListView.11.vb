@@ -19,6 +19,11 @@ Partial Public Class EntityListView
     'Extended events that pass the double-clicked row to the handler
 
 #Region "Non-event Member Variables"
+    ' The load message's panel, the sub-view placeholder text (.12 AddSubViewRows) and the record ID column.
+    Private Shared ReadOnly K_ELV_PANEL_STATUS As String = ELVConstants.lMessage
+    Private Shared ReadOnly K_ELV_MSG_WAITING As String = StringLookup.Decode("ᒵᓘᓊᓍᓒᓗᓐᒗᒗᒗ")
+    Private Const K_ELV_MSG_NORECORDS As String = "K_ELV_MSG_NORECORDS"
+    Private Const K_ELV_COL_ID As String = "ID"
 
     'This obj provides access to our current system user
     'Use this object to retrieve data reader so we can cancel it without receiving Abort Error
@@ -40,9 +45,9 @@ Partial Public Class EntityListView
         If PreviewToggleMode = ELVPreviewToggleMode.AllowPreviewMode Then
             ' The preview toggle is set on the top-level control's toolbar, not on this instance's
             ' toolbar.
-            CType(TopELV.uToolbar.Tools("btnPreviewToggle"), StateButtonTool).Checked = True
+            CType(TopELV.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = True
         Else
-            CType(TopELV.uToolbar.Tools("btnPreviewToggle"), StateButtonTool).Checked = False
+            CType(TopELV.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = False
         End If
         If PreviewToggleMode = ELVPreviewToggleMode.NoPreviewMode OrElse Me.ViewID < 0 Then
             SplitContainer1.Panel2Collapsed = True

@@ -17,6 +17,7 @@ Partial Public Class EntityListView
 #End Region
 
 #Region "Properties"
+    Private Const kEmptyString As String = ""
 
 
     Public Event BeforeContextMenuShow As BeforeContextMenuEventHandler  'allows user to adjust context menu before showing
@@ -385,7 +386,7 @@ Partial Public Class EntityListView
             End If
 
             ' The messaging item and its separator follow the toolbar's Messaging tool visibility.
-            If uToolbar.Tools.Item("Messaging").SharedProps.Visible Then
+            If uToolbar.Tools.Item(StringLookup.Decode("ᒶᓎᓜᓜᓊᓐᓒᓗᓐ")).SharedProps.Visible Then
                 mnuMessaging.Visible = True
                 MessagingSeperator.Visible = True
             Else

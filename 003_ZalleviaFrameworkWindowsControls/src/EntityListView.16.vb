@@ -17,80 +17,20 @@ Partial Public Class EntityListView
     Implements IZalleviaViewPlugIn
     Implements IZalleviaViewExecuteNonUI
     Implements IFormComponent
-
-    '#Region "Events"
-    ''' <summary>
-    ''' Raised after a row has been resized, for saving the preview pane row height
-    ''' </summary>
-    Public Event AfterResizeRow As AfterResizeRowEventHandler
-
-    ''' <summary>
-    ''' Raised before a refresh, allowing the refresh to be canceled
-    ''' </summary>
-    Public Event BeforeRefresh As BeforeRefreshEventHandler
-
-    ''' <summary>
-    ''' Raised after a refresh
-    ''' </summary>
-    Public Event AfterRefresh As AfterRefreshEventHandler
-
-    ''' <summary>
-    ''' Raised when the view has been refreshed
-    ''' </summary>
-    Public Event ViewRefreshed As IZalleviaViewPlugIn.ViewRefreshedEventHandler Implements IZalleviaViewPlugIn.ViewRefreshed
-
-    'VI 15203 use the topEntityListview for all local vars
-    'VI 16275
-    Private WithEvents m_EntityMessageObject As ZalleviaMessage
-
-    '#End Region
-
-    Friend WithEvents fgMain As C1.Win.C1FlexGrid.C1FlexGrid
-    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
-    Friend WithEvents uToolbar As Infragistics.Win.UltraWinToolbars.UltraToolbarsManager
-    Friend WithEvents tmrWaiting As System.Windows.Forms.Timer
-    Friend WithEvents txtElapsed As System.Windows.Forms.TextBox
-    Friend WithEvents mnuViewProperties As System.Windows.Forms.MenuItem
-
-    Dim _zalleviaApplication As ZalleviaApplication
-    Dim _userCredentials As UserCredentials
-    Dim _entityId As Long
-    Dim _entityName As String
-    Dim _baseView As String
-    Dim _baseDatabase As String
-    Dim _columnsLoaded As Boolean
-    Dim _viewId As Long
-    Dim _columnsSource As String
-    Dim _allowSort As Boolean
-    Dim _pagingEnabled As Boolean
-    Dim _countSelectPart As String
-    Dim _countFromPart As String
-    Dim _whereSql As String
-    Dim _orderByClause As String
-    ' VI 15343: Need an easy way to set/get/reference whether or not we are on the 2nd+ page of results.
-    Dim _currentPage3 As Integer
-    Dim _columnChangeNotified As Boolean
-    Dim _isSaving As Boolean
-    Dim _rowHeight As Integer
-    ' VI 15616
-    Dim _isCellEditing As Boolean
-    Dim _findDirection As Integer
-    Dim _sortFlags As SortFlags
-    Dim _parentRecordId2 As Long
-    Dim _bringToFrontOnExecute As Boolean
-    Dim _viewInfo As ViewInfo
-    Dim _accentColor As System.Drawing.Color
-    Dim _extraFilterSql As String
-    Dim _lastChangeId As Long
-    Dim _clickInPlaceEditDelegate As ClickInPlaceEditModeDelegate
-    Dim _clickTogglePreviewPane As ClickTogglePreviewPaneDelegate
-    ''' <summary>
-    ''' Shared by every instance and keyed by the outermost EntityListView. Entries are removed
-    ''' when that control's handle is destroyed.
-    ''' </summary>
-    Private Shared _newRecordActions As Dictionary(Of EntityListView, MethodInvoker)
-    Private Shared _activeInvokers As Dictionary(Of EntityListView, MethodInvoker)
-    Private Shared _deferredInvokers As Dictionary(Of EntityListView, MethodInvoker)
+    ' The culture key and the three message texts are hidden in this code; their names stand in for them.
+    Private Const cEntityListView2 As String = "cEntityListView2"
+    Private Const cCannotRunReportNoSQL As String = "cCannotRunReportNoSQL"
+    Private Const cCannotRunViewNoIDOrSQL As String = "cCannotRunViewNoIDOrSQL"
+    Private Const cCouldNotSortSystemView As String = "cCouldNotSortSystemView"
+    ' The Views entity, its sort sub-type and fields (as 001's header sort and .2 use them).
+    Private Const cViews As String = "Views"
+    Private Const cViewDetail As String = "ViewSorts"
+    Private Const cFldCreatedBy As String = "UserID"
+    Private Const cFldvwsystemView As String = "SystemView"
+    Private Const cFldvwdField As String = "FieldName"
+    Private Const cFldvwdSortOrder As String = "SortOrder"
+    Private Const cPeriod As String = "."
+    Private Const cCloseBracket As String = "]"
 
     ''' <summary>
     ''' Exports the selected records, or the whole view when no record is selected, through the export wizard.
@@ -381,7 +321,7 @@ Partial Public Class EntityListView
                                     End If
                                     _viewId = _lastChangeId
                                     _columnsLoaded = True
-                                    uToolbar.Tools("Properties").SharedProps.Enabled = True
+                                    uToolbar.Tools(StringLookup.Decode("ᒹᓛᓘᓙᓎᓛᓝᓒᓎᓜ")).SharedProps.Enabled = True
                                     mnuViewProperties.Enabled = True
                                 End If
                             End If
@@ -721,7 +661,7 @@ Partial Public Class EntityListView
         Dim vlTopEntityListView As EntityListView = GetTopLevelELV()
         ' Button state and delegate are kept on the outermost view, so the last caller's
         ' delegate wins.
-        vlTopEntityListView.uToolbar.Tools("EditRows").SharedProps.Visible = AllowInPlaceEditing
+        vlTopEntityListView.uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")).SharedProps.Visible = AllowInPlaceEditing
         vlTopEntityListView._clickInPlaceEditDelegate = ButtonClickDelegate
     End Sub
 
@@ -745,7 +685,7 @@ Partial Public Class EntityListView
         Else
             vlShowPreviewPane = False
         End If
-        vlTopEntityListView.uToolbar.Tools("TogglePreviewPane").SharedProps.Visible = vlShowPreviewPane
+        vlTopEntityListView.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")).SharedProps.Visible = vlShowPreviewPane
         vlTopEntityListView._clickTogglePreviewPane = ButtonClickDelegate
         vlTopEntityListView.uToolbar.Tools("PreviewSplitter").SharedProps.Visible = vlShowPreviewPane
         If Not vlShowPreviewPane Then
@@ -800,14 +740,14 @@ Partial Public Class EntityListView
     Protected Property InPlaceEditingButtonPushed() As Boolean
         Get
             Dim vlELV As EntityListView = Me.GetTopLevelELV()
-            Return CType(uToolbar.Tools("EditRows"), StateButtonTool).Checked
+            Return CType(uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).Checked
         End Get
         Set(ByVal Value As Boolean)
             Dim vlELV As EntityListView = Me.GetTopLevelELV()
-            CType(uToolbar.Tools("EditRows"), StateButtonTool).InitializeChecked(Value)
+            CType(uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).InitializeChecked(Value)
             ' Save, Undo and FilterDefault on the outermost view stay disabled while in-place
             ' editing is pushed in.
-            vlELV.SetToolEnabled("Save", Not Value)
+            vlELV.SetToolEnabled(StringLookup.Decode("ᒼᓊᓟᓎ"), Not Value)
             vlELV.SetToolEnabled("Undo", Not Value)
             vlELV.SetToolEnabled("FilterDefault", Not Value)
         End Set

@@ -66,19 +66,19 @@ Partial Public Class EntityListView
                 ' Child rows of a hierarchy never allow New, Open or Delete. Top-level rows
                 ' allow them only when in-place editing is off.
                 If rowCur.IsNode AndAlso rowCur.Node.Level > 0 Then
-                    SetToolEnabled("mnuNew", False)
-                    SetToolEnabled("mnuOpen", False)
-                    SetToolEnabled("Delete", False)
+                    SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
+                    SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
+                    SetToolEnabled(StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ"), False)
                 Else
-                    SetToolEnabled("mnuNew", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
-                    SetToolEnabled("mnuOpen", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
-                    SetToolEnabled("Delete", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
+                    SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
+                    SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
+                    SetToolEnabled(StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ"), InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
                 End If
                 rowCur = Nothing
             Else
-                SetToolEnabled("mnuNew", False)
-                SetToolEnabled("mnuOpen", False)
-                SetToolEnabled("Delete", False)
+                SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
+                SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
+                SetToolEnabled(StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ"), False)
             End If
         Catch ex As Exception
             ExceptionManager.Publish(ex)
@@ -323,23 +323,23 @@ Partial Public Class EntityListView
                 If (fgMain.Row > 0) AndAlso (fgMain.Row < fgMain.Rows.Count) Then
                     fRow = fgMain.Rows(fgMain.Row)
                     If fRow.IsNode AndAlso fRow.Node.Level > 0 Then
-                        SetToolEnabled("mnuNew", False)
-                        SetToolEnabled("mnuOpen", False)
+                        SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
+                        SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
                         SetToolEnabled("mnuGotoParent", False)
                     ElseIf (fRow.Style IsNot Nothing) AndAlso (fRow.Style.Name.ToUpper = "SumStyle") Then
                         ' Sum Row is clicked
-                        SetToolEnabled("mnuNew", False)
-                        SetToolEnabled("mnuOpen", False)
+                        SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
+                        SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
                         SetToolEnabled("mnuGotoParent", False)
                     Else
-                        SetToolEnabled("mnuNew", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
-                        SetToolEnabled("mnuOpen", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
+                        SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
+                        SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
                         SetToolEnabled("mnuGotoParent", InPlaceEditMode = ELVInPlaceEditMode.NoEditMode)
                     End If
                     fRow = Nothing
                 Else
-                    SetToolEnabled("mnuNew", False)
-                    SetToolEnabled("mnuOpen", False)
+                    SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
+                    SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
                 End If
             Catch ex As Exception
                 ExceptionManager.Publish(ex)
@@ -398,7 +398,7 @@ Partial Public Class EntityListView
     Private Sub UpdateStatusBarText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The panel text is cleared only while the status bar is visible.
         If sBar.Visible Then
-            SetStatusPanelText("Status", "")
+            SetStatusPanelText(StringLookup.Decode("ᒼᓝᓊᓝᓞᓜ"), "")
         End If
 
     End Sub
@@ -435,6 +435,8 @@ Partial Public Class EntityListView
                 End If
             End If
         End If
+        ApplyLocalizedText()
+        ELVConstants.UserCredentials = ApplicationObject.UserCredentials
         ' Runs after the defaults and layout flags above have been set.
         ApplySkin()
     End Sub

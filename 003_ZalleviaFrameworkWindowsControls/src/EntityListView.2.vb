@@ -62,7 +62,7 @@ Partial Public Class EntityListView
         Dim elv As EntityListView = GetTopLevelELV()
         ' A hidden toggle button on the top-level list means preview is unavailable, so the
         ' request is ignored entirely.
-        If TryCast(elv.uToolbar.Tools("tsbTogglePreview"), StateButtonTool).SharedProps.Visible = False Then Exit Sub
+        If TryCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).SharedProps.Visible = False Then Exit Sub
         If previewPaneOn Then
             ' Auto-refresh is switched before the duplicate check below, so it runs even when the
             ' mode does not change.
@@ -178,9 +178,9 @@ Partial Public Class EntityListView
                 ' Syncs the toggle button with the stored view setting on every selection change,
                 ' before the button is read below.
                 If (viewInfo1.ShowPreviewPane) Then
-                    DirectCast(elv.uToolbar.Tools("tsbTogglePreview"), StateButtonTool).Checked = True
+                    DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = True
                 Else
-                    DirectCast(elv.uToolbar.Tools("tsbTogglePreview"), StateButtonTool).Checked = False
+                    DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = False
                 End If
 
 
@@ -194,7 +194,7 @@ Partial Public Class EntityListView
 
                 If e.NewRange.r1 > 0 Then
 
-                    If DirectCast(elv.uToolbar.Tools("tsbTogglePreview"), StateButtonTool).Checked AndAlso _
+                    If DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked AndAlso _
                     _parentRecordId2 > 0 Then 'If the preview pane is expanded
                         'Check Dirty
                         If IsNothing(Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1)) = False _

@@ -488,21 +488,18 @@ Partial Public Class EntityListView
     End Sub
 #End Region
 
-    ''' <summary>
-    ''' Configures the control for a given view type.
-    ''' </summary>
-    ''' <param name="ApplicationObject">The ZalleviaApplication Object</param>
-    ''' <param name="ViewTypeID">The view type ID.</param>
-    Public Sub Config(ByVal ApplicationObject As Zallevia.Framework.Application.ZalleviaApplication, ByVal ViewTypeID As Long) Implements IZalleviaViewPlugIn.Config
-        _zalleviaApplication = ApplicationObject
-        Me._viewTypeId = ViewTypeID
-
-        ApplyLocalizedText()
-        ' This is set through the type name, so it applies to every user of ELVConstants, not
-        ' just this control. ConfirmPendingChanges reads resource strings through
-        ' ELVConstants.
-        ELVConstants.UserCredentials = ApplicationObject.UserCredentials
-        ApplySkin()
+    ' Puts the user's culture texts on the context menu and the waiting panel; each text is its own key.
+    Private Sub ApplyLocalizedText()
+        Dim uc As UserCredentials = _zalleviaApplication.UserCredentials
+        For Each mi As MenuItem In ELVContextMenu.MenuItems
+            mi.Text = CultureUtility.GetCultureLocal(mi.Text, mi.Text, uc)
+            For Each si As MenuItem In mi.MenuItems
+                si.Text = CultureUtility.GetCultureLocal(si.Text, si.Text, uc)
+            Next
+        Next
+        For Each c As Control In New Control() {cmdCancel, Label1, lblElapsed, lblWaiting}
+            c.Text = CultureUtility.GetCultureLocal(c.Text, c.Text, uc)
+        Next
     End Sub
 
 End Class

@@ -28,6 +28,10 @@ Partial Public Class EntityListView
 
 
 #Region "private class level variables"
+    Private Const GRID_COL_ID As String = "ID"
+    Private Const OUTPUT_FILE_EXTENSION_XLS As String = "xls"
+    Private Const ENTITY_MESSAGE_QUEUE As String = "Messages"
+    Private Const FIELD_MESSAGE_TYPE As String = "MessageType"
 
 #End Region
 
@@ -101,7 +105,7 @@ Partial Public Class EntityListView
             messageSystemToUse.Config(_zalleviaApplication, messageEntityObject)
 
 
-            messageSystemToUse.SendMessage(ToEmailList, CCEmailList, BCCEmailList, Subject, MessageBody, MessageBody, Web.Mail.MailPriority.Normal, FromEmail, _
+            messageSystemToUse.SendMessage(ToEmailList, CCEmailList, BCCEmailList, Subject, MessageBody, MessageBody, System.Web.Mail.MailPriority.Normal, FromEmail, _
                 FromEmail, FromEmail, _
                 New System.Web.Mail.MailAttachment() {New System.Web.Mail.MailAttachment(FileName.FullName)})
 

@@ -83,7 +83,8 @@ Partial Public Class EntityListView
         Public _key As String = ""
         Public _caption As String = ""
         Public _hint As String = ""
-        Public _toolItem As ToolBase
+        Public Tool As ToolBase
+        Public ObjectName, AssemblyName, ClassName As String
     End Class
     Private Class RecordToolData
         Public _key As String = ""
@@ -91,7 +92,9 @@ Partial Public Class EntityListView
         Public _description As String = ""
         Public _sequence As Long = 0
         Public _count As Long = 0
-        Public _toolItem As ToolBase
+        Public Tool As ToolBase
+        Public ObjectName, AssemblyName, ClassName As String
+        Public SourceEntityID, RecordID2 As Long
     End Class
     ''' <summary>
     ''' Orders rows by the text of one cell, not by its typed value, so "10" sorts before "9" and

@@ -24,6 +24,12 @@ Partial Public Class EntityListView
     Implements IZalleviaViewPlugIn, DigitalDashboard.IDashboardComponent, IZalleviaViewExecuteNonUI, IFormComponent
 
 #Region "Class Level Variables"
+    ' SplitSqlParts (.6) finds the clauses of the view SQL with these: select, from, where, order by, brackets.
+    Private Const KeyColumnRegex As String = "\bSELECT\b"
+    Private Const HiddenColumnRegex As String = "\bFROM\b"
+    Private Const DuplicateFieldNameColumnRegex As String = "\bWHERE\b"
+    Private Const PreviewColumnRegex As String = "\bORDER\s+BY\b"
+    Private Const EnableSortColumnRegex As String = "[()]"
     Private _isDataLoaded As Boolean = True
     Private _isDataRefreshing As Boolean = True
     Private _columnResizing As Boolean = False

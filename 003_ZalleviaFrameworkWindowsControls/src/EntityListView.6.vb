@@ -191,7 +191,7 @@ Partial Public Class EntityListView
 
         ' in case of previous use, clear the old controls out
         Me.Clear()
-        Me.Refresh()
+        MyBase.Refresh()
 
         'validates the user credentials before accessing entities.
         If Me.UserCredentials Is Nothing Then

@@ -200,7 +200,7 @@ LoadVF:
     ''' editable, and the InPlaceEdit tool is hidden either way.
     ''' </summary>
     Private Sub AddColumnsFromReader(ByRef dr As IDataReader)
-        Me.uToolbar.Tools("InPlaceEdit").SharedProps.Visible = False
+        Me.uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")).SharedProps.Visible = False
         ' if the columns collection is empty then we haven't loaded yet - load the columns here
         ' this will happen if the view was empty/stale
         If Me.Columns.Count = 0 Then

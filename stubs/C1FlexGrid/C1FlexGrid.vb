@@ -29,6 +29,7 @@ Partial Public Class C1FlexGrid
     Public Sub New()
         SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or
                  ControlStyles.UserPaint Or ControlStyles.Selectable, True)
+        ForeColor = SystemColors.WindowText
         _styles = New CellStyleCollection(Me)
         _rows = New RowCollection(Me)
         _cols = New ColumnCollection(Me)
