@@ -555,15 +555,15 @@ Public Class WebEntityListView
         While True
             nThisPos = 1
             Do While nThisPos < Len(sSQL)
-                If InStr(nThisPos, UCase(sSQL), "<PROMPT") > 0 Then
+                If InStr(CInt(nThisPos), UCase(sSQL), "<PROMPT") > 0 Then
 
                     ReDim Preserve arFilters((UBound(arFilters) + 1))
                     oFilter = New Prompt
                     arFilters((UBound(arFilters) - 1)) = oFilter
                     Dim nStartPos As Long
 
-                    nStartPos = InStr(nThisPos, UCase(sSQL), "<PROMPT") + Len("<PROMPT")
-                    nFinishPos = InStr(nStartPos, UCase(sSQL), "</PROMPT>")
+                    nStartPos = InStr(CInt(nThisPos), UCase(sSQL), "<PROMPT") + Len("<PROMPT")
+                    nFinishPos = InStr(CInt(nStartPos), UCase(sSQL), "</PROMPT>")
 
                     Dim sTemp As String = Trim(Mid(sSQL, nStartPos, (nFinishPos - nStartPos)))
                     Dim nPos As Integer
