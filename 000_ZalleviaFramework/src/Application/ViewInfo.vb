@@ -75,9 +75,54 @@ Namespace Application
     End Function
   End Class
 
+  ''' <summary>A view's or a field's text colour and font.</summary>
+  Public MustInherit Class FormattedMetadataRow
+    Inherits MetadataRow
+
+    Protected Sub New(row As DataRow)
+      MyBase.New(row)
+    End Sub
+
+    Public ReadOnly Property TextColor As Color
+      Get
+        Return Colour("TextColor")
+      End Get
+    End Property
+
+    Public ReadOnly Property FontName As String
+      Get
+        Return Text("FontName")
+      End Get
+    End Property
+
+    Public ReadOnly Property FontSize As Single
+      Get
+        Return CSng(Number("FontSize", 8))
+      End Get
+    End Property
+
+    Public ReadOnly Property FontBold As Boolean
+      Get
+        Return Flag("FontBold")
+      End Get
+    End Property
+
+    Public ReadOnly Property FontItalic As Boolean
+      Get
+        Return Flag("FontItalic")
+      End Get
+    End Property
+
+    Public ReadOnly Property FontUnderline As Boolean
+      Get
+        Return Flag("FontUnderline")
+      End Get
+    End Property
+  End Class
+
   ''' <summary>A saved view: its SQL, layout, formatting and sub-views, from the Views tables.</summary>
   Public Class ViewInfo
-    Inherits MetadataRow
+    Inherits FormattedMetadataRow
 
     Public Enum ViewOutputType
       ExcelData
@@ -277,42 +322,6 @@ Namespace Application
       End Get
     End Property
 
-    Public ReadOnly Property TextColor As Color
-      Get
-        Return Colour("TextColor")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontName As String
-      Get
-        Return Text("FontName")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontSize As Single
-      Get
-        Return CSng(Number("FontSize", 8))
-      End Get
-    End Property
-
-    Public ReadOnly Property FontBold As Boolean
-      Get
-        Return Flag("FontBold")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontItalic As Boolean
-      Get
-        Return Flag("FontItalic")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontUnderline As Boolean
-      Get
-        Return Flag("FontUnderline")
-      End Get
-    End Property
-
     Private Shared ReadOnly FirstSelect As New Regex("^\s*SELECT\b", RegexOptions.IgnoreCase)
 
     ''' <summary>The statement, preceded by the read-uncommitted isolation level when it is a query.</summary>
@@ -339,7 +348,7 @@ Namespace Application
 
   ''' <summary>One column of a view: its caption, layout and formatting.</summary>
   Public Class ViewField
-    Inherits MetadataRow
+    Inherits FormattedMetadataRow
 
     Friend Sub New(row As DataRow)
       MyBase.New(row)
@@ -430,12 +439,6 @@ Namespace Application
       End Get
     End Property
 
-    Public ReadOnly Property TextColor As Color
-      Get
-        Return Colour("TextColor")
-      End Get
-    End Property
-
     Public ReadOnly Property BackColor As Color
       Get
         Return Colour("BackColor")
@@ -445,36 +448,6 @@ Namespace Application
     Public ReadOnly Property BorderColor As Color
       Get
         Return Colour("BorderColor")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontName As String
-      Get
-        Return Text("FontName")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontSize As Single
-      Get
-        Return CSng(Number("FontSize", 8))
-      End Get
-    End Property
-
-    Public ReadOnly Property FontBold As Boolean
-      Get
-        Return Flag("FontBold")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontItalic As Boolean
-      Get
-        Return Flag("FontItalic")
-      End Get
-    End Property
-
-    Public ReadOnly Property FontUnderline As Boolean
-      Get
-        Return Flag("FontUnderline")
       End Get
     End Property
 

@@ -1,7 +1,6 @@
 ' A small working replacement for the framework's record merge dialog, written for this project from the
 ' list view's "merge records" command. References are the fields that EntityLinks (db/30_records.sql) names
 ' as holding the merged entity's IDs.
-Imports System.Text.RegularExpressions
 Imports Zallevia.Framework.Application
 Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.ExceptionManagement
@@ -34,12 +33,12 @@ Namespace WindowsControls
       AddHandler merge.Click, Sub() Me.Merge()
     End Sub
 
-    ''' <summary>ids holds the record IDs, with any separator between them.</summary>
+    ''' <summary>ids holds the record IDs, separated by commas.</summary>
     Public Sub Initialize(credentials As UserCredentials, ids As String, entityName As String)
       _app = New ZalleviaApplication(credentials)
       _entityName = entityName
       _records.Items.Clear()
-      Dim idList = Regex.Matches(If(ids, ""), "\d+").Cast(Of Match)().Select(Function(m) CLng(m.Value)).Distinct().ToList()
+      Dim idList = If(ids, "").Split(","c).Where(Function(s) s.Trim() <> "").Select(Function(s) CLng(s)).Distinct().ToList()
       If idList.Count = 0 Then Return
       For Each row As DataRow In ToolRecords.ListRecords(_app, entityName, Nothing, idList).Rows
         _records.Items.Add(New KeyValuePair(Of Long, String)(CLng(row("ID")), row("ID").ToString() & "  " & Convert.ToString(row("Name"))))
