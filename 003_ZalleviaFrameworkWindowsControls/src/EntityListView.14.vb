@@ -18,7 +18,7 @@ Partial Public Class EntityListView
     ''' column source. Auto-refresh is off for the whole call, and the Finally block turns it back
     ''' on for every exit path, including each Return and any exception.
     ''' </summary>
-    Private Sub ShowMessages() Handles mnuObjectViewer.Click
+    Private Sub ShowMessages()
         Dim dtData As DataTable
         Dim [Continue] As Boolean
         Dim Count As Integer
@@ -176,7 +176,7 @@ Partial Public Class EntityListView
     ''' Show is modeless, so the Finally block turns auto-refresh back on as soon as the form
     ''' appears, not when it closes.
     ''' </summary>
-    Private Sub ShowAlertManager() Handles mnuAddToList.Click
+    Private Sub ShowAlertManager()
         Dim dlg As New AlertManagerForm
         Try
             Dim AlertLinkID As Long

@@ -519,7 +519,7 @@ Partial Public Class EntityListView
 
         ' The filter is added on every refresh. The key uses the upper-cased entity name, so
         ' names that differ only in case share one filter.
-        m_EntityMessageObject.AddFilter("MessageFor" & UCase(EntityName))
+        m_EntityMessageObject.AddFilter("ENTITY|" & UCase(EntityName))
 
         ' These toolbar tools are hidden whenever sub-types are in use.
         uToolbar.Tools.Item(StringLookup.Decode("ᒪᓍᓍᒽᓘᒵᓒᓜᓝ")).SharedProps.Visible = Not _useSubTypes

@@ -53,6 +53,7 @@ Namespace Application
         End If
         message = ""
         GlobalMessageCoordinator.SendMessage(entityName, entityName & ":" & id & ":DELETE")
+        GlobalMessageCoordinator.SendMessage("ENTITY|" & UCase(entityName), "DELETE|" & id & "|")
         Return True
       Catch ex As Exception
         ExceptionManager.Publish(ex)

@@ -53,8 +53,13 @@ Namespace Application
       SyncLock _listeners
         listeners = _listeners.ToArray()
       End SyncLock
+      ' A listener that fails is logged, so that the sender and the other listeners go on.
       For Each listener In listeners
-        listener.Deliver(filter, message)
+        Try
+          listener.Deliver(filter, message)
+        Catch ex As Exception
+          ExceptionManagement.ExceptionManager.Publish(ex)
+        End Try
       Next
     End Sub
   End Class

@@ -88,6 +88,7 @@ Namespace BusinessLogic.GenericEntity
         IsDirty = False
         LastError = ""
         _app.GlobalMessageCoordinator.SendMessage(EntityName, EntityName & ":" & RecordID & ":" & If(adding, "ADD", "UPDATE"))
+        _app.GlobalMessageCoordinator.SendMessage("ENTITY|" & UCase(EntityName), If(adding, "ADD", "UPDATE") & "|" & RecordID & "|")
         Return True
       Catch ex As Exception
         ExceptionManager.Publish(ex)

@@ -1,0 +1,105 @@
+Imports System.Reflection
+Imports Zallevia.Framework.DataServices
+Imports Zallevia.Framework.WindowsControls
+
+''' <summary>
+''' A form hosting the list on entity ListViewRecords (3000) and view 3000. Each load stops at the hidden grid style
+''' (PrepareGrid); a reload is asynchronous and then waits for ever, so the host cancels reloads and counts them.
+''' </summary>
+Public Class ListViewHost
+  Inherits Form
+
+  Public Shared ReadOnly Credentials As New UserCredentials With {.ZalleviaUserID = 3000, .SQLLogin = "lvtest", .CultureID = -1,
+    .EntitiesDatabase = TestDatabase.Name, .UsersDatabase = TestDatabase.Name, .Server = "127.0.0.1"}
+  Public Shared ReadOnly Data As New DataAction(Credentials)
+  Public ReadOnly List As New EntityListView With {.Dock = DockStyle.Fill}
+  ''' <summary>What the load showed.</summary>
+  Public ReadOnly Loaded As New ModalWindows
+  Public Refreshes As Integer
+
+  Shared Sub New()
+    Data.ExecuteNonQuery("CREATE TABLE IF NOT EXISTS ListViewRecords (ID BIGINT AUTO_INCREMENT PRIMARY KEY, Name VARCHAR(100) NOT NULL, City VARCHAR(60));
+      REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3000, 'ListViewRecords', 'List records', 'ListViewRecords');
+      INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES (3001, 3000, 'Name', 'nvarchar', 1, 1), (3002, 3000, 'City', 'nvarchar', 0, 2);
+      INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) SELECT 3000 + s.n, e.ID, s.f, s.t, 1, s.n FROM Entities e,
+        (SELECT 3 n, 'Name' f, 'nvarchar' t UNION SELECT 4, 'EntityID', 'bigint' UNION SELECT 5, 'ViewSQL', 'ntext') s WHERE e.Name = 'Views';
+      REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest');
+      REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, SQLDataType, Width, Sequence) VALUES
+        (3000, 3000, 'ID', 'ID', 'bigint', 40, 0), (3001, 3000, 'Name', 'Name', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'nvarchar', 100, 2);
+      REPLACE INTO EntityActions (ID, EntityID, Name, AssemblyName, ClassName) VALUES (3000, 3000, 'Tag records', 'Zallevia.Tests', 'Zallevia.Tests.TagAction');
+      DELETE FROM EntityPermissions WHERE EntityID = 3000; DELETE FROM Alerts WHERE EntityID = 3000; DELETE FROM ListViewRecords;
+      INSERT INTO ListViewRecords (ID, Name, City) VALUES (3001, 'Ada', 'Oslo'), (3002, 'Bo', 'Bergen');")
+  End Sub
+
+  ''' <summary>Shows the list signed in and runs view 3000 synchronously.</summary>
+  Public Sub New()
+    Size = New Size(700, 400)
+    List.UserCredentials = Credentials
+    List.Synchronous = True
+    Controls.Add(List)
+    AddHandler List.BeforeRefresh, Sub(ByRef cancel As Boolean)
+                                     Refreshes += 1
+                                     cancel = True
+                                   End Sub
+    Using Loaded
+      Show()
+      List.ExecuteView(3000, False, True, "")
+    End Using
+  End Sub
+
+  Protected Overrides Sub Dispose(disposing As Boolean)
+    Using New ModalWindows
+      MyBase.Dispose(disposing)
+    End Using
+  End Sub
+
+  ''' <summary>A context menu item by its place in the designer's order.</summary>
+  Public Function MenuItem(index As Integer) As MenuItem
+    Return List.ELVContextMenu.MenuItems(index)
+  End Function
+
+  ''' <summary>Clicks the toolbar button of the tool with that caption, as a user does.</summary>
+  Public Sub ClickTool(caption As String)
+    Application.DoEvents()
+    Find(Of ToolStrip)(Me).SelectMany(Function(s) s.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.ToolTipText = caption).PerformClick()
+  End Sub
+
+  Public Shared Function Find(Of T As Control)(parent As Control) As IEnumerable(Of T)
+    Return parent.Controls.OfType(Of T)().Concat(parent.Controls.Cast(Of Control)().SelectMany(Function(c) Find(Of T)(c)))
+  End Function
+
+  Public Shared Sub Press(form As Control, text As String)
+    Find(Of Button)(form).Single(Function(b) b.Text = text).PerformClick()
+  End Sub
+End Class
+
+''' <summary>While alive, closes each modal window that opens (unless Answer handles it) and records "type|caption|text".</summary>
+Public Class ModalWindows
+  Implements IDisposable
+  Public ReadOnly Shown As New List(Of String)
+  Private ReadOnly _answer As Func(Of Form, Boolean)
+  Private ReadOnly _timer As New Timer With {.Interval = 150}
+  Private ReadOnly _answered As New Dictionary(Of Form, Boolean)
+
+  Public Sub New(Optional answer As Func(Of Form, Boolean) = Nothing)
+    _answer = If(answer, Function(f) False)
+    AddHandler _timer.Tick, AddressOf Tick
+    _timer.Start()
+  End Sub
+
+  ' A window closed before its dialog loop runs stays open, so it is closed again on each tick.
+  Private Sub Tick(sender As Object, e As EventArgs)
+    For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(w) w.Modal).ToList()
+      If Not _answered.ContainsKey(f) Then
+        Dim text = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)?.GetValue(f)
+        Shown.Add(f.GetType().Name & "|" & f.Text & "|" & CStr(text))
+        _answered(f) = _answer(f)
+      End If
+      If Not _answered(f) Then f.Close()
+    Next
+  End Sub
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    _timer.Dispose()
+  End Sub
+End Class
