@@ -1,13 +1,45 @@
 ' Small stand-in for the C1FlexGrid grid, written for this project from its callers: rows, columns, nodes, ranges.
-Public Class Row
+' The styles that a row or a column gives its cells.
+Public MustInherit Class RowColStyles
     Friend G As C1FlexGrid
+    Protected _style As CellStyle, _styleFixed As CellStyle
+
+    Public Property Style As CellStyle
+        Get
+            Return _style
+        End Get
+        Set(v As CellStyle)
+            _style = v : G.Repaint()
+        End Set
+    End Property
+    Public ReadOnly Property StyleNew As CellStyle
+        Get
+            If _style Is Nothing Then _style = New CellStyle(G, "", G.Styles.Normal)
+            Return _style
+        End Get
+    End Property
+    Friend ReadOnly Property StyleFixed As CellStyle
+        Get
+            Return _styleFixed
+        End Get
+    End Property
+    Public ReadOnly Property StyleFixedNew As CellStyle
+        Get
+            If _styleFixed Is Nothing Then _styleFixed = New CellStyle(G, "", G.Styles.Fixed)
+            Return _styleFixed
+        End Get
+    End Property
+End Class
+
+Public Class Row
+    Inherits RowColStyles
     Friend Idx As Integer = -1
     Friend D As New Dictionary(Of Column, Object)
     Friend Img As Dictionary(Of Column, Image)
     Friend CellSt As Dictionary(Of Column, CellStyle)
     Friend Lvl As Integer, Node_ As Boolean, Expand As Boolean = True, IsSubtotal As Boolean, Sel As Boolean
     Friend Hidden As Boolean ' set by the layout pass when a collapsed node hides the row
-    Private _h As Integer = -1, _style As CellStyle, _styleFixed As CellStyle, _node As Node
+    Private _h As Integer = -1, _node As Node
 
     Friend Sub New(g As C1FlexGrid)
         Me.G = g
@@ -69,31 +101,6 @@ Public Class Row
             Height = v
         End Set
     End Property
-    Public Property Style As CellStyle
-        Get
-            Return _style
-        End Get
-        Set(v As CellStyle)
-            _style = v : G.Repaint()
-        End Set
-    End Property
-    Public ReadOnly Property StyleNew As CellStyle
-        Get
-            If _style Is Nothing Then _style = New CellStyle(G, "", G.Styles.Normal)
-            Return _style
-        End Get
-    End Property
-    Friend ReadOnly Property StyleFixed As CellStyle
-        Get
-            Return _styleFixed
-        End Get
-    End Property
-    Public ReadOnly Property StyleFixedNew As CellStyle
-        Get
-            If _styleFixed Is Nothing Then _styleFixed = New CellStyle(G, "", G.Styles.Fixed)
-            Return _styleFixed
-        End Get
-    End Property
     Public Property AllowMerging As Boolean
     Public Property AllowResizing As Boolean = True
     Public Property UserData As Object
@@ -112,9 +119,9 @@ Public Class Row
 End Class
 
 Public Class Column
-    Friend G As C1FlexGrid
+    Inherits RowColStyles
     Friend Idx As Integer = -1
-    Private _w As Integer = -1, _vis As Boolean = True, _style As CellStyle, _styleFixed As CellStyle
+    Private _w As Integer = -1, _vis As Boolean = True
     Private _caption As String
 
     Friend Sub New(g As C1FlexGrid)
@@ -191,31 +198,6 @@ Public Class Column
                 x += G.Cols(i).WidthDisplay
             Next
             Return x
-        End Get
-    End Property
-    Public Property Style As CellStyle
-        Get
-            Return _style
-        End Get
-        Set(v As CellStyle)
-            _style = v : G.Repaint()
-        End Set
-    End Property
-    Public ReadOnly Property StyleNew As CellStyle
-        Get
-            If _style Is Nothing Then _style = New CellStyle(G, "", G.Styles.Normal)
-            Return _style
-        End Get
-    End Property
-    Friend ReadOnly Property StyleFixed As CellStyle
-        Get
-            Return _styleFixed
-        End Get
-    End Property
-    Public ReadOnly Property StyleFixedNew As CellStyle
-        Get
-            If _styleFixed Is Nothing Then _styleFixed = New CellStyle(G, "", G.Styles.Fixed)
-            Return _styleFixed
         End Get
     End Property
     ' A copy of the style the column's cells are drawn with; changing it changes nothing.

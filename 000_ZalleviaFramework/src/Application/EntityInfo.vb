@@ -17,7 +17,7 @@ Namespace Application
 
   ''' <summary>An entity: its table, base view, metadata, permissions and actions.</summary>
   Public Class EntityInfo
-    Inherits MetadataRow
+    Inherits NamedMetadataRow
 
     Public ReadOnly Property Application As ZalleviaApplication
     Public ReadOnly Property EntityMetaData As EntityLevelMetaData
@@ -30,24 +30,6 @@ Namespace Application
         app.Query("SELECT * FROM EntityBaseViews WHERE EntityID = @ID", byEntity).Rows,
         app.Query("SELECT f.* FROM EntityBaseViewFields f JOIN EntityBaseViews v ON v.ID = f.EntityBaseViewID WHERE v.EntityID = @ID", byEntity).Rows)
     End Sub
-
-    Public ReadOnly Property ID As Long
-      Get
-        Return Number("ID")
-      End Get
-    End Property
-
-    Public ReadOnly Property Name As String
-      Get
-        Return Text("Name")
-      End Get
-    End Property
-
-    Public ReadOnly Property DisplayName As String
-      Get
-        Return If(Value("DisplayName") Is Nothing, Name, Text("DisplayName"))
-      End Get
-    End Property
 
     Public ReadOnly Property DisplayNameWCulture As String
       Get

@@ -75,6 +75,33 @@ Namespace Application
     End Function
   End Class
 
+  ''' <summary>A metadata row with an ID, a name and a display name (the name when it has none).</summary>
+  Public MustInherit Class NamedMetadataRow
+    Inherits MetadataRow
+
+    Protected Sub New(row As DataRow)
+      MyBase.New(row)
+    End Sub
+
+    Public ReadOnly Property ID As Long
+      Get
+        Return Number("ID")
+      End Get
+    End Property
+
+    Public ReadOnly Property Name As String
+      Get
+        Return Text("Name")
+      End Get
+    End Property
+
+    Public ReadOnly Property DisplayName As String
+      Get
+        Return If(Value("DisplayName") Is Nothing, Name, Text("DisplayName"))
+      End Get
+    End Property
+  End Class
+
   ''' <summary>A view's or a field's text colour and font.</summary>
   Public MustInherit Class FormattedMetadataRow
     Inherits MetadataRow

@@ -166,7 +166,7 @@ Namespace BusinessLogic
 
   ''' <summary>One field of an entity, as the EntityFields table describes it.</summary>
   Public Class EntityFieldMetaData
-    Inherits MetadataRow
+    Inherits NamedMetadataRow
 
     Public ReadOnly Property Entity As EntityInfo
 
@@ -174,24 +174,6 @@ Namespace BusinessLogic
       MyBase.New(row)
       Me.Entity = entity
     End Sub
-
-    Public ReadOnly Property ID As Long
-      Get
-        Return Number("ID")
-      End Get
-    End Property
-
-    Public ReadOnly Property Name As String
-      Get
-        Return Text("Name")
-      End Get
-    End Property
-
-    Public ReadOnly Property DisplayName As String
-      Get
-        Return If(Value("DisplayName") Is Nothing, Name, Text("DisplayName"))
-      End Get
-    End Property
 
     Public Function DisplayNameWithCulture(cultureID As Integer, plural As Boolean, credentials As UserCredentials) As String
       Return CultureUtility.GetCultureLocal(DisplayName, cultureID, credentials)
