@@ -75,6 +75,21 @@ Namespace Application
     End Function
   End Class
 
+  ''' <summary>Items by name, ignoring case; an unknown name gives Nothing.</summary>
+  Public MustInherit Class NamedCollection(Of T As Class)
+    Inherits ObjectModel.KeyedCollection(Of String, T)
+
+    Protected Sub New()
+      MyBase.New(StringComparer.OrdinalIgnoreCase)
+    End Sub
+
+    Default Public Overloads ReadOnly Property Item(name As String) As T
+      Get
+        Return If(Contains(name), MyBase.Item(name), Nothing)
+      End Get
+    End Property
+  End Class
+
   ''' <summary>A metadata row with an ID, a name and a display name (the name when it has none).</summary>
   Public MustInherit Class NamedMetadataRow
     Inherits MetadataRow

@@ -146,22 +146,11 @@ Namespace BusinessLogic
   End Class
 
   Public Class EntityFieldCollection
-    Inherits ObjectModel.KeyedCollection(Of String, EntityFieldMetaData)
-
-    Public Sub New()
-      MyBase.New(StringComparer.OrdinalIgnoreCase)
-    End Sub
+    Inherits NamedCollection(Of EntityFieldMetaData)
 
     Protected Overrides Function GetKeyForItem(item As EntityFieldMetaData) As String
       Return item.Name
     End Function
-
-    ''' <summary>The field of that name, or Nothing.</summary>
-    Default Public Overloads ReadOnly Property Item(name As String) As EntityFieldMetaData
-      Get
-        Return If(Contains(name), MyBase.Item(name), Nothing)
-      End Get
-    End Property
   End Class
 
   ''' <summary>One field of an entity, as the EntityFields table describes it.</summary>

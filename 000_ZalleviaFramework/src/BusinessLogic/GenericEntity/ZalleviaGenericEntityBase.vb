@@ -100,21 +100,11 @@ Namespace BusinessLogic.GenericEntity
 
   ''' <summary>A record's fields by name; an unknown name gives Nothing.</summary>
   Public Class ZalleviaGenericEntityFields
-    Inherits ObjectModel.KeyedCollection(Of String, ZalleviaGenericEntityField)
-
-    Public Sub New()
-      MyBase.New(StringComparer.OrdinalIgnoreCase)
-    End Sub
+    Inherits NamedCollection(Of ZalleviaGenericEntityField)
 
     Protected Overrides Function GetKeyForItem(item As ZalleviaGenericEntityField) As String
       Return item.Name
     End Function
-
-    Default Public Overloads ReadOnly Property Item(name As String) As ZalleviaGenericEntityField
-      Get
-        Return If(Contains(name), MyBase.Item(name), Nothing)
-      End Get
-    End Property
   End Class
 
   ''' <summary>One field of a record: its value and the rules its metadata sets.</summary>
