@@ -76,9 +76,11 @@ Public Class WebListTests
   <Fact>
   Public Sub PagerGoesToTheNextAndTheLastPage()
     Dim first = Send("", Nothing)
+    Assert.DoesNotMatch("page:\d", first) ' one set of page controls: the list's own pager
     Dim second = Post(first, "", "List$ELVPagerTextBox", "2")
     Assert.Contains("value=""2"" name=""List$ELVPagerTextBox""", second)
-    Assert.Empty(Keys(first).Intersect(Keys(second)))
+    Dim ids = _data.GetDataTable("SELECT ID FROM Contacts ORDER BY ID").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0)))
+    Assert.Equal(ids.Skip(25).Take(25), Keys(second))
     Dim last = Post(second, "", "List$ELVPagerTextBox", "3")
     Assert.InRange(Keys(last).Length, 1, 24)
   End Sub

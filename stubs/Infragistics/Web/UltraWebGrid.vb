@@ -6,19 +6,18 @@
 '     <table id="ID_t" data-key-field="ID" data-select="Single|Extended|None|NotSet" onclick=... ondblclick=...>
 '       <thead><tr><th data-col="ColumnKey" title="...">Caption [sort link] [&#9650; or &#9660;]</th>...</tr></thead>
 '       <tbody><tr data-key="row's DataKeyField value"><td>...</td>...</tr>...</tbody>
-'       <tfoot>page links, only when Pager.AllowPaging and PageCount > 1</tfoot>
 ' Hidden columns are left out. A click on a row marks it selected by the class "sel" on its <tr> (with Ctrl it toggles,
 ' when the select type is Extended); the client script finds the selected rows as "#ID tr.sel" and their keys in data-key.
 ' A double click on a row calls DblClickHandler('ID', rowKey, event).
 '
 ' Postback grammar: the client posts __doPostBack(UID, argument) with one of
-'   page:N            -> Pager.CurrentPageIndex = N (1-based), then PageIndexChanged(e.NewPageIndex = N)
 '   sort:Key          -> SortColumn(e.ColumnNo = index of the column with that Key)
 '   size:Key:Pixels   -> ColumnSizeChange(e.Column, e.Data = Unit.Pixel(Pixels)); the width is kept unless e.Cancel
 '   move:Key:NewIndex -> the column moves to NewIndex in Columns (hidden columns count), then
 '                        ColumnMove(e.Column, e.Data = old index); e.Cancel moves it back
 ' Key is the column's Key (case-insensitive; it may contain ':'); numbers are plain integers. Anything else is ignored.
-' The page links and header sort links are rendered with this grammar. On every postback the grid raises InitializeDataSource in its Load.
+' No page links are drawn: the pager's style is CustomLabels and the caller draws its own pager. The header sort links
+' are rendered with this grammar. On every postback the grid raises InitializeDataSource in its Load.
 Namespace Infragistics.WebUI.UltraWebGrid
 
     Public Class UltraWebGrid
@@ -79,10 +78,6 @@ Namespace Infragistics.WebUI.UltraWebGrid
             Dim i = a.IndexOf(":"c), j = a.LastIndexOf(":"c), n As Integer
             If i <= 0 Then Return
             Select Case a.Substring(0, i)
-                Case "page"
-                    If Not Integer.TryParse(a.Substring(i + 1), n) Then Return
-                    DisplayLayout.Pager.CurrentPageIndex = n
-                    RaiseEvent PageIndexChanged(Me, New PageEventArgs(n))
                 Case "sort"
                     Dim c = Columns.IndexOf(a.Substring(i + 1))
                     If c >= 0 Then RaiseEvent SortColumn(Me, New SortColumnEventArgs(c))
@@ -188,26 +183,6 @@ Namespace Infragistics.WebUI.UltraWebGrid
             End If
             sb.Append("</tbody>")
 
-            ' pager: first, last and the pages near the current one
-            Dim pg = L.Pager
-            If pg.AllowPaging AndAlso pg.PageCount > 1 Then
-                sb.Append("<tfoot><tr><td colspan=""").Append(Math.Max(1, vis.Count)).Append(""" style=""").Append(A(L.FooterStyleDefault.CssText())).Append(""">")
-                Dim gap = False
-                For p = 1 To pg.PageCount
-                    If p = 1 OrElse p = pg.PageCount OrElse Math.Abs(p - pg.CurrentPageIndex) <= 5 Then
-                        If p = pg.CurrentPageIndex Then
-                            sb.Append("<b>").Append(p).Append("</b> ")
-                        Else
-                            sb.Append("<a href=""").Append(A(Link("page:" & p))).Append(""">").Append(p).Append("</a> ")
-                        End If
-                        gap = False
-                    ElseIf Not gap Then
-                        sb.Append("&hellip; ")
-                        gap = True
-                    End If
-                Next
-                sb.Append("</td></tr></tfoot>")
-            End If
             sb.Append("</table>")
             writer.Write(sb.ToString())
         End Sub
