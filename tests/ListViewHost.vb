@@ -3,8 +3,9 @@ Imports Zallevia.Framework.DataServices
 Imports Zallevia.Framework.WindowsControls
 
 ''' <summary>
-''' A form hosting the list on entity ListViewRecords (3000) and view 3000. Each load stops at the hidden grid style
-''' (PrepareGrid); a reload is asynchronous and then waits for ever, so the host cancels reloads and counts them.
+''' A form hosting the list on entity ListViewRecords (3000) and view 3000, loading synchronously. That load stops at the
+''' attribute tools' hidden SQL before the rows (LoadEntityAttributeTools), so the grid stays empty; the host cancels
+''' reloads and counts them.
 ''' </summary>
 Public Class ListViewHost
   Inherits Form
@@ -22,13 +23,22 @@ Public Class ListViewHost
       REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3000, 'ListViewRecords', 'List records', 'ListViewRecords');
       INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES (3001, 3000, 'Name', 'nvarchar', 1, 1), (3002, 3000, 'City', 'nvarchar', 0, 2);
       INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) SELECT 3000 + s.n, e.ID, s.f, s.t, 1, s.n FROM Entities e,
-        (SELECT 3 n, 'Name' f, 'nvarchar' t UNION SELECT 4, 'EntityID', 'bigint' UNION SELECT 5, 'ViewSQL', 'ntext') s WHERE e.Name = 'Views';
+        (SELECT 3 n, 'Name' f, 'nvarchar' t UNION SELECT 4, 'EntityID', 'bigint' UNION SELECT 5, 'ViewSQL', 'ntext' UNION SELECT 6, 'SystemView', 'bit') s WHERE e.Name = 'Views';
       REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest');
       REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, SQLDataType, Width, Sequence) VALUES
         (3000, 3000, 'ID', 'ID', 'bigint', 40, 0), (3001, 3000, 'Name', 'Name', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'nvarchar', 100, 2);
       REPLACE INTO EntityActions (ID, EntityID, Name, AssemblyName, ClassName) VALUES (3000, 3000, 'Tag records', 'Zallevia.Tests', 'Zallevia.Tests.TagAction');
-      DELETE FROM EntityPermissions WHERE EntityID = 3000; DELETE FROM Alerts WHERE EntityID = 3000; DELETE FROM ListViewRecords;
-      INSERT INTO ListViewRecords (ID, Name, City) VALUES (3001, 'Ada', 'Oslo'), (3002, 'Bo', 'Bergen');")
+      CREATE TABLE IF NOT EXISTS ListViewNotes (ID BIGINT AUTO_INCREMENT PRIMARY KEY, RecordID BIGINT, Note VARCHAR(100));
+      REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3001, 'ListViewNotes', 'Notes', 'ListViewNotes');
+      REPLACE INTO EntityLinks (ID, ParentEntity, ChildEntity, LinkField) VALUES (3000, 'ListViewRecords', 'ListViewNotes', 'RecordID');
+      DELETE FROM EntityPermissions WHERE EntityID = 3000; DELETE FROM Alerts WHERE EntityID = 3000;")
+    ResetRecords()
+  End Sub
+
+  ''' <summary>Puts back the three records Ada (Oslo), Bo (Bergen) and Cy (Bodo), with no notes (ListViewNotes) on them.</summary>
+  Public Shared Sub ResetRecords()
+    Data.ExecuteNonQuery("DELETE FROM ListViewRecords; DELETE FROM ListViewNotes;
+      INSERT INTO ListViewRecords (ID, Name, City) VALUES (3001, 'Ada', 'Oslo'), (3002, 'Bo', 'Bergen'), (3003, 'Cy', 'Bodo');")
   End Sub
 
   ''' <summary>Shows the list signed in and runs view 3000 synchronously.</summary>
@@ -73,6 +83,64 @@ Public Class ListViewHost
   End Sub
 End Class
 
+''' <summary>
+''' The list of view 3000 on the three records as the program opens it (ZalleviaEntityListViewPopup.SetID: an EntityListForm
+''' that loads in the background), once its rows are in the grid.
+''' </summary>
+Public Class ListFormHost
+  Implements IDisposable
+  Public ReadOnly Form As Form, List As EntityListView, Grid As C1.Win.C1FlexGrid.C1FlexGrid
+  ''' <summary>What the load showed.</summary>
+  Public ReadOnly Loaded As New ModalWindows
+
+  Public Sub New()
+    ListViewHost.ResetRecords()
+    Using Loaded
+      Call New ZalleviaEntityListViewPopup().SetID(3000, 3000, ListViewHost.Credentials, "Test records")
+      Form = Application.OpenForms.Cast(Of Form)().Last()
+      List = ListViewHost.Find(Of EntityListView)(Form).Single()
+      Grid = ListViewHost.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(List).First()
+      WaitFor(Function() Grid.Rows.Count > 1)
+    End Using
+  End Sub
+
+  ''' <summary>The IDs in the grid, top down.</summary>
+  Public Function IDs() As String()
+    Return Enumerable.Range(1, Grid.Rows.Count - 1).Select(Function(r) CStr(Grid(r, "ID"))).ToArray()
+  End Function
+
+  ''' <summary>Clicks the cell (row 0: the header) with the left button as the mouse does, twice for a double click.</summary>
+  Public Sub Click(row As Integer, col As Integer, Optional twice As Boolean = False)
+    Dim r = Grid.GetCellRect(row, col), at = New IntPtr(((r.Top + r.Height \ 2) << 16) Or (r.Left + r.Width \ 2))
+    For Each msg In If(twice, {&H201, &H202, &H203, &H202}, {&H201, &H202})
+      Dim m = Message.Create(Grid.Handle, msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), at)
+      GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
+    Next
+    Application.DoEvents()
+  End Sub
+
+  ''' <summary>The grid row of the record.</summary>
+  Public Function RowOf(id As Long) As Integer
+    Return Enumerable.Range(1, Grid.Rows.Count - 1).First(Function(r) CLng(Grid(r, "ID")) = id)
+  End Function
+
+  ''' <summary>Lets the form's messages run until the condition holds (10 seconds at most).</summary>
+  Public Shared Sub WaitFor(condition As Func(Of Boolean))
+    Dim until = Now.AddSeconds(10)
+    Do Until condition() OrElse Now > until
+      Application.DoEvents()
+      Threading.Thread.Sleep(20)
+    Loop
+  End Sub
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    Using New ModalWindows
+      Form.Close()
+      Form.Dispose()
+    End Using
+  End Sub
+End Class
+
 ''' <summary>While alive, closes each modal window that opens (unless Answer handles it) and records "type|caption|text".</summary>
 Public Class ModalWindows
   Implements IDisposable
@@ -101,5 +169,28 @@ Public Class ModalWindows
 
   Public Sub Dispose() Implements IDisposable.Dispose
     _timer.Dispose()
+  End Sub
+End Class
+
+''' <summary>While alive, keeps what ExceptionManager publishes (it traces each exception as an error).</summary>
+Public Class PublishedErrors
+  Inherits TraceListener
+  Public ReadOnly Text As New Text.StringBuilder
+
+  Public Sub New()
+    Trace.Listeners.Add(Me)
+  End Sub
+
+  Public Overrides Sub Write(message As String)
+    Text.Append(message)
+  End Sub
+
+  Public Overrides Sub WriteLine(message As String)
+    Text.AppendLine(message)
+  End Sub
+
+  Protected Overrides Sub Dispose(disposing As Boolean)
+    Trace.Listeners.Remove(Me)
+    MyBase.Dispose(disposing)
   End Sub
 End Class

@@ -22,15 +22,6 @@ Public Class ListViewTests
   End Sub
 
   <Fact>
-  Public Sub TheLoadStopsAtTheHiddenGridStyle()
-    Using host As New ListViewHost
-      Assert.Equal(2, host.Loaded.Shown.Count) ' the grid's "Style changed" box, then the load's error box
-      Assert.Equal(1, host.List.Rows)
-      Assert.Equal("Test records", host.List.Caption)
-    End Using
-  End Sub
-
-  <Fact>
   Public Sub NewRecordOpensTheRecordFormThatSavesThroughTheEntity()
     Using host As New ListViewHost
       host.List.DoToolBarAction(Tool.DoNew)

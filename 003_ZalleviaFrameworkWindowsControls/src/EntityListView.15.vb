@@ -325,7 +325,7 @@ Partial Public Class EntityListView
         End Try
     End Sub
 
-    Private Sub DisplayCurrentRecord() Handles fgMain.Click
+    Private Sub DisplayCurrentRecord()
         ' Rejects row 0 and below as well as any index past the last row.
         If Me.fgMain.Row > 0 AndAlso Me.fgMain.Row < Me.fgMain.Rows.Count Then
             Me.DisplayEntityRecord(Me.fgMain.Row, False)

@@ -671,7 +671,7 @@ Partial Public Class EntityListView
         ButtonTool19.SharedProps.Caption = StringLookup.Decode("ᒶᓊᓗᓊᓐᓎᒉᒪᓕᓎᓛᓝᓜ")
         Me.uToolbar.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool1, ButtonTool12, ButtonTool20, StateButtonTool1, ButtonTool21, ButtonTool22, ButtonTool23, ButtonTool24, ButtonTool25, ButtonTool26, ButtonTool2, ButtonTool3, StateButtonTool2, ButtonTool17, ButtonTool19})
         ' Tools that the code enables or reads by name and that no toolbar shows.
-        Me.uToolbar.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {New Infragistics.Win.UltraWinToolbars.ButtonTool("Undo"), New Infragistics.Win.UltraWinToolbars.ButtonTool("FilterDefault"), New Infragistics.Win.UltraWinToolbars.ButtonTool("PreviewSplitter"), New Infragistics.Win.UltraWinToolbars.StateButtonTool("RelatedDataMode", "")})
+        Me.uToolbar.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {New Infragistics.Win.UltraWinToolbars.ButtonTool("Undo"), New Infragistics.Win.UltraWinToolbars.ButtonTool("FilterDefault"), New Infragistics.Win.UltraWinToolbars.ButtonTool("PreviewSplitter"), New Infragistics.Win.UltraWinToolbars.StateButtonTool("RelatedDataMode", ""), New Infragistics.Win.UltraWinToolbars.ButtonTool("mnuGotoParent")})
         '
         '_EntityListView_Toolbars_Dock_Area_Right
         '

@@ -46,7 +46,23 @@ Partial Public Class C1FlexGrid
     Public Property AutoClipboard As Boolean
     Public Property AllowDragging As AllowDraggingEnum
     Public Property StyleInfo As String
+    ' The designer's columns, one a line as "Name|Caption|Width" (width 0: hidden), added after the fixed column;
+    ' a line of another form is kept and adds nothing.
+    Private _columnInfo As String
     Public Property ColumnInfo As String
+        Get
+            Return _columnInfo
+        End Get
+        Set(v As String)
+            _columnInfo = v
+            For Each line In If(v, "").Split(ChrW(10))
+                Dim part = line.Trim().Split("|"c)
+                If part.Length <> 3 Then Continue For
+                Dim c = _cols.Add()
+                c.Name = part(0) : c.Caption = part(1) : c.Width = CInt(part(2)) : c.Visible = c.Width > 0
+            Next
+        End Set
+    End Property
     Public Property SubtotalPosition As SubtotalPositionEnum
     Public Property AllowEditing As Boolean = True
     Public Property AllowSorting As AllowSortingEnum = AllowSortingEnum.SingleColumn

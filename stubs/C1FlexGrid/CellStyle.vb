@@ -160,11 +160,10 @@ Public Class CellStyleCollection
         If Not _l.ContainsKey(name) Then _l(name) = New CellStyle(_g, name, If(_l.Count = 0, Nothing, Normal))
         Return _l(name)
     End Function
+    ' The style of that name; one made from Normal (as Add does) when there is none.
     Default Public ReadOnly Property Item(name As String) As CellStyle
         Get
-            Dim s As CellStyle = Nothing
-            _l.TryGetValue(name, s)
-            Return s
+            Return Add(name)
         End Get
     End Property
     Default Public ReadOnly Property Item(e As CellStyleEnum) As CellStyle

@@ -1,0 +1,123 @@
+Imports Xunit
+Imports Zallevia.Framework.Application
+Imports Zallevia.Framework.WindowsControls
+Imports Tool = Zallevia.Framework.WindowsControls.EntityListView.ELVToolbarEnum
+
+''' <summary>The list view's jobs on the rows of view 3000, in the list as the program opens it (ListFormHost).</summary>
+Public Class ListViewRowTests
+  Implements IDisposable
+  Private Const MenuOpen = 1, MenuDelete = 3, MenuRecordHistory = 16, MenuObjectViewer = 17, MenuClearSelection = 21, MenuSelectAll = 22, MenuSendTo = 23
+  Private ReadOnly _host As New ListFormHost
+
+  Public Sub Dispose() Implements IDisposable.Dispose
+    _host.Dispose()
+  End Sub
+
+  Private Function Menu(index As Integer) As MenuItem
+    Return _host.List.ELVContextMenu.MenuItems(index)
+  End Function
+
+  ''' <summary>The Name field of each record form that opens while the action runs.</summary>
+  Private Shared Function RecordsOpened(action As Action) As List(Of String)
+    Dim names As New List(Of String)
+    Using windows As New ModalWindows(Function(f) False)
+      action()
+      ListFormHost.WaitFor(Function() Application.OpenForms.OfType(Of EntityRecordForm)().Any())
+      For Each form In Application.OpenForms.OfType(Of EntityRecordForm)().ToList()
+        names.Add(ListViewHost.Find(Of ZalleviaTextBox)(form).Single(Function(b) b.DataField = "Name").Value)
+        form.Close()
+      Next
+    End Using
+    Return names
+  End Function
+
+  <Fact>
+  Public Sub AViewFillsTheGridWithItsRowsAndColumns()
+    Assert.Equal({"ID", "Name", "City"}, Enumerable.Range(1, _host.Grid.Cols.Count - 1).Select(Function(c) _host.Grid.Cols(c).Caption))
+    Assert.Equal({"3001", "3002", "3003"}, _host.IDs())
+    Assert.Equal("Bergen", _host.List.GetData(_host.RowOf(3002), "City"))
+  End Sub
+
+  <Fact>
+  Public Sub TheRecordOfTheCurrentRowOpensFromTheGridTheMenuTheToolbarAndTheObjectViewer()
+    Using published As New PublishedErrors
+      _host.Click(_host.RowOf(3002), 2)
+      Assert.Equal("", published.Text.ToString())
+    End Using
+    Assert.Equal({"Bo"}, RecordsOpened(Sub() _host.Click(_host.RowOf(3002), 2, twice:=True)))
+    Assert.Equal({"Bo"}, RecordsOpened(Sub() Menu(MenuOpen).PerformClick()))
+    Assert.Equal({"Bo"}, RecordsOpened(Sub() _host.List.DoToolBarAction(Tool.DoOpen)))
+    Assert.Equal({"Bo"}, RecordsOpened(Sub() Menu(MenuObjectViewer).PerformClick()))
+  End Sub
+
+  <Fact>
+  Public Sub ANewRecordSavedFromTheListReloadsIt()
+    _host.List.DoToolBarAction(Tool.DoNew)
+    Dim form = Application.OpenForms.OfType(Of EntityRecordForm)().Last()
+    ListViewHost.Find(Of ZalleviaTextBox)(form).Single(Function(b) b.DataField = "Name").Value = "Dee"
+    ListViewHost.Press(form, "Save")
+    form.Close()
+    ListFormHost.WaitFor(Function() _host.IDs().Length = 4)
+    Assert.Equal("Dee", _host.List.GetData(4, "Name"))
+  End Sub
+
+  <Fact>
+  Public Sub RecordHistoryListsTheSavesOfTheCurrentRow()
+    Dim record = New ZalleviaApplication(ListViewHost.Credentials).GetEntityObject("ListViewRecords", 3003)
+    Assert.True(record.Save(False))
+    _host.Click(_host.RowOf(3003), 2)
+    Using windows As New ModalWindows
+      Menu(MenuRecordHistory).PerformClick()
+      Assert.StartsWith("RecordListDialog|History of ListViewRecords 3003|", windows.Shown.Single())
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub MailRecipientAttachesTheSelectedRows()
+    Dim before = IO.Directory.GetFiles(IO.Path.GetTempPath(), "*.eml")
+    Menu(MenuSelectAll).PerformClick()
+    Menu(MenuSendTo).MenuItems(0).PerformClick()
+    Dim mail = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.GetTempPath(), "*.eml").Except(before).Single())
+    Assert.Contains("Content-Disposition: attachment", mail)
+  End Sub
+
+  <Fact>
+  Public Sub SelectAllAndClearSelectionMarkEveryRowOrNone()
+    Menu(MenuSelectAll).PerformClick()
+    Assert.Equal(3, _host.Grid.Rows.Selected.Count)
+    Menu(MenuClearSelection).PerformClick()
+    Assert.Equal(0, _host.Grid.Rows.Selected.Count)
+  End Sub
+
+  <Fact>
+  Public Sub DeleteAsksThenRemovesTheRowAndItsRecord()
+    _host.Click(_host.RowOf(3003), 2)
+    Using windows As New ModalWindows(Function(f)
+                                        ListViewHost.Press(f, "Yes")
+                                        Return True
+                                      End Function)
+      Menu(MenuDelete).PerformClick()
+      Assert.Single(windows.Shown)
+    End Using
+    Assert.Equal({"3001", "3002"}, _host.IDs())
+    Assert.Equal(0, CInt(ListViewHost.Data.ExecuteScalar("SELECT COUNT(*) FROM ListViewRecords WHERE ID = 3003")))
+  End Sub
+
+  <Fact>
+  Public Sub ADeleteThatRecordsBlockOffersTheirListForOneRowAndTheFailureDialogForSeveral()
+    ListViewHost.Data.ExecuteNonQuery("INSERT INTO ListViewNotes (RecordID, Note) VALUES (3001, 'a'), (3002, 'b')")
+    _host.Click(_host.RowOf(3001), 2)
+    Using windows As New ModalWindows(Function(f)
+                                        If Not ListViewHost.Find(Of Button)(f).Any(Function(b) b.Text = "Yes") Then Return False
+                                        ListViewHost.Press(f, "Yes")
+                                        Return True
+                                      End Function)
+      Menu(MenuDelete).PerformClick()
+      Assert.StartsWith("RecordListDialog|Dependent records|", windows.Shown.Last())
+      Menu(MenuSelectAll).PerformClick()
+      Menu(MenuDelete).PerformClick()
+      Assert.StartsWith("DeleteFailureDialog|", windows.Shown.Last())
+    End Using
+    Assert.Equal({"3001", "3002"}, _host.IDs())
+  End Sub
+End Class
