@@ -49,8 +49,7 @@ INSERT IGNORE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDa
   (5, 1, 'City', 'City', 'Contacts', 'nvarchar', 100, 4);
 
 -- The web list's example (001): more contacts, so that the list has pages; a view of them (20) and a prompted one (21);
--- the fields of the Views entity and of its sub-types, through which the list stores sorts and widths; and calls, which
--- keep a contact that has them (Ada Lovelace) from being deleted.
+-- and calls, which keep a contact that has them (Ada Lovelace) from being deleted.
 INSERT IGNORE INTO Contacts (ID, Name, Email, Phone, City) SELECT seq, CONCAT('Contact ', seq), CONCAT('contact', seq, '@example.org'),
   CONCAT('555-0', 100 + seq), ELT(1 + seq % 3, 'London', 'Paris', 'Rome') FROM seq_10_to_62;
 INSERT IGNORE INTO Views (ID, Name, EntityID, ViewSQL) VALUES
@@ -60,14 +59,6 @@ INSERT IGNORE INTO ViewFields (ID, ViewID, FieldName, DisplayName, SQLDataType, 
   (200, 20, 'Name', 'Name', 'nvarchar', 160, 1), (201, 20, 'Email', 'E-mail', 'nvarchar', 200, 2), (202, 20, 'Phone', 'Phone', 'nvarchar', 100, 3),
   (203, 20, 'City', 'City', 'nvarchar', 120, 4), (204, 21, 'Name', 'Name', 'nvarchar', 160, 1), (205, 21, 'Phone', 'Phone', 'nvarchar', 100, 2),
   (206, 21, 'City', 'City', 'nvarchar', 120, 3);
-SET @views = (SELECT ID FROM Entities WHERE Name = 'Views'), @fields = (SELECT ID FROM Entities WHERE Name = 'ViewFields'),
-  @sorts = (SELECT ID FROM Entities WHERE Name = 'ViewSorts');
-INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES
-  (20, @views, 'Name', 'nvarchar', 1, 1), (21, @views, 'EntityID', 'bigint', 1, 2), (22, @views, 'ViewSQL', 'ntext', 1, 3),
-  (23, @fields, 'ViewID', 'bigint', 0, 1), (24, @fields, 'FieldName', 'nvarchar', 1, 2), (25, @fields, 'DisplayName', 'nvarchar', 0, 3),
-  (26, @fields, 'SQLDataType', 'nvarchar', 0, 4), (27, @fields, 'Width', 'int', 0, 5), (28, @fields, 'Sequence', 'int', 0, 6),
-  (29, @sorts, 'ViewID', 'bigint', 0, 1), (30, @sorts, 'FieldName', 'nvarchar', 1, 2), (31, @sorts, 'SortOrder', 'int', 0, 3),
-  (32, @sorts, 'Sequence', 'int', 0, 4);
 CREATE TABLE IF NOT EXISTS Calls (ID BIGINT AUTO_INCREMENT PRIMARY KEY, ContactID BIGINT NOT NULL, Note VARCHAR(200));
 INSERT IGNORE INTO Entities (Name, DisplayName, BaseTable) VALUES ('Calls', 'Calls', 'Calls');
 INSERT IGNORE INTO EntityLinks (ID, ParentEntity, ChildEntity, LinkField) VALUES (10, 'Contacts', 'Calls', 'ContactID');

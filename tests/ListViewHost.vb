@@ -22,8 +22,6 @@ Public Class ListViewHost
     Data.ExecuteNonQuery("CREATE TABLE IF NOT EXISTS ListViewRecords (ID BIGINT AUTO_INCREMENT PRIMARY KEY, Name VARCHAR(100) NOT NULL, City VARCHAR(60));
       REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3000, 'ListViewRecords', 'List records', 'ListViewRecords');
       INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES (3001, 3000, 'Name', 'nvarchar', 1, 1), (3002, 3000, 'City', 'nvarchar', 0, 2);
-      INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) SELECT 3000 + s.n, e.ID, s.f, s.t, 1, s.n FROM Entities e,
-        (SELECT 3 n, 'Name' f, 'nvarchar' t UNION SELECT 4, 'EntityID', 'bigint' UNION SELECT 5, 'ViewSQL', 'ntext' UNION SELECT 6, 'SystemView', 'bit') s WHERE e.Name = 'Views';
       REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest');
       REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, SQLDataType, Width, Sequence) VALUES
         (3000, 3000, 'ID', 'ID', 'bigint', 40, 0), (3001, 3000, 'Name', 'Name', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'nvarchar', 100, 2);

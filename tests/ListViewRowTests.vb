@@ -120,4 +120,43 @@ Public Class ListViewRowTests
     End Using
     Assert.Equal({"3001", "3002"}, _host.IDs())
   End Sub
+
+  <Fact>
+  Public Sub AClickOnAColumnHeaderSortsTheRowsAndStoresTheSortInTheView()
+    ListViewHost.Data.ExecuteNonQuery("DELETE FROM ViewSorts WHERE ViewID = 3000")
+    _host.Click(0, _host.Grid.Cols("City").Index)
+    Assert.Equal({"3002", "3003", "3001"}, _host.IDs())
+    Assert.Equal("City", CStr(ListViewHost.Data.ExecuteScalar("SELECT FieldName FROM ViewSorts WHERE ViewID = 3000")))
+  End Sub
+
+  <Fact>
+  Public Sub FindFirstAndNextLookInTheCurrentColumn()
+    _host.Click(1, _host.Grid.Cols("City").Index)
+    Dim menus = _host.List.ELVContextMenu.MenuItems
+    Using windows As New ModalWindows(Function(f)
+                                        Dim box = ListViewHost.Find(Of TextBox)(f).SingleOrDefault()
+                                        If box Is Nothing Then Return False
+                                        box.Text = "o"
+                                        ListViewHost.Press(f, "OK")
+                                        Return True
+                                      End Function)
+      menus(menus.Count - 2).PerformClick()
+      Assert.Equal(3001, CLng(_host.Grid(_host.Grid.Row, "ID")))
+      menus(menus.Count - 1).PerformClick()
+      Assert.Equal(3003, CLng(_host.Grid(_host.Grid.Row, "ID")))
+    End Using
+  End Sub
+
+  <Fact>
+  Public Sub ASaveOrDeleteElsewhereReloadsTheList()
+    Dim app As New ZalleviaApplication(ListViewHost.Credentials)
+    Dim record = app.GetEntityObject("ListViewRecords", -1)
+    record.SetValue("Name", "Dee")
+    Assert.True(record.Save(False))
+    ListFormHost.WaitFor(Function() _host.IDs().Length = 4)
+    Assert.Contains(CStr(record.RecordID), _host.IDs())
+    Assert.True(app.DeleteEntityRecord("ListViewRecords", 3001, ""))
+    ListFormHost.WaitFor(Function() Not _host.IDs().Contains("3001"))
+    Assert.Equal(3, _host.IDs().Length)
+  End Sub
 End Class

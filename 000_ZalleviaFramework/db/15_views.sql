@@ -5,7 +5,7 @@ CREATE TABLE IF NOT EXISTS Views (
   ID BIGINT AUTO_INCREMENT PRIMARY KEY,
   Name VARCHAR(100) NOT NULL, EntityID BIGINT NOT NULL, ViewSQL TEXT NOT NULL, UserID VARCHAR(100),
   IsEntityBaseView BOOLEAN, EntityBaseViewName VARCHAR(100), BaseView VARCHAR(100), BaseDatabase VARCHAR(64),
-  IsCustomSQL BOOLEAN, SystemView BOOLEAN, ShowPreviewPane BOOLEAN, FormTemplateID BIGINT, RecordTemplateID BIGINT,
+  IsCustomSQL BOOLEAN, SystemView BOOLEAN NOT NULL DEFAULT 0, ShowPreviewPane BOOLEAN, FormTemplateID BIGINT, RecordTemplateID BIGINT,
   PreviewPaneTemplateID BIGINT, PagingEnabled BOOLEAN, PagingSize INT, GroupingEnabled BOOLEAN,
   GroupingSubtotalPosition INT, GroupField VARCHAR(100), GroupFieldLocalString VARCHAR(100), GroupingCaption VARCHAR(100),
   RowHeight INT, TopRowID BIGINT, PrimarySortField VARCHAR(100), PrimarySortAsc BOOLEAN, CustomFormatting BOOLEAN,
@@ -26,10 +26,11 @@ CREATE TABLE IF NOT EXISTS ViewFields (
   AllowReadAccess BOOLEAN, AggregateFunction INT, ClickSQL VARCHAR(2000)
 );
 
--- SortOrder 0 sorts ascending, any other value descending.
+-- SortOrder: the web list (001) stores 0 for ascending and 1 for descending, the list view (003) Ascending or Descending;
+-- a value whose number is 0 sorts ascending.
 CREATE TABLE IF NOT EXISTS ViewSorts (
   ID BIGINT AUTO_INCREMENT PRIMARY KEY,
-  ViewID BIGINT NOT NULL, FieldName VARCHAR(100) NOT NULL, SortOrder INT NOT NULL DEFAULT 0, Sequence INT NOT NULL DEFAULT 0
+  ViewID BIGINT NOT NULL, FieldName VARCHAR(100) NOT NULL, SortOrder VARCHAR(10) NOT NULL DEFAULT '0', Sequence INT NOT NULL DEFAULT 0
 );
 CREATE OR REPLACE VIEW vwViewSorts AS SELECT ViewID, FieldName, SortOrder, Sequence FROM ViewSorts;
 
@@ -84,3 +85,13 @@ CREATE TABLE IF NOT EXISTS CurrencyTypes (
 
 INSERT IGNORE INTO Entities (Name, DisplayName, BaseTable) VALUES ('Views', 'Views', 'Views'),
   ('ViewFields', 'View fields', 'ViewFields'), ('ViewSorts', 'View sorts', 'ViewSorts');
+-- The fields of the Views entity and of its sub-types, through which the lists store sorts and widths.
+SET @views = (SELECT ID FROM Entities WHERE Name = 'Views'), @fields = (SELECT ID FROM Entities WHERE Name = 'ViewFields'),
+  @sorts = (SELECT ID FROM Entities WHERE Name = 'ViewSorts');
+INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES
+  (20, @views, 'Name', 'nvarchar', 1, 1), (21, @views, 'EntityID', 'bigint', 1, 2), (22, @views, 'ViewSQL', 'ntext', 1, 3),
+  (33, @views, 'SystemView', 'bit', 0, 4),
+  (23, @fields, 'ViewID', 'bigint', 0, 1), (24, @fields, 'FieldName', 'nvarchar', 1, 2), (25, @fields, 'DisplayName', 'nvarchar', 0, 3),
+  (26, @fields, 'SQLDataType', 'nvarchar', 0, 4), (27, @fields, 'Width', 'int', 0, 5), (28, @fields, 'Sequence', 'int', 0, 6),
+  (29, @sorts, 'ViewID', 'bigint', 0, 1), (30, @sorts, 'FieldName', 'nvarchar', 1, 2), (31, @sorts, 'SortOrder', 'nvarchar', 0, 3),
+  (32, @sorts, 'Sequence', 'int', 0, 4);

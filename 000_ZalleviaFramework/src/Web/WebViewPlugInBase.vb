@@ -59,7 +59,7 @@ Namespace Web.Controls
                                       {Application.Parameter("@ID", ViewID)}).Rows.Cast(Of DataRow)().ToList()
         If sorts.Count = 0 Then Return ViewInfo.ViewSQL
         Return TrailingOrderBy.Replace(ViewInfo.ViewSQL, "") & " ORDER BY " &
-          String.Join(", ", sorts.Select(Function(r) "[" & CStr(r("FieldName")).Trim() & "]" & If(CInt(r("SortOrder")) = 0, "", " DESC")))
+          String.Join(", ", sorts.Select(Function(r) "[" & CStr(r("FieldName")).Trim() & "]" & If(Val(r("SortOrder")) = 0, "", " DESC")))
       End Get
       Set(value As String)
         _sql = value

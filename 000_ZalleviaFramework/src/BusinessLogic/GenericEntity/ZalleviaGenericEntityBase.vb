@@ -73,7 +73,9 @@ Namespace BusinessLogic.GenericEntity
         End If
         Dim data As New DataAction(_app.UserCredentials)
         Dim stored = Fields.Where(Function(f) f.InTable).ToList()
-        Dim parameters = stored.Select(Function(f, i) data.GetDataParameter("@p" & i, f.DbType, If(f.IsEmpty, Nothing, f.Value))).ToList()
+        ' A flag typed in a form ("True", "False") is stored as a boolean.
+        Dim parameters = stored.Select(Function(f, i) data.GetDataParameter("@p" & i, f.DbType,
+          If(f.IsEmpty, Nothing, If(f.DbType = SqlDbType.Bit, CObj(CBool(f.Value)), f.Value)))).ToList()
         Dim adding = RecordID <= 0
         If adding Then
           Dim sql = "INSERT INTO " & TableName & " (" & String.Join(", ", stored.Select(Function(f) "[" & f.Name & "]")) &
