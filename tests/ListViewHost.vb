@@ -109,11 +109,23 @@ Public Class ListFormHost
 
   ''' <summary>Clicks the cell (row 0: the header) with the left button as the mouse does, twice for a double click.</summary>
   Public Sub Click(row As Integer, col As Integer, Optional twice As Boolean = False)
-    Dim r = Grid.GetCellRect(row, col), at = New IntPtr(((r.Top + r.Height \ 2) << 16) Or (r.Left + r.Width \ 2))
+    Dim r = Grid.GetCellRect(row, col), at = New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2)
     For Each msg In If(twice, {&H201, &H202, &H203, &H202}, {&H201, &H202})
-      Dim m = Message.Create(Grid.Handle, msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), at)
-      GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
+      Send(msg, at)
     Next
+  End Sub
+
+  ''' <summary>Drags with the left button from one point of the grid to another.</summary>
+  Public Sub Drag(from As Point, [to] As Point)
+    Send(&H201, from)
+    Send(&H200, [to])
+    Send(&H202, [to])
+  End Sub
+
+  ''' <summary>Hands the grid a mouse message (button down, up, double click or move with the left button held) at that point.</summary>
+  Private Sub Send(msg As Integer, at As Point)
+    Dim m = Message.Create(Grid.Handle, msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), New IntPtr((at.Y << 16) Or at.X))
+    GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
     Application.DoEvents()
   End Sub
 

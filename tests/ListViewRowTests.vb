@@ -159,4 +159,17 @@ Public Class ListViewRowTests
     ListFormHost.WaitFor(Function() Not _host.IDs().Contains("3001"))
     Assert.Equal(3, _host.IDs().Length)
   End Sub
+
+  <Fact>
+  Public Sub AColumnOrRowDraggedWiderIsHandedOnAndEveryRowTakesTheRowsHeight()
+    Dim resized As New List(Of Integer), col = _host.Grid.Cols("Name").Index, width = _host.Grid.GetCellRect(0, col).Width
+    AddHandler _host.List.AfterResizeColumn, Sub(c) resized.Add(c)
+    Dim header = _host.Grid.GetCellRect(0, col)
+    _host.Drag(New Point(header.Right, header.Top + 5), New Point(header.Right + 30, header.Top + 5))
+    Assert.Equal({col}, resized)
+    Assert.Equal(width + 30, _host.Grid.GetCellRect(0, col).Width)
+    Dim row = _host.Grid.GetCellRect(1, 0)
+    _host.Drag(New Point(row.Left + 5, row.Bottom), New Point(row.Left + 5, row.Bottom + 12))
+    Assert.Equal({row.Height + 12, row.Height + 12}, {_host.Grid.Rows(2).HeightDisplay, _host.Grid.Rows(3).HeightDisplay})
+  End Sub
 End Class
