@@ -8,15 +8,17 @@ INSERT IGNORE INTO Contacts (ID, Name, Email, Phone, City) VALUES
   (2, 'Alan Turing', 'alan@example.org', '555-0102', 'Wilmslow'),
   (3, 'Grace Hopper', 'grace@example.org', '555-0103', 'Arlington');
 
-INSERT IGNORE INTO FormTemplates (ID, Name, EntityID) VALUES (1, 'Contact', NULL), (2, 'Contact name', NULL), (3, 'Contact details', NULL);
+INSERT IGNORE INTO FormTemplates (ID, Name, EntityID) VALUES (1, 'Contact', NULL), (2, 'Contact name', NULL), (3, 'Contact details', NULL),
+  (4, 'Contact preview', NULL);
 INSERT IGNORE INTO Entities (ID, Name, DisplayName, BaseTable, FormTemplateID) VALUES (100, 'Contacts', 'Contacts', 'Contacts', 1);
-UPDATE FormTemplates SET EntityID = 100 WHERE ID IN (1, 2, 3);
+UPDATE FormTemplates SET EntityID = 100 WHERE ID IN (1, 2, 3, 4);
 INSERT IGNORE INTO EntityFields (ID, EntityID, Name, DisplayName, SQLDataType, IsRequired, Sequence) VALUES
   (1001, 100, 'Name', 'Name', 'nvarchar', 1, 1), (1002, 100, 'Email', 'E-mail', 'nvarchar', 0, 2),
   (1003, 100, 'Phone', 'Phone', 'nvarchar', 0, 3), (1004, 100, 'City', 'City', 'nvarchar', 0, 4);
 INSERT IGNORE INTO FormTemplateFields (ID, FormTemplateID, FieldName, Sequence) VALUES
   (1, 1, 'Name', 1), (2, 1, 'Email', 2), (3, 1, 'Phone', 3), (4, 1, 'City', 4),
-  (5, 2, 'Name', 1), (6, 2, 'Email', 2), (7, 3, 'Phone', 1), (8, 3, 'City', 2);
+  (5, 2, 'Name', 1), (6, 2, 'Email', 2), (7, 3, 'Phone', 1), (8, 3, 'City', 2),
+  (9, 4, 'Name', 1), (10, 4, 'Email', 2), (11, 4, 'Phone', 3), (12, 4, 'City', 4);
 
 INSERT IGNORE INTO CultureStrings (CultureStringID, CultureID, StringKey, Text) VALUES
   (1, 1033, 'ValueIsRequired', 'is required.'), (2, 1033, 'IsInvalid', 'is invalid.'),
@@ -41,8 +43,8 @@ INSERT IGNORE INTO WizardPageProcessFlows (ID, WizardID, WizardPageID, Sequence,
   (1, 1, 1, 1, 'BeforeNext', 1);
 
 -- A saved view of the contacts, with its fields.
-INSERT IGNORE INTO Views (ID, Name, EntityID, ViewSQL, UserID, IsEntityBaseView, PagingEnabled) VALUES
-  (1, 'All contacts', 100, 'SELECT ID, Name, Email, Phone, City FROM Contacts ORDER BY Name', 'example', 1, 0);
+INSERT IGNORE INTO Views (ID, Name, EntityID, ViewSQL, UserID, IsEntityBaseView, PagingEnabled, PreviewPaneTemplateID) VALUES
+  (1, 'All contacts', 100, 'SELECT ID, Name, Email, Phone, City FROM Contacts ORDER BY Name', 'example', 1, 0, 4);
 INSERT IGNORE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDataType, Width, Sequence) VALUES
   (1, 1, 'ID', 'ID', 'Contacts', 'bigint', 40, 0), (2, 1, 'Name', 'Name', 'Contacts', 'nvarchar', 140, 1),
   (3, 1, 'Email', 'E-mail', 'Contacts', 'nvarchar', 160, 2), (4, 1, 'Phone', 'Phone', 'Contacts', 'nvarchar', 90, 3),
@@ -63,3 +65,15 @@ CREATE TABLE IF NOT EXISTS Calls (ID BIGINT AUTO_INCREMENT PRIMARY KEY, ContactI
 INSERT IGNORE INTO Entities (Name, DisplayName, BaseTable) VALUES ('Calls', 'Calls', 'Calls');
 INSERT IGNORE INTO EntityLinks (ID, ParentEntity, ChildEntity, LinkField) VALUES (10, 'Contacts', 'Calls', 'ContactID');
 INSERT IGNORE INTO Calls (ID, ContactID, Note) VALUES (10, 1, 'Asked about the engine');
+
+-- The contacts' calls as a view (2), shown under each contact of "All contacts" as its sub-view.
+SET @calls = (SELECT ID FROM Entities WHERE Name = 'Calls');
+INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES
+  (1010, @calls, 'ContactID', 'bigint', 1, 1), (1011, @calls, 'Note', 'nvarchar', 0, 2);
+INSERT IGNORE INTO Views (ID, Name, EntityID, ViewSQL, UserID, IsEntityBaseView, PagingEnabled) VALUES
+  (2, 'Calls', @calls, 'SELECT ID, ContactID, Note FROM Calls ORDER BY ID', 'example', 1, 0);
+INSERT IGNORE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDataType, Width, Sequence) VALUES
+  (6, 2, 'ID', 'ID', 'Calls', 'bigint', 40, 0), (7, 2, 'ContactID', 'Contact', 'Calls', 'bigint', 60, 1),
+  (8, 2, 'Note', 'Note', 'Calls', 'nvarchar', 200, 2);
+INSERT IGNORE INTO SubViews (ID, ViewID, SubViewID, EntityID, EntityName, Name, ParentLink, ChildLink, IsGenerated, Sequence) VALUES
+  (1, 1, 2, @calls, 'Calls', 'Calls', 'ID', 'ContactID', 0, 1);

@@ -22,9 +22,11 @@ Public Class ListViewHost
     Data.ExecuteNonQuery("CREATE TABLE IF NOT EXISTS ListViewRecords (ID BIGINT AUTO_INCREMENT PRIMARY KEY, Name VARCHAR(100) NOT NULL, City VARCHAR(60));
       REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3000, 'ListViewRecords', 'List records', 'ListViewRecords');
       INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES (3001, 3000, 'Name', 'nvarchar', 1, 1), (3002, 3000, 'City', 'nvarchar', 0, 2);
-      REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest');
-      REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, SQLDataType, Width, Sequence) VALUES
-        (3000, 3000, 'ID', 'ID', 'bigint', 40, 0), (3001, 3000, 'Name', 'Name', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'nvarchar', 100, 2);
+      REPLACE INTO FormTemplates (ID, Name, EntityID) VALUES (3000, 'Record preview', 3000);
+      REPLACE INTO FormTemplateFields (ID, FormTemplateID, FieldName, Sequence) VALUES (3000, 3000, 'Name', 1), (3001, 3000, 'City', 2);
+      REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID, PreviewPaneTemplateID, IsEntityBaseView) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest', 3000, 1);
+      REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDataType, Width, Sequence) VALUES (3000, 3000, 'ID', 'ID', 'ListViewRecords', 'bigint', 40, 0),
+        (3001, 3000, 'Name', 'Name', 'ListViewRecords', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'ListViewRecords', 'nvarchar', 100, 2);
       REPLACE INTO EntityActions (ID, EntityID, Name, AssemblyName, ClassName) VALUES (3000, 3000, 'Tag records', 'Zallevia.Tests', 'Zallevia.Tests.TagAction');
       CREATE TABLE IF NOT EXISTS ListViewNotes (ID BIGINT AUTO_INCREMENT PRIMARY KEY, RecordID BIGINT, Note VARCHAR(100));
       REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3001, 'ListViewNotes', 'Notes', 'ListViewNotes');
@@ -33,9 +35,9 @@ Public Class ListViewHost
     ResetRecords()
   End Sub
 
-  ''' <summary>Puts back the three records Ada (Oslo), Bo (Bergen) and Cy (Bodo), with no notes (ListViewNotes) on them.</summary>
+  ''' <summary>Puts back the three records Ada (Oslo), Bo (Bergen) and Cy (Bodo), with no notes (ListViewNotes) on them, and the view without its preview pane.</summary>
   Public Shared Sub ResetRecords()
-    Data.ExecuteNonQuery("DELETE FROM ListViewRecords; DELETE FROM ListViewNotes;
+    Data.ExecuteNonQuery("DELETE FROM ListViewRecords; DELETE FROM ListViewNotes; UPDATE Views SET ShowPreviewPane = 0 WHERE ID = 3000;
       INSERT INTO ListViewRecords (ID, Name, City) VALUES (3001, 'Ada', 'Oslo'), (3002, 'Bo', 'Bergen'), (3003, 'Cy', 'Bodo');")
   End Sub
 
@@ -122,12 +124,31 @@ Public Class ListFormHost
     Send(&H202, [to])
   End Sub
 
+  ''' <summary>Releases the key on the grid, as the keyboard does.</summary>
+  Public Sub Key(k As Keys)
+    Dim m = Message.Create(Grid.Handle, &H101, New IntPtr(k), IntPtr.Zero)
+    GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
+    Application.DoEvents()
+  End Sub
+
   ''' <summary>Hands the grid a mouse message (button down, up, double click or move with the left button held) at that point.</summary>
   Private Sub Send(msg As Integer, at As Point)
     Dim m = Message.Create(Grid.Handle, msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), New IntPtr((at.Y << 16) Or at.X))
     GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
     Application.DoEvents()
   End Sub
+
+  ''' <summary>Clicks the toolbar button of the tool with that key, as a user does.</summary>
+  Public Sub ClickTool(key As String)
+    Dim caption = List.UltraToolbarManager.Tools(key).SharedProps.Caption
+    ListViewHost.Find(Of ToolStrip)(List).SelectMany(Function(s) s.Items.OfType(Of ToolStripItem)()).First(Function(b) b.ToolTipText = caption).PerformClick()
+    Application.DoEvents()
+  End Sub
+
+  ''' <summary>The box of the field in the preview pane's form.</summary>
+  Public Function Preview(field As String) As ZalleviaTextBox
+    Return ListViewHost.Find(Of ZalleviaTextBox)(List).Single(Function(b) b.DataField = field)
+  End Function
 
   ''' <summary>The grid row of the record.</summary>
   Public Function RowOf(id As Long) As Integer

@@ -172,4 +172,38 @@ Public Class ListViewRowTests
     _host.Drag(New Point(row.Left + 5, row.Bottom), New Point(row.Left + 5, row.Bottom + 12))
     Assert.Equal({row.Height + 12, row.Height + 12}, {_host.Grid.Rows(2).HeightDisplay, _host.Grid.Rows(3).HeightDisplay})
   End Sub
+
+  <Fact>
+  Public Sub ThePreviewPaneShowsTheCurrentRowsRecordSavesItAndAsksBeforeARowChangeDropsAnEdit()
+    _host.Click(_host.RowOf(3002), 2)
+    _host.ClickTool("ᒹᓛᓎᓟᓒᓎᓠ")
+    Assert.Equal("Bo", _host.Preview("Name").Value)
+    Assert.True(CBool(ListViewHost.Data.ExecuteScalar("SELECT ShowPreviewPane FROM Views WHERE ID = 3000")))
+    _host.Click(_host.RowOf(3003), 2)
+    Assert.Equal("Cy", _host.Preview("Name").Value)
+    _host.Preview("City").Value = "Tromso"
+    _host.ClickTool("ᒼᓊᓟᓎ")
+    Assert.Equal("Tromso", CStr(ListViewHost.Data.ExecuteScalar("SELECT City FROM ListViewRecords WHERE ID = 3003")))
+    _host.Preview("City").Value = "Alta"
+    Using windows As New ModalWindows
+      _host.Click(_host.RowOf(3001), 2)
+      Assert.Single(windows.Shown)
+    End Using
+    Assert.Equal("Ada", _host.Preview("Name").Value)
+    Assert.Equal("Tromso", CStr(ListViewHost.Data.ExecuteScalar("SELECT City FROM ListViewRecords WHERE ID = 3003")))
+  End Sub
+
+  <Fact>
+  Public Sub ACellEditedInPlaceIsSavedWhenTheRowChanges()
+    _host.ClickTool("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")
+    _host.Grid.Select(_host.RowOf(3002), _host.Grid.Cols("City").Index)
+    Assert.True(_host.Grid.StartEditing())
+    ListViewHost.Find(Of TextBox)(_host.Grid).Single().Text = "Narvik"
+    _host.Click(_host.RowOf(3001), _host.Grid.Cols("City").Index)
+    Assert.Equal("Narvik", CStr(ListViewHost.Data.ExecuteScalar("SELECT City FROM ListViewRecords WHERE ID = 3002")))
+    _host.Grid.FinishEditing()
+    _host.Key(Keys.Back)
+    _host.Click(_host.RowOf(3003), _host.Grid.Cols("City").Index)
+    Assert.IsType(Of DBNull)(ListViewHost.Data.ExecuteScalar("SELECT City FROM ListViewRecords WHERE ID = 3001"))
+  End Sub
 End Class

@@ -90,7 +90,7 @@ SET @views = (SELECT ID FROM Entities WHERE Name = 'Views'), @fields = (SELECT I
   @sorts = (SELECT ID FROM Entities WHERE Name = 'ViewSorts');
 INSERT IGNORE INTO EntityFields (ID, EntityID, Name, SQLDataType, IsRequired, Sequence) VALUES
   (20, @views, 'Name', 'nvarchar', 1, 1), (21, @views, 'EntityID', 'bigint', 1, 2), (22, @views, 'ViewSQL', 'ntext', 1, 3),
-  (33, @views, 'SystemView', 'bit', 0, 4),
+  (33, @views, 'SystemView', 'bit', 0, 4), (34, @views, 'ShowPreviewPane', 'bit', 0, 5),
   (23, @fields, 'ViewID', 'bigint', 0, 1), (24, @fields, 'FieldName', 'nvarchar', 1, 2), (25, @fields, 'DisplayName', 'nvarchar', 0, 3),
   (26, @fields, 'SQLDataType', 'nvarchar', 0, 4), (27, @fields, 'Width', 'int', 0, 5), (28, @fields, 'Sequence', 'int', 0, 6),
   (29, @sorts, 'ViewID', 'bigint', 0, 1), (30, @sorts, 'FieldName', 'nvarchar', 1, 2), (31, @sorts, 'SortOrder', 'nvarchar', 0, 3),

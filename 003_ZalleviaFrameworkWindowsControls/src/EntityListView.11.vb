@@ -203,7 +203,7 @@ Partial Public Class EntityListView
         lCol = Me.fgMain.Col
         ' Backspace clears any column, but Delete clears only date columns.
         If e.KeyCode = Keys.Back Or (e.KeyCode = Keys.Delete AndAlso _
-            Me.fgMain.Cols(lCol).DataType.ToString = "System.Date") Then
+            Me.fgMain.Cols(lCol).DataType.ToString = "System.DateTime") Then
 
             If Me._captionText = Nothing Then
                 Me._captionText = DateSerial(1900, 1, 1).ToString

@@ -19,11 +19,11 @@ Partial Public Class EntityListView
         Try
             ' Skips when nothing is selected (-1) or the selection starts at row 0.
             If Me.fgMain.Selection.r1 <= 0 Then Exit Sub
-            If IsNothing(Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1)) = False _
-            AndAlso Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1).Controls.Count > 0 Then
+            If IsNothing(SplitContainer1.Panel2) = False _
+            AndAlso SplitContainer1.Panel2.Controls.Count > 0 Then
                 ' The form layout is expected as the first child of the pane's second control;
                 ' anything else yields Nothing.
-                Dim vLayout As FormTemplateLayout = TryCast(Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1).Controls(0), FormTemplateLayout)
+                Dim vLayout As FormTemplateLayout = TryCast(SplitContainer1.Panel2.Controls(0), FormTemplateLayout)
                 Dim iFormComponent As IFormComponent = vLayout
                 If IsNothing(iFormComponent) = False Then
                     ' Copies the edited field values into the entity before it is saved.
@@ -96,7 +96,7 @@ Partial Public Class EntityListView
                         If SplitContainer1.Panel2Collapsed = False Then
                             If _parentRecordId2 > 0 Then
                                 ShowFormTemplate(CInt(_parentRecordId2), _
-                                                 CInt(fgMain.Rows(fgMain.Selection.r1)("RecordID")))
+                                                 CInt(fgMain.Rows(fgMain.Selection.r1)("ID")))
 
                             End If
                         End If
@@ -197,9 +197,9 @@ Partial Public Class EntityListView
                     If DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked AndAlso _
                     _parentRecordId2 > 0 Then 'If the preview pane is expanded
                         'Check Dirty
-                        If IsNothing(Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1)) = False _
-                            AndAlso Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1).Controls.Count > 0 Then
-                            Dim vLayout As FormTemplateLayout = TryCast(Me.Controls("ELV_Preview_Panel").Controls("ELV_Preview_Pane").Controls(1).Controls(0), FormTemplateLayout)
+                        If IsNothing(SplitContainer1.Panel2) = False _
+                            AndAlso SplitContainer1.Panel2.Controls.Count > 0 Then
+                            Dim vLayout As FormTemplateLayout = TryCast(SplitContainer1.Panel2.Controls(0), FormTemplateLayout)
                             Dim iFormComponent As IFormComponent = vLayout
                             If IsNothing(iFormComponent) = False Then
                                 iFormComponent.TransferDataToObject(False)
@@ -227,7 +227,7 @@ Partial Public Class EntityListView
 
                         Me._currentRowIndex = e.NewRange.r1
                         ShowFormTemplate(CInt(_parentRecordId2), _
-                                         CInt(fgMain.Rows(e.NewRange.r1)("RecordID")))
+                                         CInt(fgMain.Rows(e.NewRange.r1)("ID")))
                         Me._columnCount = e.NewRange.r1
                     End If
                 End If

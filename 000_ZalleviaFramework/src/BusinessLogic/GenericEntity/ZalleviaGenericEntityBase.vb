@@ -58,9 +58,10 @@ Namespace BusinessLogic.GenericEntity
       Return Fields(fieldName)?.Value
     End Function
 
+    ''' <summary>Sets the field; the record is dirty once a value differs from the one it held.</summary>
     Public Sub SetValue(fieldName As String, value As Object)
+      If Convert.ToString(Fields(fieldName).Value) <> Convert.ToString(value) Then IsDirty = True
       Fields(fieldName).Value = value
-      IsDirty = True
     End Sub
 
     ''' <summary>Validates and stores the record; on failure LastError says why.</summary>
