@@ -27,6 +27,12 @@ Public Class ListViewHost
       REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID, PreviewPaneTemplateID, IsEntityBaseView) VALUES (3000, 'Test records', 3000, 'SELECT ID, Name, City FROM ListViewRecords ORDER BY ID', 'lvtest', 3000, 1);
       REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDataType, Width, Sequence) VALUES (3000, 3000, 'ID', 'ID', 'ListViewRecords', 'bigint', 40, 0),
         (3001, 3000, 'Name', 'Name', 'ListViewRecords', 'nvarchar', 120, 1), (3002, 3000, 'City', 'City', 'ListViewRecords', 'nvarchar', 100, 2);
+      REPLACE INTO Views (ID, Name, EntityID, ViewSQL, UserID, IsEntityBaseView) VALUES (3001, 'Notes', 3001, 'SELECT ID, RecordID, Note FROM ListViewNotes ORDER BY ID', 'lvtest', 1),
+        (3002, 'Records with notes', 3000, 'SELECT ID, Name FROM ListViewRecords ORDER BY ID', 'lvtest', 1);
+      REPLACE INTO ViewFields (ID, ViewID, FieldName, DisplayName, Entity, SQLDataType, Width, Sequence) VALUES (3010, 3001, 'ID', 'ID', 'ListViewNotes', 'bigint', 40, 0),
+        (3011, 3001, 'RecordID', 'Record', 'ListViewNotes', 'bigint', 60, 1), (3012, 3001, 'Note', 'Note', 'ListViewNotes', 'nvarchar', 100, 2),
+        (3013, 3002, 'ID', 'ID', 'ListViewRecords', 'bigint', 40, 0), (3014, 3002, 'Name', 'Name', 'ListViewRecords', 'nvarchar', 120, 1);
+      REPLACE INTO SubViews (ID, ViewID, SubViewID, EntityName, Name, ParentLink, ChildLink, IsGenerated) VALUES (3000, 3002, 3001, 'ListViewNotes', 'Notes', 'ID', 'RecordID', 0);
       REPLACE INTO EntityActions (ID, EntityID, Name, AssemblyName, ClassName) VALUES (3000, 3000, 'Tag records', 'Zallevia.Tests', 'Zallevia.Tests.TagAction');
       CREATE TABLE IF NOT EXISTS ListViewNotes (ID BIGINT AUTO_INCREMENT PRIMARY KEY, RecordID BIGINT, Note VARCHAR(100));
       REPLACE INTO Entities (ID, Name, DisplayName, BaseTable) VALUES (3001, 'ListViewNotes', 'Notes', 'ListViewNotes');
@@ -84,7 +90,7 @@ Public Class ListViewHost
 End Class
 
 ''' <summary>
-''' The list of view 3000 on the three records as the program opens it (ZalleviaEntityListViewPopup.SetID: an EntityListForm
+''' The list of view 3000 (or 3002, whose rows open their notes as a sub-view) on the three records as the program opens it (ZalleviaEntityListViewPopup.SetID: an EntityListForm
 ''' that loads in the background), once its rows are in the grid.
 ''' </summary>
 Public Class ListFormHost
@@ -93,10 +99,10 @@ Public Class ListFormHost
   ''' <summary>What the load showed.</summary>
   Public ReadOnly Loaded As New ModalWindows
 
-  Public Sub New()
+  Public Sub New(Optional view As Long = 3000)
     ListViewHost.ResetRecords()
     Using Loaded
-      Call New ZalleviaEntityListViewPopup().SetID(3000, 3000, ListViewHost.Credentials, "Test records")
+      Call New ZalleviaEntityListViewPopup().SetID(view, 3000, ListViewHost.Credentials, "Test records")
       Form = Application.OpenForms.Cast(Of Form)().Last()
       List = ListViewHost.Find(Of EntityListView)(Form).Single()
       Grid = ListViewHost.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(List).First()
@@ -109,9 +115,10 @@ Public Class ListFormHost
     Return Enumerable.Range(1, Grid.Rows.Count - 1).Select(Function(r) CStr(Grid(r, "ID"))).ToArray()
   End Function
 
-  ''' <summary>Clicks the cell (row 0: the header) with the left button as the mouse does, twice for a double click.</summary>
+  ''' <summary>Points at the cell (row 0: the header) and clicks it with the left button as the mouse does, twice for a double click.</summary>
   Public Sub Click(row As Integer, col As Integer, Optional twice As Boolean = False)
     Dim r = Grid.GetCellRect(row, col), at = New Point(r.Left + r.Width \ 2, r.Top + r.Height \ 2)
+    Cursor.Position = Grid.PointToScreen(at)
     For Each msg In If(twice, {&H201, &H202, &H203, &H202}, {&H201, &H202})
       Send(msg, at)
     Next
@@ -152,7 +159,7 @@ Public Class ListFormHost
 
   ''' <summary>The grid row of the record.</summary>
   Public Function RowOf(id As Long) As Integer
-    Return Enumerable.Range(1, Grid.Rows.Count - 1).First(Function(r) CLng(Grid(r, "ID")) = id)
+    Return Enumerable.Range(1, Grid.Rows.Count - 1).First(Function(r) Convert.ToString(Grid(r, "ID")) = CStr(id))
   End Function
 
   ''' <summary>Lets the form's messages run until the condition holds (10 seconds at most).</summary>

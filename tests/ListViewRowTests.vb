@@ -206,4 +206,25 @@ Public Class ListViewRowTests
     _host.Click(_host.RowOf(3003), _host.Grid.Cols("City").Index)
     Assert.IsType(Of DBNull)(ListViewHost.Data.ExecuteScalar("SELECT City FROM ListViewRecords WHERE ID = 3001"))
   End Sub
+
+  <Fact>
+  Public Sub ARowOpensItsSubViewAndClosesAgainByItselfOrWithTheOthers()
+    Using host As New ListFormHost(3002), windows As New ModalWindows
+      ListViewHost.Data.ExecuteNonQuery("INSERT INTO ListViewNotes (RecordID, Note) VALUES (3002, 'Called')")
+      Dim row = host.RowOf(3002)
+      host.Click(row, 0)
+      Dim notes = ListViewHost.Find(Of EntityListView)(host.Grid).Single()
+      Dim grid = ListViewHost.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(notes).First()
+      ListFormHost.WaitFor(Function() grid.Rows.Count > 1)
+      Assert.Equal("Called", notes.GetData(1, "Note"))
+      Assert.True(host.Grid.Rows(row + 2).Visible)
+      host.Click(row, 0)
+      Assert.False(host.Grid.Rows(row + 2).Visible)
+      host.Click(row, 0)
+      Assert.True(host.Grid.Rows(row + 2).Visible)
+      host.Click(host.RowOf(3001), 0)
+      host.ClickTool("ᒱᓒᓎᓛᓊᓛᓌᓑᓢᒬᓕᓘᓜᓎ")
+      Assert.False(host.Grid.Rows(host.RowOf(3001) + 2).Visible)
+    End Using
+  End Sub
 End Class
