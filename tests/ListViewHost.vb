@@ -76,8 +76,14 @@ Public Class ListViewHost
 
   ''' <summary>Clicks the toolbar button of the tool with that caption, as a user does.</summary>
   Public Sub ClickTool(caption As String)
+    ClickTool(Me, caption)
+  End Sub
+
+  ''' <summary>Clicks the toolbar button with that caption under the parent, as a user does.</summary>
+  Public Shared Sub ClickTool(parent As Control, caption As String)
     Application.DoEvents()
-    Find(Of ToolStrip)(Me).SelectMany(Function(s) s.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.ToolTipText = caption).PerformClick()
+    Find(Of ToolStrip)(parent).SelectMany(Function(s) s.Items.OfType(Of ToolStripButton)()).Single(Function(b) b.ToolTipText = caption).PerformClick()
+    Application.DoEvents()
   End Sub
 
   Public Shared Function Find(Of T As Control)(parent As Control) As IEnumerable(Of T)
@@ -133,23 +139,24 @@ Public Class ListFormHost
 
   ''' <summary>Releases the key on the grid, as the keyboard does.</summary>
   Public Sub Key(k As Keys)
-    Dim m = Message.Create(Grid.Handle, &H101, New IntPtr(k), IntPtr.Zero)
-    GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
-    Application.DoEvents()
+    Send(&H101, New IntPtr(k), IntPtr.Zero)
   End Sub
 
   ''' <summary>Hands the grid a mouse message (button down, up, double click or move with the left button held) at that point.</summary>
   Private Sub Send(msg As Integer, at As Point)
-    Dim m = Message.Create(Grid.Handle, msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), New IntPtr((at.Y << 16) Or at.X))
+    Send(msg, If(msg = &H202, IntPtr.Zero, New IntPtr(1)), New IntPtr((at.Y << 16) Or at.X))
+  End Sub
+
+  ''' <summary>Hands the grid a window message, as the system does, and lets it run.</summary>
+  Private Sub Send(msg As Integer, wParam As IntPtr, lParam As IntPtr)
+    Dim m = Message.Create(Grid.Handle, msg, wParam, lParam)
     GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {m})
     Application.DoEvents()
   End Sub
 
   ''' <summary>Clicks the toolbar button of the tool with that key, as a user does.</summary>
   Public Sub ClickTool(key As String)
-    Dim caption = List.UltraToolbarManager.Tools(key).SharedProps.Caption
-    ListViewHost.Find(Of ToolStrip)(List).SelectMany(Function(s) s.Items.OfType(Of ToolStripItem)()).First(Function(b) b.ToolTipText = caption).PerformClick()
-    Application.DoEvents()
+    ListViewHost.ClickTool(List, List.UltraToolbarManager.Tools(key).SharedProps.Caption)
   End Sub
 
   ''' <summary>The box of the field in the preview pane's form.</summary>

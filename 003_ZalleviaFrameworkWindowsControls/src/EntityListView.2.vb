@@ -19,8 +19,7 @@ Partial Public Class EntityListView
         Try
             ' Skips when nothing is selected (-1) or the selection starts at row 0.
             If Me.fgMain.Selection.r1 <= 0 Then Exit Sub
-            If IsNothing(SplitContainer1.Panel2) = False _
-            AndAlso SplitContainer1.Panel2.Controls.Count > 0 Then
+            If SplitContainer1.Panel2.Controls.Count > 0 Then
                 ' The form layout is expected as the first child of the pane's second control;
                 ' anything else yields Nothing.
                 Dim vLayout As FormTemplateLayout = TryCast(SplitContainer1.Panel2.Controls(0), FormTemplateLayout)
@@ -197,8 +196,7 @@ Partial Public Class EntityListView
                     If DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked AndAlso _
                     _parentRecordId2 > 0 Then 'If the preview pane is expanded
                         'Check Dirty
-                        If IsNothing(SplitContainer1.Panel2) = False _
-                            AndAlso SplitContainer1.Panel2.Controls.Count > 0 Then
+                        If SplitContainer1.Panel2.Controls.Count > 0 Then
                             Dim vLayout As FormTemplateLayout = TryCast(SplitContainer1.Panel2.Controls(0), FormTemplateLayout)
                             Dim iFormComponent As IFormComponent = vLayout
                             If IsNothing(iFormComponent) = False Then
