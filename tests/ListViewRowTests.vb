@@ -210,18 +210,22 @@ Public Class ListViewRowTests
   <Fact>
   Public Sub ARowOpensItsSubViewAndClosesAgainByItselfOrWithTheOthers()
     Using host As New ListFormHost(3002), windows As New ModalWindows
-      ListViewHost.Data.ExecuteNonQuery("INSERT INTO ListViewNotes (RecordID, Note) VALUES (3002, 'Called')")
+      ListViewHost.Data.ExecuteNonQuery("INSERT INTO ListViewNotes (RecordID, Note) VALUES (3002, 'Called'), (3002, 'Wrote')")
       Dim row = host.RowOf(3002)
       host.Click(row, 0)
       Dim notes = ListViewHost.Find(Of EntityListView)(host.Grid).Single()
       Dim grid = ListViewHost.Find(Of C1.Win.C1FlexGrid.C1FlexGrid)(notes).First()
-      ListFormHost.WaitFor(Function() grid.Rows.Count > 1)
-      Assert.Equal("Called", notes.GetData(1, "Note"))
+      ListFormHost.WaitFor(Function() grid.Rows.Count > 2)
+      Assert.Equal("Wrote", notes.GetData(2, "Note"))
       Assert.True(host.Grid.Rows(row + 2).Visible)
       host.Click(row, 0)
       Assert.False(host.Grid.Rows(row + 2).Visible)
       host.Click(row, 0)
       Assert.True(host.Grid.Rows(row + 2).Visible)
+      For r = 1 To 2 ' each note shows within its row of the list
+        Dim cell = notes.RectangleToClient(grid.RectangleToScreen(grid.GetCellRect(r, 1)))
+        Assert.InRange((cell.Top + cell.Bottom) \ 2, 0, host.Grid.Rows(row + 2).Height)
+      Next
       host.Click(host.RowOf(3001), 0)
       host.ClickTool("ᒱᓒᓎᓛᓊᓛᓌᓑᓢᒬᓕᓘᓜᓎ")
       Assert.False(host.Grid.Rows(host.RowOf(3001) + 2).Visible)

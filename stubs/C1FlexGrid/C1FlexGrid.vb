@@ -29,6 +29,7 @@ Partial Public Class C1FlexGrid
     Public Sub New()
         SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or
                  ControlStyles.UserPaint Or ControlStyles.Selectable, True)
+        _controlStyles = CurrentControlStyles()
         ForeColor = SystemColors.WindowText
         _styles = New CellStyleCollection(Me)
         _rows = New RowCollection(Me)
@@ -37,6 +38,24 @@ Partial Public Class C1FlexGrid
         _rows.Add()
         _cols.Add()
         InitView()
+    End Sub
+
+    ' StyleChanged tells of a change of the grid's ControlStyles, not of a new window (Mono raises it for each).
+    Private _controlStyles As Integer
+
+    Private Function CurrentControlStyles() As Integer
+        Dim flags As Integer
+        For Each s As ControlStyles In [Enum].GetValues(GetType(ControlStyles))
+            If GetStyle(s) Then flags = flags Or s
+        Next
+        Return flags
+    End Function
+
+    Protected Overrides Sub OnStyleChanged(e As EventArgs)
+        Dim flags As Integer = CurrentControlStyles()
+        If flags = _controlStyles Then Return
+        _controlStyles = flags
+        MyBase.OnStyleChanged(e)
     End Sub
 
     ' Store-only settings (looks, designer strings, behaviours the callers only set).

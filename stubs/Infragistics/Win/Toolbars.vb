@@ -390,6 +390,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Private _mgr As UltraToolbarsManager
         Private _pos As DockedPosition
         Private _dirty As Boolean
+        Private _extent As Integer
 
         Public Property DockedPosition As DockedPosition
             Get
@@ -421,6 +422,12 @@ Namespace Infragistics.Win.UltraWinToolbars
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf Rebuild))
         End Sub
 
+        ' The top area is as high as its toolbars, whatever height the layout or the window system gives it.
+        Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
+            If _pos = DockedPosition.Top Then height = _extent
+            MyBase.SetBoundsCore(x, y, width, height, specified)
+        End Sub
+
         Protected Overrides Sub OnHandleCreated(e As EventArgs)
             MyBase.OnHandleCreated(e)
             If _dirty Then Rebuild()
@@ -440,6 +447,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                     extent += ts.Height
                 Next
             End If
+            _extent = extent
             Height = extent
             ResumeLayout()
         End Sub
