@@ -114,6 +114,28 @@ Public Class WebListTests
     page = Post(page, "view=21", "List$PromptBox0", "Paris", Regex.Match(page, "name=""([^""]+)"" value=""Submit""").Groups(1).Value, "Submit")
     Assert.Equal(18, Keys(page).Length)
     Assert.Equal(18, Regex.Matches(page, ">Paris</td>").Count)
+    _data.ExecuteNonQuery("INSERT IGNORE INTO Contacts (ID, Name, City) VALUES (1034, 'Refreshed', 'Paris')")
+    Try
+      Assert.Contains("1034", Keys(Post(page, "view=21", "__EVENTTARGET", "List$REFRESH")))
+    Finally
+      _data.ExecuteNonQuery("DELETE FROM Contacts WHERE ID = 1034")
+    End Try
+  End Sub
+
+  <Fact>
+  Public Sub PromptOutsideQuotesTakesTheTypedTextAsAValue()
+    _data.ExecuteNonQuery("REPLACE INTO Views (ID, Name, EntityID, ViewSQL) VALUES (1021, 'Unquoted', 100, 'SELECT ID, Name FROM Contacts WHERE City = <PROMPT>City</PROMPT>')")
+    Dim page = Send("view=1021", Nothing)
+    page = Post(page, "view=1021", "List$PromptBox0", "Paris", Regex.Match(page, "name=""([^""]+)"" value=""Submit""").Groups(1).Value, "Submit")
+    Assert.Equal(18, Keys(page).Length)
+    _data.ExecuteNonQuery("DELETE FROM Views WHERE ID = 1021")
+  End Sub
+
+  <Fact>
+  Public Sub QueryErrorShowsItsMessageAsText()
+    _data.ExecuteNonQuery("REPLACE INTO Views (ID, Name, EntityID, ViewSQL) VALUES (1022, 'Broken', 100, 'SELECT ID, Nope FROM Contacts')")
+    Assert.Matches("<pre>Unknown column &#39;Nope&#39;[^<]*<hr></pre>", Send("view=1022", Nothing))
+    _data.ExecuteNonQuery("DELETE FROM Views WHERE ID = 1022")
   End Sub
 
   <Fact>

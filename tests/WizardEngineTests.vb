@@ -157,6 +157,19 @@ Public Class WizardEngineTests
     Dim finished = Go("P3", Move.Finish, App.GetEntityObject("WizardTestRecords", -1))
     Assert.Equal(ResultCode.InternalError, finished.Result.Result)
     Assert.Equal("Name is required.", finished.Result.UserMessage)
+    ' With no record to save the save throws, and that is an error too.
+    Assert.Equal(ResultCode.InternalError, Go("P3", Move.Finish).Result.Result)
+  End Sub
+
+  <Fact>
+  Public Sub MetadataThatCannotBeLoadedGivesNoWizard()
+    Data.ExecuteNonQuery($"UPDATE {Name}..Entities SET BaseDatabase = 'zallevia_missing' WHERE Name = 'Wizards'")
+    Try
+      Dim unloaded As New WizardMetadataCache(New ZalleviaApplication(App.UserCredentials))
+      Assert.Null(unloaded(1000))
+    Finally
+      Data.ExecuteNonQuery($"UPDATE {Name}..Entities SET BaseDatabase = NULL WHERE Name = 'Wizards'")
+    End Try
   End Sub
 
   <Fact>

@@ -523,6 +523,9 @@ Public Class WebEntityListView
                 ' the prompt is within quotes, therfore we need to
                 ' escape any internal ' characters
                 arPrompts(N).LastValue = Replace(arPrompts(N).LastValue, "'", "''")
+            Else
+                ' outside quotes the text is given as a quoted literal, never as SQL
+                arPrompts(N).LastValue = "'" & Replace(arPrompts(N).LastValue, "'", "''") & "'"
             End If
             sRet = sRet.Substring(0, (nPos - 1)) & arPrompts(N).LastValue & Mid(sRet, nPos + Len("__PLACEHOLDER_" & Trim(N) & "__"))
         Next
@@ -1137,7 +1140,7 @@ NEXT_PROMPT:
                     Case 6
                         Col.CellStyle.BorderStyle = BorderStyle.Groove
                     Case 5
-                        Col.CellStyle.BorderStyle = BorderStyle.Inset
+                        Col.CellStyle.BorderStyle = BorderStyle.Outset
                     Case 1
                         Col.CellStyle.BorderStyle = BorderStyle.None
                     Case 4
@@ -1221,7 +1224,7 @@ NEXT_PROMPT:
                 If (lTotal \ PageSize) > 0 Then
                     nPageCount += 1
                 End If
-                Me.m_oGrid.DisplayLayout.Pager.PageCount = 1 + lTotal \ PageSize
+                Me.m_oGrid.DisplayLayout.Pager.PageCount = 1 + (lTotal - 1) \ PageSize
             End If
             If Not (Me.IsPromptedView) OrElse (Page.IsPostBack) Then SetupPager(lTotal, PageIndex)
 
@@ -1229,7 +1232,7 @@ NEXT_PROMPT:
             ExceptionManager.Publish(ex)
             Me.m_oGrid.Visible = False
             Me.ErrorLabel.Visible = True
-            Me.ErrorLabel.Text = "<pre>" & ex.Message & "<hr>" & ex.StackTrace & "<hr></pre>"
+            Me.ErrorLabel.Text = "<pre>" & HttpUtility.HtmlEncode(ex.Message) & "<hr></pre>"
         End Try
     End Function
     Protected Overridable Sub BuildSQLViewGrid()
@@ -1703,7 +1706,7 @@ NEXT_PROMPT:
             End If
             If EntityObj.Save(False) Then
                 ' Post back via ajax to get sorting.
-                LoadView(EntityObj.RecordID)
+                LoadView(EntityObj.RecordID, Me.FilterSQL)
             Else
                 e.Cancel = True
             End If
@@ -1745,7 +1748,7 @@ NEXT_PROMPT:
 #Region "Charts Support"
     Private Sub m_oRefresh_Click(ByVal sender As Object, ByVal e As Infragistics.WebUI.WebDataInput.ButtonEventArgs) Handles m_oRefresh.Click
         If IsPromptedView Then
-            Me.Page.Controls.Clear()
+            Me.ViewSQL = CStr(Page.Session(Me.m_oGrid.UniqueID + "_PROMPTEDSQL"))
         End If
         BuildGrid(Me.ViewSQL, 1, Me.m_oGrid.DisplayLayout.Pager.PageSize)
     End Sub

@@ -28,7 +28,7 @@ Public Class Wizard
     Return CanUserRunWizard(CacheInstance.Application.UserCredentials.ZalleviaUserID)
 
   End Function
-  Private ReadOnly _canUserRunCache As New Dictionary(Of Long, Boolean)
+  Private ReadOnly _canUserRunCache As New Concurrent.ConcurrentDictionary(Of Long, Boolean)
   Private ReadOnly _cacheLocker As New Object
 
   ''' <summary>
@@ -63,7 +63,7 @@ Public Class Wizard
       If paramVerify(2).Value IsNot Nothing AndAlso Not IsDBNull(paramVerify(2).Value) Then
         result = CType(paramVerify(2).Value, Boolean)
 
-        _canUserRunCache.Add(UserID, result)
+        _canUserRunCache.TryAdd(UserID, result)
       End If
     End SyncLock
 

@@ -104,7 +104,7 @@ Public Class WizardMetadataCache
         Get
             If m_oInstance Is Nothing Then
                 SyncLock m_LockObject
-                    m_oInstance = New WizardMetadataCache(Application)
+                    If m_oInstance Is Nothing Then m_oInstance = New WizardMetadataCache(Application)
                 End SyncLock
             End If
             Return m_oInstance
@@ -144,14 +144,17 @@ Public Class WizardMetadataCache
     ''' </summary>
     Default Public Overridable ReadOnly Property Wizards(ByVal WizardID As Long, Optional ByVal RefreshCache As Boolean = False) As Wizard
         Get
-            If Not RefreshCache AndAlso m_oWizards.ContainsKey(WizardID) Then
-                Return m_oWizards(WizardID)
-            ElseIf Not RefreshCache And Not m_oDataSet Is Nothing Then
-                Return GetWizardInstance(WizardID)
-            Else
-                LoadWizardData()
-                Return Wizards(WizardID)
-            End If
+            SyncLock m_LockObject
+                If Not RefreshCache AndAlso m_oWizards.ContainsKey(WizardID) Then
+                    Return m_oWizards(WizardID)
+                ElseIf Not RefreshCache And Not m_oDataSet Is Nothing Then
+                    Return GetWizardInstance(WizardID)
+                Else
+                    LoadWizardData()
+                    If m_oDataSet Is Nothing Then Return Nothing
+                    Return Wizards(WizardID)
+                End If
+            End SyncLock
         End Get
     End Property
 
@@ -223,6 +226,7 @@ Public Class WizardMetadataCache
             End SyncLock
         Catch ex As Exception
             ExceptionManager.Publish(ex)
+            m_oDataSet = Nothing
         End Try
     End Sub
 #End Region

@@ -414,9 +414,13 @@ Public Class WizardProcessor
 
 		Catch ex As Exception
 			' Any exception, including an unknown result code name in a button action, ends here.
-			' It is published and Nothing is returned, with Result holding whatever was last
-			' assigned.
+			' It is published and Nothing is returned, with Result carrying InternalError and the
+			' exception's message.
 			ExceptionManager.Publish(ex)
+			If Result Is Nothing Then Result = New WizardPageResult
+			Result.UserMessage = IIf(Len(Result.UserMessage) > 0, Result.UserMessage & vbCrLf & vbCrLf, "").ToString & ex.Message
+			Result.DisplayUserMessage = True
+			Result.Result = ResultCode.InternalError
 			Return Nothing
 		End Try
 
@@ -651,9 +655,11 @@ Public Class WizardProcessor
 
 			End Select
 		Catch ex As Exception
-			' Exceptions are only published. Result keeps the values set so far, so the caller
-			' gets no InternalError from this path.
+			' An exception is published and reported as InternalError with its message.
 			ExceptionManager.Publish(ex)
+			Result.UserMessage = IIf(Len(Result.UserMessage) > 0, Result.UserMessage & vbCrLf & vbCrLf, "").ToString & ex.Message
+			Result.DisplayUserMessage = True
+			Result.Result = ResultCode.InternalError
 		End Try
 
 	End Sub
@@ -797,8 +803,11 @@ Public Class WizardProcessor
 			End If
 		Catch ex As Exception
 			' After a published exception the function returns False, the default Boolean, and
-			' Result.Result is left as it was.
+			' Result carries InternalError and the exception's message.
 			ExceptionManager.Publish(ex)
+			Result.UserMessage = IIf(Len(Result.UserMessage) > 0, Result.UserMessage & vbCrLf & vbCrLf, "").ToString & ex.Message
+			Result.DisplayUserMessage = True
+			Result.Result = ResultCode.InternalError
 		End Try
 
 	End Function

@@ -308,13 +308,13 @@ Public Class GenericWizardForm
         nPictureHeight = _height - WizMain.Height
         'Account for form border
         nPictureHeight -= 20
-        If nPictureHeight < 0 Then nPictureHeight = 0
 
         If _oWizard.ShowStepList Then
             'Make room for the step list
             'this works in the list below but I need the main form width
             nPictureHeight -= StepList1.Height
         End If
+        If nPictureHeight < 0 Then nPictureHeight = 0
 
         If Not IsNothing(_oWizard) AndAlso Not IsNothing(_oWizard.IconObject) AndAlso _oWizard.ShowIcon Then
             Me.Icon = _oWizard.IconObject
@@ -955,6 +955,7 @@ Public Class GenericWizardForm
                         ' close go ahead without asking again.
                         _bVerifyCancel = True
                         Me.Close()
+                        Exit Sub
                     Else
                         'Set record id
                         _lRecordID = dlg.SelectedRecordID
