@@ -79,6 +79,8 @@ Public Class ListViewRowTests
     Menu(MenuSendTo).MenuItems(0).PerformClick()
     Dim mail = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.GetTempPath(), "*.eml").Except(before).Single())
     Assert.Contains("Content-Disposition: attachment", mail)
+    Dim detail = $"ZalleviaWC.aspx?server=127.0.0.1&userdatabase={TestDatabase.Name}&username=lvtest&form=ListViewRecords&view=&id=3001" & Environment.NewLine
+    Assert.Contains(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(detail), Base64FormattingOptions.InsertLineBreaks), mail)
   End Sub
 
   <Fact>
@@ -131,6 +133,7 @@ Public Class ListViewRowTests
 
   <Fact>
   Public Sub FindFirstAndNextLookInTheCurrentColumn()
+    _host.Grid(_host.RowOf(3002), "City") = Nothing
     _host.Click(1, _host.Grid.Cols("City").Index)
     Dim menus = _host.List.ELVContextMenu.MenuItems
     Using windows As New ModalWindows(Function(f)

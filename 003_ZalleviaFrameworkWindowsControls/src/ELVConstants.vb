@@ -248,7 +248,7 @@ Public Class ELVConstants
     ''' end of FormatData, String.Format throws FormatException.
     ''' </summary>
     Public Shared Function GetResourceString(ByVal ResourceKey As String, ByVal ParamArray FormatData() As String) As String
-        Dim strMessage As String = ""
+        Dim strMessage As String = Nothing
         If Not IsNothing(m_objCredentials) Then
             ' An empty or all-blank culture code skips translation.
             If Not IsNothing(m_strCultureCode) AndAlso m_strCultureCode.Trim.Length > 0 Then

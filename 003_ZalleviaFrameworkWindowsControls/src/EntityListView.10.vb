@@ -432,6 +432,10 @@ SkipRecordID:
     Catch ex As Exception
         ExceptionManager.Publish(ex)
         strExMsg = ex.Message
+        If rsEntities IsNot Nothing Then
+            rsEntities.Close()
+            rsEntities.Dispose()
+        End If
     Finally
         ' Finally runs after success, cancel and error alike, so the timer always stops and
         ' layout and sort are always applied.
@@ -551,6 +555,7 @@ Private Function AutoSizeRowHeight(ByVal iRowIndex As Integer) As Integer
         End If
     End If
 
+    g.Dispose()
 
     Return iRowHeight
 End Function
@@ -645,10 +650,10 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
 
             Loop While (iDefaultWidth > (stringWidth + _cellPadding))
 
-            If (characterCt + 1) = strContent.Length Then
+            If (characterCt + 1) >= strContent.Length Then
                 inumberOfLines = ELVConstants.iConst1
             Else
-                inumberOfLines = ELVConstants.iConst1 + CountWrappedLines(iColCtr, iRowIdx, fBrush, grCurrent, strContent.Trim.Substring(characterCt - ELVConstants.iConst1))
+                inumberOfLines = ELVConstants.iConst1 + CountWrappedLines(iColCtr, iRowIdx, fBrush, grCurrent, strContent.Trim.Substring(Math.Max(characterCt - ELVConstants.iConst1, ELVConstants.iConst1)))
             End If
 
         End If

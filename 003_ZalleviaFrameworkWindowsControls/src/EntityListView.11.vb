@@ -52,9 +52,9 @@ Partial Public Class EntityListView
         If PreviewToggleMode = ELVPreviewToggleMode.NoPreviewMode OrElse Me.ViewID < 0 Then
             SplitContainer1.Panel2Collapsed = True
         Else
-            ' The preview pane opens only when the selection starts below row 1; otherwise it
-            ' stays collapsed.
-            If fgMain.Selection.r1 > 1 Then
+            ' The preview pane opens only when the selection starts on a data row (below the
+            ' header row 0); otherwise it stays collapsed.
+            If fgMain.Selection.r1 > 0 Then
                 SplitContainer1.Panel2Collapsed = False
             Else
                 SplitContainer1.Panel2Collapsed = True

@@ -233,6 +233,7 @@ Partial Public Class EntityListView
                     End With
                     ea.AssemblyName = strEntityDocumentID
                     ea.ClassName = strPrompterObjectID
+                    ea.ObjectName = strReportTemplateID
                     eaData.Data = ea
                     uToolbar.Tools.Add(ea.Tool)
                     uToolbar.Toolbars(StringLookup.Decode("ᒮᒵᒿᒶᓊᓒᓗᒽᓘᓘᓕᓋᓊᓛ")).Tools.AddTool(ea.Tool.Key)

@@ -93,7 +93,7 @@ Partial Public Class EntityListView
                     ElseIf index2 >= 0 Then
                         ViewQuery = ViewQuery.Insert(index2, SQL)
                     Else
-                        ViewQuery += SQL
+                        ViewQuery += " " & SQL
                     End If
                 End If
             Else
@@ -367,7 +367,7 @@ Partial Public Class EntityListView
             End If
             ' For ADD messages RecordID is never parsed, so 0 is passed to the preview pane.
             ' After a delete the pane is reshown with 0 in place of the removed record.
-            If Action.ToUpper() = "DELETE" Then
+            If UCase(Action) = "DELETE" Then
                 If Not SplitContainer1.Panel2Collapsed AndAlso _parentRecordId2 > 0 Then
                     ShowFormTemplate(CInt(_parentRecordId2), 0)
                     _allowSort = True
@@ -393,7 +393,7 @@ Partial Public Class EntityListView
     Private Sub OnShowHistoryClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRecordHistory.Click
         ' Nothing happens when the current row has no numeric ID cell.
         If IsNumeric(fgMain(fgMain.Row, "ID")) Then
-            Dim RecordID As Long = CInt(fgMain(fgMain.Row, "ID"))
+            Dim RecordID As Long = CLng(fgMain(fgMain.Row, "ID"))
             _zalleviaApplication.ShowRecordHistory(_entityName, RecordID, Me.ParentForm)
         End If
     End Sub
@@ -740,11 +740,11 @@ Partial Public Class EntityListView
     Protected Property InPlaceEditingButtonPushed() As Boolean
         Get
             Dim vlELV As EntityListView = Me.GetTopLevelELV()
-            Return CType(uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).Checked
+            Return CType(vlELV.uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).Checked
         End Get
         Set(ByVal Value As Boolean)
             Dim vlELV As EntityListView = Me.GetTopLevelELV()
-            CType(uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).InitializeChecked(Value)
+            CType(vlELV.uToolbar.Tools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")), StateButtonTool).InitializeChecked(Value)
             ' Save, Undo and FilterDefault on the outermost view stay disabled while in-place
             ' editing is pushed in.
             vlELV.SetToolEnabled(StringLookup.Decode("ᒼᓊᓟᓎ"), Not Value)

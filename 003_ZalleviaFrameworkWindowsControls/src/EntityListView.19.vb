@@ -129,7 +129,7 @@ Partial Public Class EntityListView
     ''' </summary>
     ''' <param name="sender">Originator of the event</param>
     ''' <param name="e">Event arguments</param>
-    Private Sub OnSelectionRangeChanging(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgMain.AfterRowColChange
+    Private Sub OnSelectionRangeChanging(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgMain.BeforeRowColChange
         If InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode Then
             Dim fieldnotafterroworcolumn As Boolean = False
             If (e.NewRange.r1 <> e.OldRange.r1) Then
@@ -326,7 +326,7 @@ Partial Public Class EntityListView
                         SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
                         SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
                         SetToolEnabled("mnuGotoParent", False)
-                    ElseIf (fRow.Style IsNot Nothing) AndAlso (fRow.Style.Name.ToUpper = "SumStyle") Then
+                    ElseIf (fRow.Style IsNot Nothing) AndAlso (fRow.Style.Name.ToUpper = "SUMSTYLE") Then
                         ' Sum Row is clicked
                         SetToolEnabled(StringLookup.Decode("ᒷᓎᓠ"), False)
                         SetToolEnabled(StringLookup.Decode("ᒸᓙᓎᓗ"), False)
@@ -391,7 +391,7 @@ Partial Public Class EntityListView
     ''' </summary>
     ''' <param name="sender">Originator of the event</param>
     ''' <param name="e">Event arguments</param>
-    Private Sub RaiseAfterContextMenu(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVContextMenu.Disposed
+    Private Sub RaiseAfterContextMenu(ByVal sender As Object, ByVal e As System.EventArgs) Handles ELVContextMenu.Collapse
         RaiseEvent AfterContextMenu()
     End Sub
 

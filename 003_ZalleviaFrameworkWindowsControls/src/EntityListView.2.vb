@@ -28,7 +28,7 @@ Partial Public Class EntityListView
                     ' Copies the edited field values into the entity before it is saved.
                     iFormComponent.TransferDataToObject(False)
                 End If
-                If IsNothing(iFormComponent.FormTemplateContext) = False AndAlso IsNothing(iFormComponent.FormTemplateContext.GE) = False Then
+                If IsNothing(iFormComponent) = False AndAlso IsNothing(iFormComponent.FormTemplateContext) = False AndAlso IsNothing(iFormComponent.FormTemplateContext.GE) = False Then
                     iFormComponent.FormTemplateContext.GE.Save(True)
                 End If
             End If
@@ -111,6 +111,7 @@ Partial Public Class EntityListView
                 ' the screen.
                 SavePreviewPaneState(False)
                 SplitContainer1.Panel2Collapsed = True
+                _lastPreviewMode = ELVPreviewToggleMode.NoPreviewMode
                 ExceptionManager.Publish(ex)
             End Try
         Else
@@ -205,7 +206,7 @@ Partial Public Class EntityListView
                             ' Form values are pushed to the object on every change, but the save
                             ' prompt only appears when the row actually differs.
                             If e.OldRange.r1 <> e.NewRange.r1 Then
-                                If IsNothing(iFormComponent.FormTemplateContext) = False AndAlso IsNothing(iFormComponent.FormTemplateContext.GE) = False AndAlso iFormComponent.FormTemplateContext.GE.IsDirty AndAlso iFormComponent.FormTemplateContext.GE.RecordID > 0 Then
+                                If IsNothing(iFormComponent) = False AndAlso IsNothing(iFormComponent.FormTemplateContext) = False AndAlso IsNothing(iFormComponent.FormTemplateContext.GE) = False AndAlso iFormComponent.FormTemplateContext.GE.IsDirty AndAlso iFormComponent.FormTemplateContext.GE.RecordID > 0 Then
                                     ' Only a dirty, already stored record (RecordID > 0) prompts.
                                     ' On No the selection moves on without saving; if Yes is
                                     ' chosen and Save returns False, the change is cancelled so

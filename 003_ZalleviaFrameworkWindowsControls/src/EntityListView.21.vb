@@ -129,7 +129,7 @@ Partial Public Class EntityListView
                                             FromEmail & ControlChars.Tab & _
                                             FromEmail
                 Dim DebugParams() As String = Split(DebugString, ControlChars.Tab)
-                Dim DebugMsg As String = "ToEmailList={1}, CCEmailList={2}, BCCEmailList={3}, Subject={4}, MessageBody={5}, MessageBody={6}, MailPriority.Normal={7}, FromEmail={8}, FromEmail={9}, FromEmail={10}"
+                Dim DebugMsg As String = "ToEmailList={0}, CCEmailList={1}, BCCEmailList={2}, Subject={3}, MessageBody={4}, MessageBody={5}, MailPriority.Normal={6}, FromEmail={7}, FromEmail={8}, FromEmail={9}"
                 ExceptionManager.Publish(New Exception(String.Format(CultureUtility.GetCultureLocal("A problem was encountered when sending an email for the Entry id {0}. The email is {1}. The parameters passed were {3}", DebugMsg, _
                 _userCredentials), DebugParams)))
             End Try
@@ -205,9 +205,9 @@ Partial Public Class EntityListView
             cr.c1 = Me.fgMain.Cols.Fixed
             ' With 1 fixed column and 6 columns, c1 = 1 and c2 = 5. With 1 fixed row and 101 rows,
             ' r1 = 1 and r2 = 100.
-            cr.c2 = Me.fgMain.Cols.Count - cr.c1
+            cr.c2 = Me.fgMain.Cols.Count - 1
             cr.r1 = Me.fgMain.Rows.Fixed
-            cr.r2 = Me.fgMain.Rows.Count - cr.r1
+            cr.r2 = Me.fgMain.Rows.Count - 1
 
             'select all
             Me.fgMain.Redraw = False
@@ -417,11 +417,11 @@ Partial Public Class EntityListView
             'A New Mail Item Will Be Created
             Dim mi As Microsoft.Office.Interop.Outlook.MailItem = app.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem)
             Dim UserDB As String = _zalleviaApplication.GetEntityBaseDatabase(Me.EntityName)
-            Dim UserName As String = _zalleviaApplication.UserCredentials.UsersDatabase
+            Dim UserName As String = _zalleviaApplication.UserCredentials.SQLLogin
             Dim ViewID As Integer = 0
             Dim ServerName As String = _zalleviaApplication.UserCredentials.Server
             Dim strUserDB As String = _zalleviaApplication.GetEntityBaseDatabase(Me.EntityName)
-            Dim strUserName As String = _zalleviaApplication.UserCredentials.UsersDatabase
+            Dim strUserName As String = _zalleviaApplication.UserCredentials.SQLLogin
             Dim EntityName As String = Me.EntityName
             ' ViewName stays Nothing, so the detail text always has an empty view parameter.
             Dim ViewName As String = Nothing

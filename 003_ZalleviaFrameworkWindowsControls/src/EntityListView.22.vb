@@ -251,7 +251,7 @@ Partial Public Class EntityListView
                 ' An empty answer leaves the page unchanged.
                 If userInput.Length > 0 Then
                     msgBoxCaption = Zallevia.Framework.BusinessLogic.CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓜᒫᓊᓛᓈᒹᓊᓗᓎᓕᒬᓕᓒᓌᓔᒗᒪᓙᓝᓒᓏᓢᒮᒵᒿᒼᓠᓒᓝᓌᓑ"), StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒉᒮᒵᒿᒉᒖᒉᒼᓠᓒᓝᓌᓑᒉᓝᓘᒉᒹᓊᓐᓎ"), UserCredentials)
-                    If Not IsNumeric(userInput) Then
+                    If Not IsNumeric(userInput) OrElse Math.Abs(CDbl(userInput)) > Integer.MaxValue Then
                         ZalleviaMessageBox.ShowMsgBox(msgInput, MsgBoxStyle.Exclamation, msgBoxCaption)
                     Else
                         ' CInt rounds numeric text that is not a whole number. For example,

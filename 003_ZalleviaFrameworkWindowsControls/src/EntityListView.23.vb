@@ -924,6 +924,7 @@ Friend Class GridInnerListHost
             m_InnerELV.Bounds = nRect
         End If
         If Not m_InnerELV.Visible Then m_InnerELV.Visible = True
+        Return True
     End Function
 
     ''' <summary>

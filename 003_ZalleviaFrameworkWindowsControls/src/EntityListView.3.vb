@@ -30,7 +30,7 @@ Partial Public Class EntityListView
         ' check recordid col first since it is not a field normally
         If fgMain.Cols.Contains(StringLookup.Decode("ᒲᒭ")) Then
             x = fgMain.Cols(StringLookup.Decode("ᒲᒭ")).Index
-            If IsNumeric(fgMain.Rows(RowIndex)(x)) Then
+            If RowIndex >= 0 AndAlso IsNumeric(fgMain.Rows(RowIndex)(x)) Then
                 If CLng(fgMain.Rows(RowIndex)(x)) = GE.RecordID Then
                     iRow = RowIndex
                 End If
@@ -329,7 +329,7 @@ Partial Public Class EntityListView
                         If (Not fgMain.Rows(iRow).IsNode) OrElse (fgMain.Rows(iRow).Node.Level = 0) Then
                             ' The match is a case-insensitive substring test, made by lowering
                             ' both sides.
-                            If CStr(fgMain.GetData(iRow, iCol)).ToLower.IndexOf(strText.ToLower) >= 0 Then
+                            If Convert.ToString(fgMain.GetData(iRow, iCol)).ToLower.IndexOf(strText.ToLower) >= 0 Then
                                 Return iRow
                             End If
                         End If

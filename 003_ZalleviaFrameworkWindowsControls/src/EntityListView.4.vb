@@ -309,9 +309,9 @@ Partial Public Class EntityListView
 
     ' UserControl overrides dispose to clean up the component list.
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' This runs whatever the value of disposing is, so the message filters are also
-        ' cleared on the finalizer path. It runs before the components are disposed.
-        If Not m_EntityMessageObject Is Nothing Then
+        ' This runs only when disposing, so the message filters are not touched on the
+        ' finalizer path. It runs before the components are disposed.
+        If disposing AndAlso Not m_EntityMessageObject Is Nothing Then
             m_EntityMessageObject.ClearFilters()
         End If
         If disposing Then

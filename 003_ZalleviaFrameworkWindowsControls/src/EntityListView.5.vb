@@ -154,7 +154,7 @@ Partial Public Class EntityListView
     <Browsable(False), Category("Zallevia"), [ReadOnly](True)> _
     Public Property ViewID() As Long Implements IZalleviaViewExecuteNonUI.ViewID
         Set(ByVal Value As Long)
-            If _viewId = 0 Or _viewId < (-1) Then
+            If Value = 0 Or Value < (-1) Then
                 Throw New EntityListViewException(StringLookup.Decode("ᒿᓒᓎᓠᒲᒭᒉᓌᓊᓗᒉᓘᓗᓕᓢᒉᓋᓎᒉᓜᓎᓝᒉᓝᓘᒉᓊᓗᒉᓒᓗᓝᓎᓐᓎᓛᒉᓟᓊᓕᓞᓎᒉᓐᓛᓎᓊᓝᓎᓛᒉᓝᓑᓊᓗᒉᒙᒉᓘᓛᒉᓎᓚᓞᓊᓕᒉᓝᓘᒉᒖᒚᒉᒑᒷᓘᒉᒿᓒᓎᓠᒒᒗᒉ"))
             ElseIf _viewId <> Value Then
                 _viewId = Value
@@ -701,7 +701,7 @@ Partial Public Class EntityListView
             Return _pageRowCount
         End Get
         Set(ByVal Value As Integer)
-            If _pageRowCount <= 0 Then
+            If Value <= 0 Then
                 Throw New ArgumentOutOfRangeException(StringLookup.Decode("ᒹᓊᓐᓎᒼᓒᓣᓎ"), Value, ELVConstants.ArgumentOutOfRangeException(StringLookup.Decode("ᒹᓊᓐᓎᒼᓒᓣᓎ")))
             End If
             _pageRowCount = Value
@@ -733,6 +733,7 @@ Partial Public Class EntityListView
                     LoadData(Value)
                 Catch ex As elvLoadingException
                     Framework.Application.ZalleviaMessageBox.ShowMsgBox(ELVConstants.ELVBusyMessage, MsgBoxStyle.Information, ELVConstants.elvMessageCaption)
+                    Exit Property
                 End Try
                 ' The page is stored only after LoadData, and before Caption is reassigned,
                 ' because the caption text reads CurrentPage.

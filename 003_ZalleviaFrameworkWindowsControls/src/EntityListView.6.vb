@@ -522,7 +522,12 @@ Partial Public Class EntityListView
                             _orderByClause = _orderByClause & _baseDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & _baseView & StringLookup.Decode("ᒗ") & fieldMeta.Name & StringLookup.Decode("ᒉᒪᒼᒬᒕ")
                         End If
                     Next
-                    _orderByClause = Strings.Left(_orderByClause, Len(_orderByClause) - 1)
+                    ' With no qualifying field only the keyword is left, so the clause is cleared.
+                    If _orderByClause = StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂᒉ") Then
+                        _orderByClause = ""
+                    Else
+                        _orderByClause = Strings.Left(_orderByClause, Len(_orderByClause) - 1)
+                    End If
                 End If
             End If
         ElseIf _currentColumn > 0 And _currentColumn > _currentPage3 Then
@@ -553,7 +558,7 @@ Partial Public Class EntityListView
             _countSelectPart = Strings.Left(_columnsSource, _fromIndex - 1)
             _countFromPart = Mid(_columnsSource, _fromIndex)
         Else
-            _countSelectPart = Strings.Left(_columnsSource, _currentPage3 - 1)
+            _countSelectPart = _columnsSource
             _countFromPart = ""
         End If
 
@@ -611,7 +616,7 @@ Partial Public Class EntityListView
             Me.BringToFront()
         End If
 
-        If Me.ViewID <> ViewID Then
+        If Me.ViewID <> -1 Then
             ' in case of previous use, clear the old controls out
             Me.Clear()
         End If

@@ -134,6 +134,10 @@ Partial Public Class EntityListView
                         ' The error is published and shown, and AfterLoad still fires.
                         ExceptionManager.Publish(ex)
                         ZalleviaMessageBox.CultureMsgBox(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒸᓗᒭᓊᓝᓊᒻᓎᓊᓍᓎᓛᒬᓊᓕᓕᓋᓊᓌᓔᒗᒮᓛᓛᓘᓛᒲᓗᒼᓚᓕᒼᓝᓊᓝᓎᓖᓎᓗᓝ"), StringLookup.Decode("ᒪᓗᒉᓎᓛᓛᓘᓛᒉᓘᓌᓌᓞᓛᓛᓎᓍᒉᓠᓑᓒᓕᓎᒉᓎᓡᓎᓌᓞᓝᓒᓗᓐᒉᓝᓑᓎᒉᒼᒺᒵᒉᓜᓝᓊᓝᓎᓖᓎᓗᓝᒗᓤᓋᓛᓦᓤᒙᓦ"), UserCredentials, MsgBoxStyle.OkOnly, StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒉᒮᒵᒿ"), StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒸᓗᒭᓊᓝᓊᒻᓎᓊᓍᓎᓛᒬᓊᓕᓕᓋᓊᓌᓔᒗᒮᓛᓛᓘᓛᒲᓗᒼᓚᓕᒼᓝᓊᓝᓎᓖᓎᓗᓝᒽᓒᓝᓕᓎ"), New String() {ex.Message})
+                        If Not r Is Nothing Then
+                            r.Close()
+                            r.Dispose()
+                        End If
 
                     End Try
                 Else
@@ -266,9 +270,9 @@ Partial Public Class EntityListView
                 End If
                 vi = Nothing
             End If
-            ' Any id of 1 or less, including the 0 left when there is no view, becomes -1. If
+            ' Any id below 1, including the 0 left when there is no view, becomes -1. If
             ' an exception is published, the function returns 0.
-            Return If(ptId <= 1, -1, ptId)
+            Return If(ptId < 1, -1, ptId)
         Catch ex As Exception
             ExceptionManager.Publish(ex)
         End Try

@@ -254,7 +254,7 @@ Partial Public Class EntityListView
                     ' field-level formatting is on, and only to fields that opt out of view
                     ' formatting.
                     If Not vwView Is Nothing AndAlso vwView.CustomFormatting AndAlso vwView.FieldLevelFormatting _
-                        AndAlso Me.Columns(lngCount).ViewField.UseViewFormatting = False Then
+                        AndAlso Not Me.Columns(lngCount).ViewField Is Nothing AndAlso Me.Columns(lngCount).ViewField.UseViewFormatting = False Then
 
                         ' For a hyperlink column, the field settings are written into the
                         ' hyperlink style, so both sets apply to one style. Other columns get
@@ -435,10 +435,9 @@ Partial Public Class EntityListView
                     currFmtCol += "." & Me.RepeatString(col.FormatDecimalPlaces, System.Convert.ToChar("0"))
                 End If
 
-                ' This appends a section separator before the negative section is built, so
-                ' that section repeats it.
+                ' The commas category always groups thousands.
                 If col.FormatCategory = ViewFieldFormatCategory.NumericCommas Then
-                    currFmtCol += ";"
+                    currFmtCol = currFmtCol.Replace("#0", "#,0")
                 End If
                 ' The negative section is built from the positive pattern as it stands at this
                 ' point.

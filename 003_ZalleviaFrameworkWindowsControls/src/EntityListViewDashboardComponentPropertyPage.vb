@@ -119,7 +119,7 @@ Public Class EntityListViewDashboardComponentPropertyPage
         Dim vObj As BusinessLogic.GenericEntity.ZalleviaGenericEntityBase
         ' An existing setting whose value was cleared is first set to "" by SetProperty and is
         ' then dropped here.
-        For Each vObj In mPart.SubTypes(Global.StringLookup.Decode("ᒭᓊᓜᓑᓋᓘᓊᓛᓍᒹᓊᓛᓝᒲᓗᓙᓞᓝᒶᓊᓙ"))
+        For Each vObj In mPart.SubTypes(Global.StringLookup.Decode("ᒭᓊᓜᓑᓋᓘᓊᓛᓍᒹᓊᓛᓝᒲᓗᓙᓞᓝᒶᓊᓙ")).ToList()
             If CStr(vObj.GetValue(Global.StringLookup.Decode("ᒼᓘᓞᓛᓌᓎ"))) = "" Then
                 mPart.SubTypes(Global.StringLookup.Decode("ᒭᓊᓜᓑᓋᓘᓊᓛᓍᒹᓊᓛᓝᒲᓗᓙᓞᓝᒶᓊᓙ")).Remove(vObj)
             End If

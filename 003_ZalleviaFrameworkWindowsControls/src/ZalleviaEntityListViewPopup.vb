@@ -28,6 +28,7 @@ Public Class ZalleviaEntityListViewPopup
         ' the form is never displayed.
         If frm.elvView.Rows <= 1 Then
             ZalleviaMessageBox.CultureMsgBox(StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒯᓒᓗᓍᒗᒯᓒᓗᓍᒬᓘᓗᓜᓝᓊᓗᓝᓜᒗᒯᒲᒷᒭᓈᒷᒸᓈᒻᒮᒬᒸᒻᒭᒼᓈᒯᒸᒾᒷᒭ"), StringLookup.Decode("ᒽᓑᓎᓛᓎᒉᓠᓎᓛᓎᒉᓗᓘᒉᓛᓎᓌᓘᓛᓍᓜᒉᓝᓑᓊᓝᒉᓖᓊᓝᓌᓑᒉᓢᓘᓞᓛᒉᓜᓎᓊᓛᓌᓑᒉᓌᓛᓒᓝᓎᓛᓒᓊᒗ"), UserCredential, MsgBoxStyle.Information, StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒉᒯᓒᓗᓍ"), StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᒯᓒᓗᓍᒗᒯᓒᓗᓍᒬᓘᓗᓜᓝᓊᓗᓝᓜᒗᒪᒹᒽᒲᒯᓂᓈᒯᒲᒷᒭᓈᒬᒪᒹᒽᒲᒸᒷ"), Nothing)
+            frm.Dispose()
         ElseIf frm.elvView.Rows = 2 Then
             ' A non-numeric value in row 1, or an empty entity name, means nothing is shown at
             ' all.
@@ -39,6 +40,7 @@ Public Class ZalleviaEntityListViewPopup
                     app.DisplayEntityRecord(entityName, recordID)
                 End If
             End If
+            frm.Dispose()
         Else
             frm.Text = Caption
             frm.SetCaption(Caption)

@@ -21,6 +21,7 @@ Partial Public Class C1FlexGrid
     Public Event BeforeCollapse As EventHandler(Of RowColEventArgs)
     Public Event BeforeSelChange As EventHandler(Of RangeEventArgs)
     Public Event AfterSelChange As EventHandler(Of RangeEventArgs)
+    Public Event BeforeRowColChange As EventHandler(Of RangeEventArgs)
     Public Event AfterRowColChange As EventHandler(Of RangeEventArgs)
     Public Event RowColChange As EventHandler
     Public Event BeforeSort As EventHandler(Of SortColEventArgs)
@@ -255,7 +256,7 @@ Partial Public Class C1FlexGrid
     End Sub
 
     ' Moves the cursor (how: 0 = select the row alone, 1 = toggle it, 2 = extend from the anchor),
-    ' raising BeforeSelChange, AfterRowColChange (whose Cancel puts the cursor back), RowColChange and AfterSelChange.
+    ' raising BeforeSelChange, BeforeRowColChange (whose Cancel keeps the cursor where it is), AfterRowColChange, RowColChange and AfterSelChange.
     Friend Function MoveTo(r As Integer, c As Integer, how As Integer, ui As Boolean) As Boolean
         If r >= _rows.Count Then r = _rows.Count - 1
         Dim oldSel = Selection
@@ -266,15 +267,14 @@ Partial Public Class C1FlexGrid
         If e.Cancel Then Return False
         EndEdit(True)
         Dim prevR = _row, prevC = _col
+        If prevR <> r OrElse prevC <> c Then
+            RaiseEvent BeforeRowColChange(Me, e)
+            If e.Cancel Then Repaint() : Return False
+        End If
         _row = r : _col = c
         If ui AndAlso r >= 0 Then ShowCell(r, c)
         If prevR <> r OrElse prevC <> c Then
-            Dim e2 As New RangeEventArgs(oldSel, newSel)
-            RaiseEvent AfterRowColChange(Me, e2)
-            If e2.Cancel Then
-                _row = prevR : _col = prevC : Repaint()
-                Return False
-            End If
+            RaiseEvent AfterRowColChange(Me, New RangeEventArgs(oldSel, newSel))
             RaiseEvent RowColChange(Me, EventArgs.Empty)
         End If
         If how = 1 AndAlso r >= _rows.Fixed AndAlso _selMode = SelectionModeEnum.ListBox Then
