@@ -29,16 +29,8 @@ Public Class WizardFormTests
     Return Application.OpenForms.OfType(Of GenericWizardForm)().Last()
   End Function
 
-  Private Shared Function Find(Of T As Control)(parent As Control) As IEnumerable(Of T)
-    Return parent.Controls.OfType(Of T)().Concat(parent.Controls.Cast(Of Control)().SelectMany(Function(c) Find(Of T)(c)))
-  End Function
-
-  Private Shared Sub Press(form As Form, text As String)
-    Find(Of Button)(form).First(Function(b) b.Text = text).PerformClick()
-  End Sub
-
   Private Shared Sub Fill(form As Form, field As String, value As String)
-    Find(Of ZalleviaTextBox)(form).First(Function(b) b.DataField = field).Value = value
+    ListViewHost.Find(Of ZalleviaTextBox)(form).First(Function(b) b.DataField = field).Value = value
   End Sub
 
   <Fact>
@@ -46,13 +38,13 @@ Public Class WizardFormTests
     Dim name = "Form wizard " & Guid.NewGuid().ToString("N")
     Dim form = Start()
     Fill(form, "Name", name)
-    Press(form, "Next >")
-    Assert.Equal(1, Find(Of WizardControl)(form).Single().CurrentStep)
-    Press(form, "< Back")
-    Assert.Equal(0, Find(Of WizardControl)(form).Single().CurrentStep)
-    Press(form, "Next >")
+    ListViewHost.Press(form, "Next >")
+    Assert.Equal(1, ListViewHost.Find(Of WizardControl)(form).Single().CurrentStep)
+    ListViewHost.Press(form, "< Back")
+    Assert.Equal(0, ListViewHost.Find(Of WizardControl)(form).Single().CurrentStep)
+    ListViewHost.Press(form, "Next >")
     Fill(form, "Note", "from the second page")
-    Press(form, "Finish")
+    ListViewHost.Press(form, "Finish")
     Assert.True(form.IsDisposed)
     Assert.Equal("from the second page", _data.ExecuteScalar(String.Format("SELECT Note FROM {0}..WizardFormRecords WHERE Name = '{1}'", TestDatabase.Name, name)))
   End Sub
@@ -69,9 +61,9 @@ Public Class WizardFormTests
                               box.Close()
                             End Sub
     closer.Start()
-    Press(form, "Next >")
+    ListViewHost.Press(form, "Next >")
     closer.Stop()
-    Assert.Equal(0, Find(Of WizardControl)(form).Single().CurrentStep)
+    Assert.Equal(0, ListViewHost.Find(Of WizardControl)(form).Single().CurrentStep)
     Assert.Contains("Generic Wizard", shown)
     form.Dispose()
   End Sub
