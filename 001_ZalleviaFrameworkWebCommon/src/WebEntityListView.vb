@@ -902,23 +902,23 @@ NEXT_PROMPT:
                         Select Case oFilter.ControlType.Trim.ToUpper
                             Case "TEXT", "COMBO"
                                 ctrl_ID = m_oBoxPanel.Controls.Item(nCtr).ID 'Private sub variables for better run-time errors
-                                Dim nTextBox As System.Web.UI.WebControls.TextBox
-                                nTextBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
-                                arPrompts(nCtr).LastValue = nTextBox.Text
+                                Dim oTextBox As System.Web.UI.WebControls.TextBox
+                                oTextBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
+                                arPrompts(nCtr).LastValue = oTextBox.Text
                             Case "LIST"
                                 ctrl_ID = m_oBoxPanel.Controls.Item(nCtr).ID
-                                Dim nListBox As ListBox
-                                nListBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
-                                If nListBox.SelectedIndex >= 0 Then
-                                    arPrompts(nCtr).LastValue = nListBox.SelectedItem.Value
+                                Dim oListBox As ListBox
+                                oListBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
+                                If oListBox.SelectedIndex >= 0 Then
+                                    arPrompts(nCtr).LastValue = oListBox.SelectedItem.Value
                                 Else
                                     arPrompts(nCtr).LastValue = "" 'BUG FIX NUMBER 5920
                                 End If
                             Case "CHECK"
                                 ctrl_ID = m_oBoxPanel.Controls.Item(nCtr).ID
-                                Dim nCheckBox As System.Web.UI.WebControls.CheckBox
-                                nCheckBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
-                                If nCheckBox.Checked Then
+                                Dim oCheckBox As System.Web.UI.WebControls.CheckBox
+                                oCheckBox = m_oBoxPanel.Controls.Item(nCtr * 2 + 1)
+                                If oCheckBox.Checked Then
                                     arPrompts(nCtr).LastValue = "1"
                                 Else
                                     arPrompts(nCtr).LastValue = "0"
