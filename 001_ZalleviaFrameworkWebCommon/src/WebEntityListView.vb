@@ -397,8 +397,8 @@ Public Class WebEntityListView
         Dim nPos As Integer
 
         Dim arRecID() As String
-        Dim sTemp As String
-        Dim intRecID As String
+        Dim sRecIDList As String
+        Dim sRecID As String
         Dim sDeleteMessage As String
         Dim sRecord As String
         Dim sSuccessfulRecord As String
@@ -422,9 +422,9 @@ Public Class WebEntityListView
                     sParentID = Mid(eventArgument, (nPos + 1), (nNextPos - nPos - 1))
 
                     ' recid=|x1|x2|x3 syntax
-                    sTemp = Mid(eventArgument, nNextPos + 1)
+                    sRecIDList = Mid(eventArgument, nNextPos + 1)
                     arRecID = Nothing
-                    arRecID = Split(sTemp, "|")
+                    arRecID = Split(sRecIDList, "|")
 
                     If Not (arRecID Is Nothing) Then
                         sDeleteMessage = ""
@@ -432,9 +432,9 @@ Public Class WebEntityListView
                         sRecord = ""
                         sWithDepencecies = ""
 
-                        For Each intRecID In arRecID
-                            If IsNumeric(intRecID) Then
-                                id = intRecID
+                        For Each sRecID In arRecID
+                            If IsNumeric(sRecID) Then
+                                id = sRecID
 
                                 bActionOK = True
 
