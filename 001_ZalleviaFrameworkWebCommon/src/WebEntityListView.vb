@@ -157,8 +157,8 @@ Public Class WebEntityListView
             If Not Me.IsPromptedView Then
                 BuildGrid(Me.ViewSQL, 1, Me.m_oGrid.DisplayLayout.Pager.PageSize)
             Else
-                Dim sTimeSQL As String = Me.ViewSQL.Replace(System.Environment.NewLine, " ")
-                BuildGrid(sTimeSQL.Remove(sTimeSQL.ToUpper.IndexOf(" WHERE ")), 1, Me.m_oGrid.DisplayLayout.Pager.PageSize)
+                Dim sSingleLineSQL As String = Me.ViewSQL.Replace(System.Environment.NewLine, " ")
+                BuildGrid(sSingleLineSQL.Remove(sSingleLineSQL.ToUpper.IndexOf(" WHERE ")), 1, Me.m_oGrid.DisplayLayout.Pager.PageSize)
 
                 If Page.Session(Me.m_oGrid.UniqueID + "_PROMPTEDSQL") IsNot Nothing Then
                     Page.Session.Remove(Me.m_oGrid.UniqueID + "_PROMPTEDSQL")
