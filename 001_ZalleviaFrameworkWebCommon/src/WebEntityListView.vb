@@ -197,7 +197,7 @@ Public Class WebEntityListView
                     If Page.Session(Me.m_oGrid.UniqueID + "_PROMPTEDSQL") IsNot Nothing Then
                         Dim sPromptData As String = Page.Session(Me.m_oGrid.UniqueID + "_PROMPTEDSQL").ToString
                         BuildGrid(sPromptData, nPageIndex, Me.m_oGrid.DisplayLayout.Pager.PageSize)
-                        isPromptsPage(False)
+                        ShowPromptsPage(False)
                     End If
                 End If
             End If
@@ -278,7 +278,7 @@ Public Class WebEntityListView
 
                 Me.ViewContainer.Attributes.Add("panelId", m_oPromptPanel.ClientID)
 
-                isPromptsPage(True)
+                ShowPromptsPage(True)
             End If
 
             Me.StatusBar.Controls.Add(m_oPager)
@@ -940,7 +940,7 @@ NEXT_PROMPT:
 
     Protected Overridable Sub OnOKClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_oPromptButton.Click
         Dim state As New ReportWizardKeyData(Page.Session)
-        isPromptsPage(False)
+        ShowPromptsPage(False)
         ProcessPrompts(Me.ViewSQL)
         Page.Session.Add(Me.m_oGrid.UniqueID + "_PROMPTEDSQL", Me.ViewSQL)
         BuildGrid(Me.ViewSQL, 1, Me.m_oGrid.DisplayLayout.Pager.PageSize)
@@ -953,7 +953,7 @@ NEXT_PROMPT:
     End Sub
 #End Region
 #Region "Show/Hide Toolbar Items"
-    Private Sub isPromptsPage(ByVal bShowPrompts As Boolean)
+    Private Sub ShowPromptsPage(ByVal bShowPrompts As Boolean)
         m_oPromptPanel.Visible = bShowPrompts
         m_oGrid.Visible = Not (bShowPrompts)
         MyBase.Toolbar.ToolbarItem("REPORTWIZARD").Visible = Not (bShowPrompts)
@@ -1048,7 +1048,7 @@ NEXT_PROMPT:
             If Me.IsPromptedView Then
                 Dim sPromptData As String = Page.Session(Me.m_oGrid.UniqueID + "_PROMPTEDSQL").ToString
                 BuildGrid(sPromptData, e.NewPageIndex, Me.m_oGrid.DisplayLayout.Pager.PageSize)
-                isPromptsPage(False)
+                ShowPromptsPage(False)
             Else
                 BuildGrid(Me.ViewSQL, e.NewPageIndex, Me.m_oGrid.DisplayLayout.Pager.PageSize)
             End If
