@@ -623,7 +623,7 @@ NEXT_PROMPT:
         sWord = ""
 
         Do While Not bExitLoop
-            If GetToken(sTemp, sWord, nPos) = 0 Then
+            If GetToken(sTemp, sWord, nPos) = TOKEN_EOF Then
                 bExitLoop = True
             Else
                 Select Case UCase(sWord)
@@ -666,7 +666,7 @@ NEXT_PROMPT:
         Dim sChar As String
         Dim nTempPos As Integer
 
-        GetToken = 0
+        GetToken = TOKEN_EOF
         Call EatSpaces(sVal, nPos)
         For m = nPos To Len(sVal)
             sChar = Mid(sVal, m, 1)
@@ -686,30 +686,30 @@ NEXT_PROMPT:
                     End If
 
                     m = nTempPos + 1
-                    GetToken = 1
+                    GetToken = TOKEN_OK
                     Exit For
                 Case " ", vbCr, vbLf, vbTab
-                    GetToken = 1
+                    GetToken = TOKEN_OK
                     Exit For
                 Case ">", "<"
                     If Mid(sVal, m + 1, 1) = "=" Then
                         If m = nPos Then
                             m = m + 2
                         End If
-                        GetToken = 1
+                        GetToken = TOKEN_OK
                         Exit For
                     Else
                         If m = nPos Then
                             m = m + 1
                         End If
-                        GetToken = 1
+                        GetToken = TOKEN_OK
                         Exit For
                     End If
                 Case "=", ",", "(", ")", "{", "}"
                     If m = nPos Then
                         m = m + 1
                     End If
-                    GetToken = 1
+                    GetToken = TOKEN_OK
                     Exit For
 
             End Select
@@ -717,7 +717,7 @@ NEXT_PROMPT:
 
         sWord = Mid(sVal, nPos, m - nPos)
         If Len(sWord) > 0 Then
-            GetToken = 1
+            GetToken = TOKEN_OK
         End If
 
         nPos = m
@@ -749,7 +749,7 @@ NEXT_PROMPT:
         'string valid chars
         Do
             nRet = GetToken(sTemp, sWord, nPos)
-        Loop While nRet <> 0 And sWord <> "}"
+        Loop While nRet <> TOKEN_EOF And sWord <> "}"
         sTemp2 = Trim(Mid(sTemp, (nInitialPos + 1), (nPos - nInitialPos - 2)))
         ParseValue = sTemp2
     End Function
@@ -765,7 +765,7 @@ NEXT_PROMPT:
                 sTemp2 = ParseValue(sTemp, sWord, nPos)
                 oFilter.ValueList.Add(sTemp2)
                 nRet = GetToken(sTemp, sWord, nPos)
-            Loop While nRet <> 0 And sWord <> ")"
+            Loop While nRet <> TOKEN_EOF And sWord <> ")"
         End If
 
     End Sub
