@@ -743,27 +743,22 @@ NEXT_PROMPT:
         Dim nInitialPos As Integer
         Dim nRet As Integer
 
-        Dim sTemp2 As String
-
         nInitialPos = nPos
         'string valid chars
         Do
             nRet = GetToken(sTemp, sWord, nPos)
         Loop While nRet <> TOKEN_EOF And sWord <> "}"
-        sTemp2 = Trim(Mid(sTemp, (nInitialPos + 1), (nPos - nInitialPos - 2)))
-        ParseValue = sTemp2
+        ParseValue = Trim(Mid(sTemp, (nInitialPos + 1), (nPos - nInitialPos - 2)))
     End Function
 
     Private Sub ParseValueList(ByRef sTemp As String, ByRef sWord As String, ByRef nPos As Integer, ByRef oFilter As Prompt)
         Dim nRet As Integer
-        Dim sTemp2 As String
 
         GetToken(sTemp, sWord, nPos)
         'opening paren
         If sWord = "(" Then
             Do
-                sTemp2 = ParseValue(sTemp, sWord, nPos)
-                oFilter.ValueList.Add(sTemp2)
+                oFilter.ValueList.Add(ParseValue(sTemp, sWord, nPos))
                 nRet = GetToken(sTemp, sWord, nPos)
             Loop While nRet <> TOKEN_EOF And sWord <> ")"
         End If
