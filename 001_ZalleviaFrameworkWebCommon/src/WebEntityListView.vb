@@ -1198,18 +1198,18 @@ NEXT_PROMPT:
                 lTotal = dt.Rows.Count
                 Me.m_oGrid.DisplayLayout.Pager.PageCount = 1
             Else
-                Dim sSQL2 As String
-                Dim oValue2 As Object
+                Dim sCountSQL As String
+                Dim oRowCount As Object
                 Dim nPageCount As Integer
                 ' figure out how many rows would be returned - we can do this by 
                 ' executing the SQL for the base view and do a count against it.
                 ' the SQLStatement object handles cleaning up the SQL statement to execute a select count statement in this case
                 'Bug 4842.
                 '1. Get total row count
-                sSQL2 = SQL.GetRowCountSQL
-                oValue2 = Me.DataAction.ExecuteScalar(sSQL2, 120, DataServices.IZalleviaDataAction.DSLCacheSetting.UseCache)
-                If IsNumeric(oValue2) Then
-                    lTotal = CType(oValue2, Long)
+                sCountSQL = SQL.GetRowCountSQL
+                oRowCount = Me.DataAction.ExecuteScalar(sCountSQL, 120, DataServices.IZalleviaDataAction.DSLCacheSetting.UseCache)
+                If IsNumeric(oRowCount) Then
+                    lTotal = CType(oRowCount, Long)
                 End If
 
                 'Re-calculate the number of pages since the total number of records
