@@ -403,7 +403,7 @@ Public Class WebEntityListView
         Dim sRecord As String
         Dim sSuccessfulRecord As String
         Dim sParentID As String
-        Dim sWithDepencecies As String
+        Dim sWithDependencies As String
         Dim bActionOK As Boolean
         Dim id As Long
         Dim EntityObject As ZalleviaGenericEntityBase
@@ -430,7 +430,7 @@ Public Class WebEntityListView
                         sDeleteMessage = ""
                         sSuccessfulRecord = ""
                         sRecord = ""
-                        sWithDepencecies = ""
+                        sWithDependencies = ""
 
                         For Each sRecID In arRecID
                             If IsNumeric(sRecID) Then
@@ -448,10 +448,10 @@ Public Class WebEntityListView
                                         'This record can not be deleted due to dependencies
                                         'We will add the ID to a list and show the user all the dependent
                                         'entities.
-                                        If sWithDepencecies = "" Then
-                                            sWithDepencecies = id.ToString
+                                        If sWithDependencies = "" Then
+                                            sWithDependencies = id.ToString
                                         Else
-                                            sWithDepencecies += "," & id
+                                            sWithDependencies += "," & id
                                         End If
                                     Else
                                         'Due to another issue record can not be deleted.
@@ -474,11 +474,11 @@ Public Class WebEntityListView
                         If sSuccessfulRecord <> "" Then
                             m_Result = sSuccessfulRecord & "!!Record " & sSuccessfulRecord & " deleted successfully."
                         End If
-                        If sWithDepencecies <> "" Then
+                        If sWithDependencies <> "" Then
                             If m_Result <> "" Then
-                                m_Result &= System.Environment.NewLine & "0!!Record " & sWithDepencecies & " can not be deleted because there are existing dependencies on this record."
+                                m_Result &= System.Environment.NewLine & "0!!Record " & sWithDependencies & " can not be deleted because there are existing dependencies on this record."
                             Else
-                                m_Result = "0!!Record " & sWithDepencecies & " can not be deleted because there are existing dependencies on this record."
+                                m_Result = "0!!Record " & sWithDependencies & " can not be deleted because there are existing dependencies on this record."
                             End If
                         End If
                         If sRecord <> "" Then
@@ -577,27 +577,27 @@ Public Class WebEntityListView
                     ParsePromptTag(oFilter, sTemp, nPos)
                     oFilter.Caption = Mid(sTemp, nPos)
 
-                    Dim nPrompStartPos As Integer
-                    nPrompStartPos = InStr(1, oFilter.Caption, "   ", vbTextCompare)
+                    Dim nPromptStartPos As Integer
+                    nPromptStartPos = InStr(1, oFilter.Caption, "   ", vbTextCompare)
 
                     ' find start of filter name.
 
-                    If nPrompStartPos > 0 Then
+                    If nPromptStartPos > 0 Then
                         ' bug #9001 - developer prompts had extra spaces
 
                         ' get rid of any spaces
                         Dim nAt As Integer
                         Dim nNewPromptStartPos As Integer
-                        nNewPromptStartPos = nPrompStartPos
+                        nNewPromptStartPos = nPromptStartPos
 
-                        For nAt = (nPrompStartPos + 3) To Len(oFilter.Caption)
+                        For nAt = (nPromptStartPos + 3) To Len(oFilter.Caption)
                             If Mid(oFilter.Caption, nAt, 1) <> " " Then
                                 nNewPromptStartPos = (nAt - 1)
                                 Exit For
                             End If
                         Next
 
-                        oFilter.Caption = oFilter.Caption.Substring(0, nPrompStartPos) & Mid(oFilter.Caption, (nNewPromptStartPos + 1))
+                        oFilter.Caption = oFilter.Caption.Substring(0, nPromptStartPos) & Mid(oFilter.Caption, (nNewPromptStartPos + 1))
                     End If
 
                     nThisPos = (nFinishPos + Len("</PROMPT>"))
