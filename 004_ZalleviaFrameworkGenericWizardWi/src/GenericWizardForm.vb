@@ -160,7 +160,7 @@ Public Class GenericWizardForm
             _EntityName = EntityName
         Else
             Dim _n As Long = EntityID
-            _EntityName = CStr(_App.GetEntityName(_n))
+            _EntityName = _App.GetEntityName(_n)
         End If
 
 
@@ -416,7 +416,7 @@ Public Class GenericWizardForm
         Try
 
             'change the font on lblHidden to the control's font.
-            If lblHidden.Font.Name <> FontName OrElse lblHidden.Font.Size <> CType(FontSize, Single) OrElse _
+            If lblHidden.Font.Name <> FontName OrElse lblHidden.Font.Size <> FontSize OrElse _
                 lblHidden.Font.Bold <> Bold OrElse lblHidden.Font.Italic <> Italic Then
 
                 Dim oFont As Font
@@ -430,7 +430,7 @@ Public Class GenericWizardForm
                     eFontStyle = eFontStyle Or FontStyle.Italic
                 End If
 
-                oFont = New Font(FontName, CType(FontSize, Single), eFontStyle)
+                oFont = New Font(FontName, FontSize, eFontStyle)
                 lblHidden.Font = oFont
             End If
 
