@@ -159,8 +159,7 @@ Public Class GenericWizardForm
         If Not EntityName Is Nothing AndAlso EntityName.Trim.Length > 0 Then
             _EntityName = EntityName
         Else
-            Dim _n As Long = EntityID
-            _EntityName = _App.GetEntityName(_n)
+            _EntityName = _App.GetEntityName(EntityID)
         End If
 
 
@@ -419,7 +418,6 @@ Public Class GenericWizardForm
             If lblHidden.Font.Name <> FontName OrElse lblHidden.Font.Size <> FontSize OrElse _
                 lblHidden.Font.Bold <> Bold OrElse lblHidden.Font.Italic <> Italic Then
 
-                Dim oFont As Font
                 Dim eFontStyle As FontStyle
 
                 If Bold Then
@@ -430,8 +428,7 @@ Public Class GenericWizardForm
                     eFontStyle = eFontStyle Or FontStyle.Italic
                 End If
 
-                oFont = New Font(FontName, FontSize, eFontStyle)
-                lblHidden.Font = oFont
+                lblHidden.Font = New Font(FontName, FontSize, eFontStyle)
             End If
 
             'place text inthe lblhidden label so we can get size of the text
