@@ -41,7 +41,7 @@ Public Class GenericWizardForm
     Private _lRecordID As Long
     Private _GE As ZalleviaGenericEntityBase
     Private _App As ZalleviaApplication
-    Private _dk As DataServices.UserCredentials
+    Private _UserCredentials As DataServices.UserCredentials
     Private _dataaction As DataServices.DataAction
     Private _oWizard As Wizard
     Private _DataGE As ZalleviaGenericEntityBase
@@ -146,13 +146,13 @@ Public Class GenericWizardForm
                                          ByVal WizardID As Long, ByVal EntityID As Long, _
                                          Optional ByVal EntityName As String = "")
         _App = ApplicationObject
-        _dk = _App.UserCredentials
-        If Not IsNothing(WizMain) AndAlso Not IsNothing(_dk) Then
-            WizMain.DoLocalization(_dk)
+        _UserCredentials = _App.UserCredentials
+        If Not IsNothing(WizMain) AndAlso Not IsNothing(_UserCredentials) Then
+            WizMain.DoLocalization(_UserCredentials)
         End If
 
         m_sEntityBaseDatabase = _App.GetEntityBaseDatabase("Wizards")
-        _dataaction = New DataServices.DataAction(_dk)
+        _dataaction = New DataServices.DataAction(_UserCredentials)
         _GE = _App.GetEntityObject("Wizards", -1)
 
         ' An explicit entity name wins; otherwise the name is looked up from EntityID.
@@ -178,8 +178,8 @@ Public Class GenericWizardForm
             Dim dlg As New SelectRecordPage
 
             ' Populating the Wizard Name Based on the Name's Culture ID
-            If Not IsNothing(_dk) And _oWizard.NameCultureID > 0 Then
-                Dim sWizardTitle As String = CultureUtility.GetCultureLocal(_oWizard.NameCultureID, _dk.CultureID, _dk)
+            If Not IsNothing(_UserCredentials) And _oWizard.NameCultureID > 0 Then
+                Dim sWizardTitle As String = CultureUtility.GetCultureLocal(_oWizard.NameCultureID, _UserCredentials.CultureID, _UserCredentials)
                 If String.IsNullOrEmpty(sWizardTitle) Then
                     dlg.WizardTitle = _oWizard.Name
                 Else
@@ -682,10 +682,10 @@ Public Class GenericWizardForm
                                     ' other failure gets the invalid message.
                                     If Len(_DataGE.GetValue(strFieldName)) = 0 AndAlso _DataGE.Fields(strFieldName).IsRequired Then
                                         strMessage = _DataGE.Fields(strFieldName).DisplayNameWCulture & " " & CultureUtility.GetCultureLocal("ValueIsRequired", _
-                                            "Zallevia.Framework.WindowControls.MissingFields.ValueReq", _dk)
+                                            "Zallevia.Framework.WindowControls.MissingFields.ValueReq", _UserCredentials)
                                     Else
                                         strMessage = _DataGE.Fields(strFieldName).DisplayNameWCulture & " " & _
-                                            CultureUtility.GetCultureLocal("IsInvalid", "Zallevia.Framework.WindowControls.MissingFields.Invalid", _dk)
+                                            CultureUtility.GetCultureLocal("IsInvalid", "Zallevia.Framework.WindowControls.MissingFields.Invalid", _UserCredentials)
                                     End If
 
                                     ' Messages are joined one per line, with no break before
@@ -698,9 +698,9 @@ Public Class GenericWizardForm
 
                     If Len(strValidationMsg) > 0 Then
                         Dim strMessage As String
-                        Dim strValidationMsgParam As String = CultureUtility.GetCultureLocal("StrZallevia", "Generic Wizard", _dk)
+                        Dim strValidationMsgParam As String = CultureUtility.GetCultureLocal("StrZallevia", "Generic Wizard", _UserCredentials)
                         strMessage = String.Format(CultureUtility.GetCultureLocal("FieldValidationMsgUI", _
-                            "Zallevia.Framework.WindowsControls.MissingFields.ParamUI{0}", _dk), strValidationMsg)
+                            "Zallevia.Framework.WindowsControls.MissingFields.ParamUI{0}", _UserCredentials), strValidationMsg)
                         ZalleviaMessageBox.ShowMsgBox(strMessage, MsgBoxStyle.Exclamation, strValidationMsgParam)
 
                         ' Re-show the current page so the user can correct the fields.
@@ -911,7 +911,7 @@ Public Class GenericWizardForm
                 bDisplayEntity = True
             Case ResultCode.InternalError
                 ZalleviaMessageBox.CultureMsgBox("WizardProcessingErrorUI", "An error occurred while processing this wizard step." & vbCrLf & vbCrLf & Result.UserMessage, _
-                                               _dk, MsgBoxStyle.Information, "Generic Wizard", "StrZallevia")
+                                               _UserCredentials, MsgBoxStyle.Information, "Generic Wizard", "StrZallevia")
 
 
         End Select
@@ -940,7 +940,7 @@ Public Class GenericWizardForm
             ' make sure we don't close the form, simulate clicking Next
 
             If _oWizard.AskUserToRepeat AndAlso MsgBoxResult.Yes = _
-               ZalleviaMessageBox.CultureMsgBox("StepListIncorrectMsgUI", "Zallevia.Framework.BaseStrings.StepListIncorrectMsg", _dk, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Generic Wizard", "StrZallevia") Then
+               ZalleviaMessageBox.CultureMsgBox("StepListIncorrectMsgUI", "Zallevia.Framework.BaseStrings.StepListIncorrectMsg", _UserCredentials, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Generic Wizard", "StrZallevia") Then
                 _SelectedIDs = Nothing ''to force re-selection
                 If _oWizard.AllowModify Then
                     Dim dlg As New SelectRecordPage
@@ -1177,9 +1177,9 @@ Public Class GenericWizardForm
             ' HandleResultFinishWizard rebuilds the panels but leaves the list as it is.
             If _oWizard.ShowStepList And bFadeInFirstPage Then
 
-                If Not IsNothing(_dk) AndAlso Not IsNothing(wp.DisplayCultureString) AndAlso wp.DisplayCultureString > 0 Then
+                If Not IsNothing(_UserCredentials) AndAlso Not IsNothing(wp.DisplayCultureString) AndAlso wp.DisplayCultureString > 0 Then
 
-                    sCultureValue = CultureUtility.GetCultureLocal(wp.DisplayCultureString, _dk.CultureID, _dk)
+                    sCultureValue = CultureUtility.GetCultureLocal(wp.DisplayCultureString, _UserCredentials.CultureID, _UserCredentials)
 
                     If String.IsNullOrEmpty(sCultureValue) Then
                         StepList1.AddItem(wp.Name)
@@ -1266,8 +1266,8 @@ Public Class GenericWizardForm
         WizMain.CurrentStep = 0
 
         ' setup the form caption from the wizard object if it exists
-        If Not IsNothing(_dk) AndAlso Wizard.NameCultureID > 0 Then
-            Me.Text = CultureUtility.GetCultureLocal(Wizard.NameCultureID, _dk.CultureID, _dk)
+        If Not IsNothing(_UserCredentials) AndAlso Wizard.NameCultureID > 0 Then
+            Me.Text = CultureUtility.GetCultureLocal(Wizard.NameCultureID, _UserCredentials.CultureID, _UserCredentials)
 
             If String.IsNullOrEmpty(Me.Text) Then
                 Me.Text = Wizard.Name
@@ -1296,7 +1296,7 @@ Public Class GenericWizardForm
                 Else
                     ' Confirming sets _CancelOk, which both HandleClosing and the CancelWizard
                     ' result check.
-                    If MsgBoxResult.Ok = ZalleviaMessageBox.CultureMsgBox("RecordAsNotCompleteUI", "Zallevia.Framework.BaseStrings.RecordAsNotComplete", Me._dk, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Generic Wizard", "StrZallevia") Then
+                    If MsgBoxResult.Ok = ZalleviaMessageBox.CultureMsgBox("RecordAsNotCompleteUI", "Zallevia.Framework.BaseStrings.RecordAsNotComplete", Me._UserCredentials, MsgBoxStyle.OkCancel Or MsgBoxStyle.Question, "Generic Wizard", "StrZallevia") Then
                         Me._CancelOk = True
                         Cancel = True
                     Else
