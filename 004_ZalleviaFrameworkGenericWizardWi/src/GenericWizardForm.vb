@@ -1154,7 +1154,7 @@ Public Class GenericWizardForm
     ''' Builds one panel with a form template layout for each wizard page, in page order, so a
     ''' page's step number is its index in Pages.
     ''' </summary>
-    Private Sub SetupWizardSteps(ByVal bFadeInFirstPage As Boolean)
+    Private Sub SetupWizardSteps(ByVal bFillStepList As Boolean)
 
         Dim i As Integer = 0
 
@@ -1175,7 +1175,7 @@ Public Class GenericWizardForm
 
             ' Step list entries are added only on the first setup, from Load. A rerun from
             ' HandleResultFinishWizard rebuilds the panels but leaves the list as it is.
-            If _oWizard.ShowStepList And bFadeInFirstPage Then
+            If _oWizard.ShowStepList And bFillStepList Then
 
                 If Not IsNothing(_UserCredentials) AndAlso Not IsNothing(wp.DisplayCultureString) AndAlso wp.DisplayCultureString > 0 Then
 
