@@ -502,7 +502,7 @@ Public Class GenericWizardForm
     ''' Set when the user cancels record reselection, so the later cancel asks for no
     ''' confirmation.
     ''' </summary>
-    Private _bVerifyCancel As Boolean = False
+    Private _bCancelDecided As Boolean = False
     ''' <summary>
     ''' Only when this is True may the form close and a CancelWizard result pass on to WizMain.
     ''' </summary>
@@ -950,7 +950,7 @@ Public Class GenericWizardForm
                     If Not dlg.IsOk Then
                         ' Marks the cancel as already decided, so HandleMessageAction lets the
                         ' close go ahead without asking again.
-                        _bVerifyCancel = True
+                        _bCancelDecided = True
                         Me.Close()
                         Exit Sub
                     Else
@@ -1282,7 +1282,7 @@ Public Class GenericWizardForm
 
     ''' <summary>
     ''' Raised by the processor while it handles a page event. For MoveCancel it decides whether
-    ''' the close may go ahead by setting _CancelOk. When _bVerifyCancel is set, the user has
+    ''' the close may go ahead by setting _CancelOk. When _bCancelDecided is set, the user has
     ''' already declined record reselection, so no confirmation is asked.
     ''' </summary>
     Private Sub HandleMessageAction(ByVal pmt As WizardPage.PageMovementType, ByRef Cancel As Boolean) Handles m_oProcessor.ProcessGUIEvent
@@ -1290,7 +1290,7 @@ Public Class GenericWizardForm
         Select Case pmt
             Case WizardPage.PageMovementType.Cancel
                 'If the flag is clear, confirm the cancel action from the end user
-                If Me._bVerifyCancel Then
+                If Me._bCancelDecided Then
                     Me._CancelOk = True
                     Cancel = False
                 Else
