@@ -50,7 +50,7 @@ Public Class GenericWizardForm
     ''' Set when the record picker is cancelled in ConfigAndShow; HandleClosing then skips the
     ''' cancel path.
     ''' </summary>
-    Private _bHandlePageResultCancel As Boolean = False
+    Private _bRecordPickerCancelled As Boolean = False
     Private _evFire As ZalleviaEventFire
     Private m_oFTHost As IZalleviaFormTemplateHost
     Private WithEvents m_oProcessor As WizardProcessor
@@ -199,7 +199,7 @@ Public Class GenericWizardForm
             If Not dlg.IsOk Then
                 ' Cancelling the picker closes the form before any pages are built or the
                 ' processor is created.
-                _bHandlePageResultCancel = True
+                _bRecordPickerCancelled = True
                 Close()
                 Exit Sub
             Else
@@ -514,9 +514,9 @@ Public Class GenericWizardForm
     ''' </summary>
     Private Sub HandleClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         If Not _CancelOk AndAlso e.CloseReason = Windows.Forms.CloseReason.UserClosing Then
-            ' When _bHandlePageResultCancel is set, the cancel path is skipped, but the
+            ' When _bRecordPickerCancelled is set, the cancel path is skipped, but the
             ' _CancelOk check below still decides whether the form closes.
-            If Not _bHandlePageResultCancel Then 'Closing as a result of handlepageresultcancel
+            If Not _bRecordPickerCancelled Then 'Closing as a result of the cancelled record picker
                 WizMain.DoCancel()
             End If
 
