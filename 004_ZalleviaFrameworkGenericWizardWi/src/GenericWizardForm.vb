@@ -299,12 +299,12 @@ Public Class GenericWizardForm
     ''' </summary>
     Private Sub SetupPictureBoxSize(Optional ByVal pageID As Integer = 0)
         Dim nPictureHeight As Integer = 0, nMainWidth As Integer = 0
-        Dim _height As Integer = _oWizard.Height
+        Dim nFormHeight As Integer = _oWizard.Height
         ' Without a metadata height, the current form height is used.
-        If _height <= 0 Then _height = Me.Height
+        If nFormHeight <= 0 Then nFormHeight = Me.Height
 
         'Get the available height out of the total form height
-        nPictureHeight = _height - WizMain.Height
+        nPictureHeight = nFormHeight - WizMain.Height
         'Account for form border
         nPictureHeight -= 20
 
@@ -409,7 +409,7 @@ Public Class GenericWizardForm
                                             Optional ByVal Bold As Boolean = False, _
                                             Optional ByVal Italic As Boolean = False) As Integer
 
-        Dim nFontWidth As Integer
+        Dim nTextWidth As Integer
         ' The label font is replaced only when the name, size, bold or italic differ from the
         ' request.
         Try
@@ -436,13 +436,13 @@ Public Class GenericWizardForm
 
             ' lblHidden is AutoSize and invisible, so its Width follows the text without
             ' showing it.
-            nFontWidth = lblHidden.Width
+            nTextWidth = lblHidden.Width
         Catch ex As Exception
             ExceptionManager.Publish(ex)
             ' Any failure is published and measured as 0 wide.
-            nFontWidth = 0
+            nTextWidth = 0
         End Try
-        Return nFontWidth
+        Return nTextWidth
 
     End Function
 
@@ -698,10 +698,10 @@ Public Class GenericWizardForm
 
                     If Len(strValidationMsg) > 0 Then
                         Dim strMessage As String
-                        Dim strValidationMsgParam As String = CultureUtility.GetCultureLocal("StrZallevia", "Generic Wizard", _UserCredentials)
+                        Dim strCaption As String = CultureUtility.GetCultureLocal("StrZallevia", "Generic Wizard", _UserCredentials)
                         strMessage = String.Format(CultureUtility.GetCultureLocal("FieldValidationMsgUI", _
                             "Zallevia.Framework.WindowsControls.MissingFields.ParamUI{0}", _UserCredentials), strValidationMsg)
-                        ZalleviaMessageBox.ShowMsgBox(strMessage, MsgBoxStyle.Exclamation, strValidationMsgParam)
+                        ZalleviaMessageBox.ShowMsgBox(strMessage, MsgBoxStyle.Exclamation, strCaption)
 
                         ' Re-show the current page so the user can correct the fields.
                         SetCurrentStep(WizMain.CurrentStep)
@@ -1146,8 +1146,8 @@ Public Class GenericWizardForm
 
     Protected Overridable Sub HandleWizard_HelpClicked() Handles WizMain.HelpClicked
         ' Help has nothing to cancel, so the Cancel result is discarded.
-        Dim b As Boolean = False
-        HandleEvent(WizardPage.PageMovementType.Help, b)
+        Dim bCancel As Boolean = False
+        HandleEvent(WizardPage.PageMovementType.Help, bCancel)
     End Sub
 
     ''' <summary>
