@@ -293,11 +293,11 @@ Public Class GenericWizardForm
     End Sub
 
     ''' <summary>
-    ''' pageID is a step index. The image height is the form height less WizMain and 20 px of
+    ''' stepNumber is a step index. The image height is the form height less WizMain and 20 px of
     ''' border, less the step list height when the list is shown, capped at 250. For example,
     ''' 400 - 32 - 20 - 111 = 237.
     ''' </summary>
-    Private Sub SetupPictureBoxSize(Optional ByVal pageID As Integer = 0)
+    Private Sub SetupPictureBoxSize(Optional ByVal stepNumber As Integer = 0)
         Dim nPictureHeight As Integer = 0, nMainWidth As Integer = 0
         Dim nFormHeight As Integer = _oWizard.Height
         ' Without a metadata height, the current form height is used.
@@ -335,7 +335,7 @@ Public Class GenericWizardForm
                     StepList1.Top = nPictureHeight + 10
                 End If
             ElseIf _oWizard.ImageDisplayMode = Wizard.WizardImageDisplayMode.FirstPageOnly AndAlso _
-                pageID <= 0 Then
+                stepNumber <= 0 Then
                 GWPictureBox.Visible = True
                 GWPictureBox.Image = _oWizard.WizardImageObject
                 GWPictureBox.Height = nPictureHeight
@@ -827,7 +827,7 @@ Public Class GenericWizardForm
         WizMain.CurrentStep = StepNum
         StepList1.SelectedIndex = WizMain.CurrentStep
         ftLayoutTemp.Focus()
-        ' The step index is passed as pageID, so DisplayOnlyOnFirstPage shows the image only
+        ' The step index is passed as stepNumber, so DisplayOnlyOnFirstPage shows the image only
         ' on step 0.
         SetupPictureBoxSize(WizMain.CurrentStep)
         ftLayoutTemp = Nothing
