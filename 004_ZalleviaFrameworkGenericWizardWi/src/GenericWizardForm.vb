@@ -827,7 +827,7 @@ Public Class GenericWizardForm
         WizMain.CurrentStep = StepNum
         StepList1.SelectedIndex = WizMain.CurrentStep
         ftLayoutTemp.Focus()
-        ' The step index is passed as stepNumber, so DisplayOnlyOnFirstPage shows the image only
+        ' The step index is passed as stepNumber, so FirstPageOnly shows the image only
         ' on step 0.
         SetupPictureBoxSize(WizMain.CurrentStep)
         ftLayoutTemp = Nothing
@@ -897,7 +897,7 @@ Public Class GenericWizardForm
 
             Case ResultCode.FinishWizard
                 HandleResultFinishWizard(Result, MovementType, Cancel)
-            ' FinishWizardAndDisplay and FinishWizardAndStay differ from FinishWizard only in
+            ' FinishWizardAndDisplayEntityRecord and FinishWizardAndDisplayUserMessage differ from FinishWizard only in
             ' forcing the entity display or the user message.
             Case ResultCode.FinishWizardAndDisplayEntityRecord
                 HandleResultFinishWizard(Result, MovementType, Cancel)
@@ -919,7 +919,7 @@ Public Class GenericWizardForm
         ' now check to see if we need to do anything else
         If bDisplayUserMsg Then
             ' A user message takes precedence: when both flags are set, the entity record is
-            ' not displayed. So FinishWizardAndStay never displays the record.
+            ' not displayed.
             HandleDisplayUserMessage(Result, MovementType, Cancel)
         ElseIf bDisplayEntity Then
             HandleDisplayEntityRecord(Result)
