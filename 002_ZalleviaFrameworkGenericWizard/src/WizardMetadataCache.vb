@@ -192,36 +192,36 @@ Public Class WizardMetadataCache
 
 #Region "Load Datatables Helper Functions"
     Protected Overridable Sub LoadWizardData(Optional ByVal RefreshDatabase As Boolean = True)
-        Dim sDB As String
+        Dim sProcedure As String
         Try
             SyncLock m_LockObject
                 ' The result is db..spGetWizardMetadata on the database that holds the "Wizards"
                 ' entity, using the default schema.
-                sDB = Application.GetEntityBaseDatabase("Wizards") & "..spGetWizardMetadata"
+                sProcedure = Application.GetEntityBaseDatabase("Wizards") & "..spGetWizardMetadata"
                 If RefreshDatabase Then
                     ' Result sets arrive in fixed order: 0 wizards, 1 pages, 2 process flows, 3
                     ' message box button actions. The table properties above find them only by the
                     ' names set here.
-                    m_oDataSet = DataAction.GetDataSet(sDB, IZalleviaDataAction.DSLCacheSetting.RefreshCache)
+                    m_oDataSet = DataAction.GetDataSet(sProcedure, IZalleviaDataAction.DSLCacheSetting.RefreshCache)
                     m_oDataSet.Tables(0).TableName = "Wizards"
-                    Dim pk As DataColumn() = New DataColumn(1) {}
-                    Dim pk2 As DataColumn() = New DataColumn(1) {}
-                    Dim pk3 As DataColumn() = New DataColumn(1) {}
-                    Dim pk4 As DataColumn() = New DataColumn(1) {}
+                    Dim pkWizards As DataColumn() = New DataColumn(1) {}
+                    Dim pkPages As DataColumn() = New DataColumn(1) {}
+                    Dim pkProcessFlows As DataColumn() = New DataColumn(1) {}
+                    Dim pkButtonActions As DataColumn() = New DataColumn(1) {}
                     ' The primary key on ID is what lets Rows.Find in GetWizardInstance work.
-                    pk(0) = m_oDataSet.Tables(0).Columns("ID")
-                    m_oDataSet.Tables(0).PrimaryKey = pk
-                    pk2(0) = m_oDataSet.Tables(1).Columns("ID")
+                    pkWizards(0) = m_oDataSet.Tables(0).Columns("ID")
+                    m_oDataSet.Tables(0).PrimaryKey = pkWizards
+                    pkPages(0) = m_oDataSet.Tables(1).Columns("ID")
                     m_oDataSet.Tables(1).TableName = "Wizard Pages"
-                    m_oDataSet.Tables(1).PrimaryKey = pk2
-                    pk3(0) = m_oDataSet.Tables(2).Columns("ID")
+                    m_oDataSet.Tables(1).PrimaryKey = pkPages
+                    pkProcessFlows(0) = m_oDataSet.Tables(2).Columns("ID")
                     m_oDataSet.Tables(2).TableName = "Wizard Page Process Flows"
                     If Not m_oDataSet.Tables(3) Is Nothing Then
-                        pk4(0) = m_oDataSet.Tables(3).Columns("ID")
+                        pkButtonActions(0) = m_oDataSet.Tables(3).Columns("ID")
                         m_oDataSet.Tables(3).TableName = "Wizard Page Message Box Button Actions"
                     End If
                 Else
-                    m_oDataSet = DataAction.GetDataSet(sDB, IZalleviaDataAction.DSLCacheSetting.UseCache)
+                    m_oDataSet = DataAction.GetDataSet(sProcedure, IZalleviaDataAction.DSLCacheSetting.UseCache)
                 End If
             End SyncLock
         Catch ex As Exception
