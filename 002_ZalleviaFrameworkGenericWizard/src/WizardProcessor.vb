@@ -744,7 +744,7 @@ Public Class WizardProcessor
 		' logic instead of doing most or all of these tasks in client GUI code or in multiple process flow logic steps
 
 		Dim ctx As ZalleviaContext
-		Dim result2 As ProcessFlowResult
+		Dim flowResult As ProcessFlowResult
 		Dim itemid As Object()
 		Dim i As Integer
 
@@ -773,19 +773,19 @@ Public Class WizardProcessor
 			If Not IsNothing(SelectedRecordIDs) Then
 				ctx.Properties.AddProperty("SelectedRecordIDs", itemid)
 			End If
-			result2 = ProcessFlowEngine.ExecuteProcessFlow(Me.Application, ProcessFlowID, Nothing, ctx, True)
+			flowResult = ProcessFlowEngine.ExecuteProcessFlow(Me.Application, ProcessFlowID, Nothing, ctx, True)
 			' Or and OrElse share precedence and group left to right, so this reads (IsSuccess Or
 			' no result code) OrElse empty result code. Only a failed flow that also returns a
 			' non-empty result code takes the error branch.
-			If result2.IsSuccess Or IsNothing(result2.ResultCode) OrElse result2.ResultCode.ToString.Length <= 0 Then
+			If flowResult.IsSuccess Or IsNothing(flowResult.ResultCode) OrElse flowResult.ResultCode.ToString.Length <= 0 Then
 				' updated the code to be happy with success or no result code
 				' with success, these results can be optional in the case of success only
-				If Not result2.UserErrorMessage Is Nothing AndAlso result2.UserErrorMessage.Length > 0 Then
+				If Not flowResult.UserErrorMessage Is Nothing AndAlso flowResult.UserErrorMessage.Length > 0 Then
 					' On success the message replaces any earlier UserMessage rather than
 					' appending to it, and UserErrorMessage wins over ErrorMessage.
-					Result.UserMessage = result2.UserErrorMessage
-				ElseIf Not result2.ErrorMessage Is Nothing AndAlso result2.ErrorMessage.Length > 0 Then
-					Result.UserMessage = result2.ErrorMessage
+					Result.UserMessage = flowResult.UserErrorMessage
+				ElseIf Not flowResult.ErrorMessage Is Nothing AndAlso flowResult.ErrorMessage.Length > 0 Then
+					Result.UserMessage = flowResult.ErrorMessage
 				End If
 				Return True
 			Else
@@ -793,11 +793,11 @@ Public Class WizardProcessor
 				Result.Result = ResultCode.InternalError
 				' On failure the text is appended, so messages set earlier by the flow stay in
 				' front.
-				Result.UserMessage &= "Process flow returns failure status message. Process flow returns result code: " & result2.ResultCode
-				If Not result2.UserErrorMessage Is Nothing AndAlso result2.UserErrorMessage.Length > 0 Then
-					Result.UserMessage &= (vbCrLf & result2.UserErrorMessage)
-				ElseIf Not result2.ErrorMessage Is Nothing AndAlso result2.ErrorMessage.Length > 0 Then
-					Result.UserMessage &= (vbCrLf & result2.ErrorMessage)
+				Result.UserMessage &= "Process flow returns failure status message. Process flow returns result code: " & flowResult.ResultCode
+				If Not flowResult.UserErrorMessage Is Nothing AndAlso flowResult.UserErrorMessage.Length > 0 Then
+					Result.UserMessage &= (vbCrLf & flowResult.UserErrorMessage)
+				ElseIf Not flowResult.ErrorMessage Is Nothing AndAlso flowResult.ErrorMessage.Length > 0 Then
+					Result.UserMessage &= (vbCrLf & flowResult.ErrorMessage)
 				End If
 				Return False
 			End If
@@ -836,7 +836,7 @@ Public Class WizardProcessor
 			' client can actually substitue running one single process and moving all these operations inside this process flow
 			' logic instead of doing most or all of these tasks in client GUI code or in multiple process flow logic steps
 			Dim ctx As New ZalleviaContext
-			Dim result2 As ProcessFlowResult
+			Dim flowResult As ProcessFlowResult
 			ctx.Properties.AddProperty("GE", GE)
 			ctx.Properties.AddProperty("Application", Me.Application)
 			ctx.Properties.AddProperty("DataAction", DataAction)
@@ -850,10 +850,10 @@ Public Class WizardProcessor
 				' fields are copied back afterwards.
 				ctx.Properties.AddProperty("SelectedRecordIDs", SelectedRecordIDs)
 			End If
-			result2 = ProcessFlowEngine.ExecuteProcessFlow(Me.Application, ProcessFlowID, Nothing, ctx, True)
-			Result.ErrorMessage = result2.ErrorMessage
-			Result.IsSuccess = result2.IsSuccess
-			Result.UserErrorMessage = result2.UserErrorMessage
+			flowResult = ProcessFlowEngine.ExecuteProcessFlow(Me.Application, ProcessFlowID, Nothing, ctx, True)
+			Result.ErrorMessage = flowResult.ErrorMessage
+			Result.IsSuccess = flowResult.IsSuccess
+			Result.UserErrorMessage = flowResult.UserErrorMessage
 
 		Catch ex As Exception
 			ExceptionManager.Publish(ex)
