@@ -115,15 +115,15 @@ Public Class WizardPageProcessFlow
             ' Cached after the first build. An empty result triggers a new query on every
             ' call.
             If mcolMessageBoxActions Is Nothing OrElse mcolMessageBoxActions.Count <= 0 Then
-                Dim oRow As DataRow, oActions As WizardPageProcessFlowMessageBoxButtonAction, sql As String
+                Dim oRow As DataRow, oAction As WizardPageProcessFlowMessageBoxButtonAction, sql As String
 
                 sql = "WizardPageProcessFlowID=" & ID
 
 
                 mcolMessageBoxActions = New List(Of WizardPageProcessFlowMessageBoxButtonAction)
                 For Each oRow In Page.Wizard.CacheInstance.WizardPageMessageBoxButtonActionTable.Select(sql)
-                    oActions = New WizardPageProcessFlowMessageBoxButtonAction(oRow, Me)
-                    mcolMessageBoxActions.Add(oActions)
+                    oAction = New WizardPageProcessFlowMessageBoxButtonAction(oRow, Me)
+                    mcolMessageBoxActions.Add(oAction)
                 Next
             End If
             Return mcolMessageBoxActions
