@@ -67,8 +67,7 @@ Public Class SetWizardResult
                     oWizardResult.UserMessageParameters.MessageBoxIcon = CType([Enum].Parse(GetType(UserMessageBoxIcon), Convert.ToString(Properties("UserMessage.MessageBoxIcon"))), UserMessageBoxIcon)
                 End If
                 If Properties.GetProperty("DisplayEntityRecord") IsNot Nothing Then
-                    Dim bDisplayEntityRecord As Boolean = Convert.ToBoolean(Properties.GetProperty("DisplayEntityRecord"))
-                    oWizardResult.DisplayEntityRecord = bDisplayEntityRecord
+                    oWizardResult.DisplayEntityRecord = Convert.ToBoolean(Properties.GetProperty("DisplayEntityRecord"))
                     oWizardResult.DisplayEntityRecordParameters.Entity = Convert.ToString(Properties.GetProperty("DisplayEntityRecord.Entity"))
                     ' A non-numeric or missing RecordID leaves the previous value, 0 by default.
                     If IsNumeric(Properties.GetProperty("DisplayEntityRecord.RecordID")) Then

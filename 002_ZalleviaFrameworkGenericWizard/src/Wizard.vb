@@ -296,8 +296,7 @@ Public Class Wizard
   Public Overridable ReadOnly Property WizardImageObject() As Image
     Get
       If IsDBNull(_wizardDataRow("WizardImage")) = False AndAlso _wizardDataRow("WizardImage").ToString.Length > 0 Then
-        Dim bmp As New Bitmap(CacheInstance.ObjectRepository.RetrieveObjectByName(CStr(_wizardDataRow("WizardImage"))))
-        Return bmp
+        Return New Bitmap(CacheInstance.ObjectRepository.RetrieveObjectByName(CStr(_wizardDataRow("WizardImage"))))
       End If
       Return Nothing
     End Get
