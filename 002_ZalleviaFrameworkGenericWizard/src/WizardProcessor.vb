@@ -94,7 +94,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		HandleMessageBoxButtonClickEx(WizardID, CurrentPageCode, GE, Type, Button, Result, AllowGUI, CType(-1, Long), itemprompt, itemids)
+		HandleMessageBoxButtonClickEx(WizardID, CurrentPageCode, GE, Type, Button, Result, AllowGUI, -1, itemprompt, itemids)
 
 	End Sub
 	''' <summary>
@@ -283,7 +283,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		Return HandlePageChangeEx(CurrentPage, GE, Type, Result, AllowGUI, CType(-1, Long), itemprompt, itemids)
+		Return HandlePageChangeEx(CurrentPage, GE, Type, Result, AllowGUI, -1, itemprompt, itemids)
 
 	End Function
 
@@ -514,7 +514,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		Return ExecuteFinishWizardPageMetaDataEx(WizardPage, Type, GE, GoToPage, CType(-1, Long), itemprompt, itemids)
+		Return ExecuteFinishWizardPageMetaDataEx(WizardPage, Type, GE, GoToPage, -1, itemprompt, itemids)
 
 	End Function
 	Protected Overridable Function ExecuteFinishWizardPageMetaDataEx(ByVal WizardPage As WizardPage, ByVal Type As WizardPage.PageMovementType, ByVal GE As ZalleviaGenericEntityBase, ByRef GoToPage As WizardPage, ByVal ViewID As Long, ByVal PromptData() As String, ByVal SelectedRecordIDs() As Long) As WizardPageResult
@@ -733,7 +733,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		Return RunProcessFlowEx(Wizard, GE, Result, ProcessFlowID, CType(-1, Long), itemprompt, itemids)
+		Return RunProcessFlowEx(Wizard, GE, Result, ProcessFlowID, -1, itemprompt, itemids)
 
 	End Function
 	Protected Overridable Function RunProcessFlowEx(ByVal Wizard As Wizard, ByVal GE As ZalleviaGenericEntityBase, ByVal Result As WizardPageResult, ByVal ProcessFlowID As Long, ByVal ViewID As Long, ByVal PromptData() As String, ByVal SelectedRecordIDs() As Long) As Boolean
@@ -777,7 +777,7 @@ Public Class WizardProcessor
 			' Or and OrElse share precedence and group left to right, so this reads (IsSuccess Or
 			' no result code) OrElse empty result code. Only a failed flow that also returns a
 			' non-empty result code takes the error branch.
-			If flowResult.IsSuccess Or IsNothing(flowResult.ResultCode) OrElse flowResult.ResultCode.ToString.Length <= 0 Then
+			If flowResult.IsSuccess Or IsNothing(flowResult.ResultCode) OrElse flowResult.ResultCode.Length <= 0 Then
 				' updated the code to be happy with success or no result code
 				' with success, these results can be optional in the case of success only
 				If Not flowResult.UserErrorMessage Is Nothing AndAlso flowResult.UserErrorMessage.Length > 0 Then
@@ -824,7 +824,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		Me.RunProcessFlowEx(Wizard, GE, Result, ProcessFlowID, CType(-1, Long), itemprompt, itemids)
+		Me.RunProcessFlowEx(Wizard, GE, Result, ProcessFlowID, -1, itemprompt, itemids)
 
 	End Sub
 	Protected Overridable Sub RunProcessFlowEx(ByVal Wizard As Wizard, ByVal GE As ZalleviaGenericEntityBase, ByVal Result As ProcessFlowResult, ByVal ProcessFlowID As Long, ByVal ViewID As Long, ByVal PromptData() As String, ByVal SelectedRecordIDs() As Long)
@@ -910,7 +910,7 @@ Public Class WizardProcessor
 			Next
 		End If
 
-		Return RunPageLevelProcessFlowEx(WizardPage, ProcessFlow, GE, GoToPage, CType(-1, Long), itemprompt, itemids)
+		Return RunPageLevelProcessFlowEx(WizardPage, ProcessFlow, GE, GoToPage, -1, itemprompt, itemids)
 
 	End Function
 	Public Overridable Function RunPageLevelProcessFlowEx(ByVal WizardPage As WizardPage, ByVal ProcessFlow As WizardPageProcessFlow, ByVal GE As ZalleviaGenericEntityBase, ByRef GoToPage As WizardPage, ByVal ViewID As Long, ByVal PromptData() As String, ByVal SelectedRecordIDs() As Long) As WizardPageResult
