@@ -25,11 +25,11 @@ Partial Public Class EntityListView
 
 #Region "Class Level Variables"
     ' SplitSqlParts (.6) finds the clauses of the view SQL with these: select, from, where, order by, brackets.
-    Private Const KeyColumnRegex As String = "\bSELECT\b"
-    Private Const HiddenColumnRegex As String = "\bFROM\b"
-    Private Const DuplicateFieldNameColumnRegex As String = "\bWHERE\b"
-    Private Const PreviewColumnRegex As String = "\bORDER\s+BY\b"
-    Private Const EnableSortColumnRegex As String = "[()]"
+    Private Const SelectClausePattern As String = "\bSELECT\b"
+    Private Const FromClausePattern As String = "\bFROM\b"
+    Private Const WhereClausePattern As String = "\bWHERE\b"
+    Private Const OrderByClausePattern As String = "\bORDER\s+BY\b"
+    Private Const BracketPattern As String = "[()]"
     Private _isDataLoaded As Boolean = True
     Private _isDataRefreshing As Boolean = True
     Private _columnResizing As Boolean = False
@@ -212,26 +212,26 @@ Partial Public Class EntityListView
         ELVContextMenu.MenuItems.Add(m_mnuFindNext)
 
         ' Compile UI regex only once
-        If _firstRegex Is Nothing Then
+        If _selectRegex Is Nothing Then
             ' These fields are Shared, so only the first instance compiles the patterns and
             ' every later instance reuses them. Compiled makes construction slower and
             ' matching faster. Pattern values are read only at that first construction.
-            _firstRegex = New Regex(KeyColumnRegex, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+            _selectRegex = New Regex(SelectClausePattern, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
         End If
-        If _dateRegex Is Nothing Then
-            ' _dateRegex holds the HiddenColumnRegex pattern.
-            _dateRegex = New Regex(HiddenColumnRegex, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+        If _fromRegex Is Nothing Then
+            ' _fromRegex holds the FromClausePattern pattern.
+            _fromRegex = New Regex(FromClausePattern, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
         End If
-        If _currencyRegex Is Nothing Then
-            ' _currencyRegex holds the DuplicateFieldNameColumnRegex pattern.
-            _currencyRegex = New Regex(DuplicateFieldNameColumnRegex, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+        If _whereRegex Is Nothing Then
+            ' _whereRegex holds the WhereClausePattern pattern.
+            _whereRegex = New Regex(WhereClausePattern, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
         End If
-        If _fourthRegex Is Nothing Then
-            _fourthRegex = New Regex(PreviewColumnRegex, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+        If _orderByRegex Is Nothing Then
+            _orderByRegex = New Regex(OrderByClausePattern, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
         End If
 
-        If _fifthRegex Is Nothing Then
-            _fifthRegex = New Regex(EnableSortColumnRegex, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
+        If _bracketRegex Is Nothing Then
+            _bracketRegex = New Regex(BracketPattern, RegexOptions.IgnoreCase Or RegexOptions.Compiled)
         End If
 
     End Sub

@@ -389,15 +389,15 @@ Partial Public Class EntityListView
 
         If _columnsSource Is Nothing OrElse _columnsSource.Length = 0 Then Throw New elvSQLSelectException(_columnsSource)
 
-        mcMatches = _firstRegex.Matches(_columnsSource)
+        mcMatches = _selectRegex.Matches(_columnsSource)
         If mcMatches.Count = 0 Then Throw New elvSQLSelectException(_columnsSource)
 
-        mcFromMatches = _dateRegex.Matches(_columnsSource)
-        mcOrderByMatches = _fourthRegex.Matches(_columnsSource)
-        mcWhereMatches = _currencyRegex.Matches(_columnsSource)
-        mcParenMatches = _fifthRegex.Matches(_columnsSource)
+        mcFromMatches = _fromRegex.Matches(_columnsSource)
+        mcOrderByMatches = _orderByRegex.Matches(_columnsSource)
+        mcWhereMatches = _whereRegex.Matches(_columnsSource)
+        mcParenMatches = _bracketRegex.Matches(_columnsSource)
 
-        ' With a single _firstRegex match there is no nesting check: the first from match and the
+        ' With a single _selectRegex match there is no nesting check: the first from match and the
         ' last order-by and where matches are taken as the clauses.
         If mcMatches.Count = 1 Then
             mt = mcMatches(0)
@@ -450,7 +450,7 @@ Partial Public Class EntityListView
             DictWhere = New SortedList
             For Each mt In mcParenMatches
                 If mt.Index > _firstVisibleRow Then
-                    ' Brackets are added first. Only _firstRegex matches check for an existing
+                    ' Brackets are added first. Only _selectRegex matches check for an existing
                     ' key; the later Add calls throw on a duplicate position, because
                     ' SortedList.Add rejects duplicate keys.
                     DictWhere.Add(mt.Index, _columnsSource.Substring(mt.Index, 1))

@@ -147,11 +147,11 @@ Partial Public Class EntityListView
     ''' until assigned, and a Regex instance can be used for matching from several threads at
     ''' once.
     ''' </summary>
-    Private Shared _firstRegex As Regex
-    Private Shared _dateRegex As Regex
-    Private Shared _currencyRegex As Regex
-    Private Shared _fourthRegex As Regex
-    Private Shared _fifthRegex As Regex
+    Private Shared _selectRegex As Regex
+    Private Shared _fromRegex As Regex
+    Private Shared _whereRegex As Regex
+    Private Shared _orderByRegex As Regex
+    Private Shared _bracketRegex As Regex
     Private _objectRepository As ZalleviaObjectRepository
     Private _captionLocked As Boolean
     Private _currencyType As CurrencyTypeData
