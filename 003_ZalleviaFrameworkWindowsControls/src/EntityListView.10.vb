@@ -355,7 +355,7 @@ SkipRecordID:
                 ' 320.
                 If _currentPage2 = 1 Then
                     If _pagingEnabled AndAlso rowIndex >= _pageRowCount Then
-                        Me._countQuery = ELVConstants.CountQueryPrefix & _countSelectPart & ELVConstants.ELVEmptyStr & _countFromPart & ELVConstants.ELVEmptyStr & _whereSql & ELVConstants.CountQuerySuffix
+                        Me._countQuery = ELVConstants.CountQueryPrefix & _selectSql & ELVConstants.ELVEmptyStr & _fromSql & ELVConstants.ELVEmptyStr & _whereSql & ELVConstants.CountQuerySuffix
 
                         objValue = GetDataAction().ExecuteScalar(ApplyReadUncommitted(_countQuery), IZalleviaDataAction.DSLCacheSetting.BypassCache)
                         ' A Nothing result counts as zero records.

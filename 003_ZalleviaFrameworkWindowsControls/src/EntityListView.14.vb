@@ -35,7 +35,7 @@ Partial Public Class EntityListView
 
             ' A positive _viewId is passed on as the record ID only while no extra filter SQL is
             ' set and the columns are not loaded. Otherwise -1 makes the view text be rebuilt from
-            ' _columnsSource.
+            ' _viewSql.
             RecordID = _viewId
             If RecordID > 0 Then
                 If (Not _extraFilterSql Is Nothing AndAlso _extraFilterSql <> "") OrElse _columnsLoaded Then
@@ -44,7 +44,7 @@ Partial Public Class EntityListView
             End If
 
             If RecordID = -1 Then
-                strTemp = _columnsSource
+                strTemp = _viewSql
                 ' Text from the first "INACTIVE" onward is dropped before keywords are searched.
                 ' All searches use the upper-cased copy, so they ignore case.
                 If InStr(1, strTemp.ToUpper, "INACTIVE") <> 0 Then strTemp = Mid(strTemp, 1, InStr(strTemp.ToUpper, "INACTIVE") - 1)
@@ -104,7 +104,7 @@ Partial Public Class EntityListView
                  _zalleviaApplication.GetEntityBaseView(EntityName) & Chr(32) & _
                 strTemp.Trim
             Else
-                strView = _columnsSource
+                strView = _viewSql
             End If
 
             Dim objEntityName As String

@@ -64,20 +64,20 @@ Partial Public Class EntityListView
                 Dim index1, index2 As Integer
 
                 ' Paged views rebuild the query from the stored count parts. When
-                ' _currentPage3 is above zero, _whereSql is taken to already hold a WHERE
+                ' _wherePosition is above zero, _whereSql is taken to already hold a WHERE
                 ' clause, so the ID list joins it with AND.
                 If Me.EnablePaging Then
                     ' VI 18697: Section rewritten.
-                    If Me._currentPage3 > 0 Then
+                    If Me._wherePosition > 0 Then
                         SQL = SQL.Insert(0, "AND ")
                     Else
                         SQL = SQL.Insert(0, "WHERE ")
                     End If
 
-                    ViewQuery = _countSelectPart & _countFromPart & _whereSql & SQL & _orderByClause
+                    ViewQuery = _selectSql & _fromSql & _whereSql & SQL & _orderByClause
                 Else
                     'VI 15198 add id to end of column
-                    ViewQuery = _columnsSource.ToLower
+                    ViewQuery = _viewSql.ToLower
                     SQL = SQL.Insert(0, "WHERE ")
                     index1 = ViewQuery.IndexOf("where")
                     index2 = ViewQuery.IndexOf("order by")
@@ -98,7 +98,7 @@ Partial Public Class EntityListView
                 End If
             Else
                 ' With nothing selected, the whole source query is exported unchanged.
-                ViewQuery = _columnsSource
+                ViewQuery = _viewSql
             End If
 
             ' The Query parameter is added only once and then overwritten, so the shared
@@ -148,8 +148,8 @@ Partial Public Class EntityListView
                 Else
                     Me.ExecuteView(Me._viewId, ForceRefresh)
                 End If
-            ElseIf Me._columnsSource <> "" Then
-                Me.ExecuteViewSQL(Me._columnsSource)
+            ElseIf Me._viewSql <> "" Then
+                Me.ExecuteViewSQL(Me._viewSql)
             Else
                 ZalleviaMessageBox.CultureMsgBox(cEntityListView2, cCannotRunViewNoIDOrSQL, Me.UserCredentials, MsgBoxStyle.OkOnly, "", "", Nothing)
             End If
@@ -314,9 +314,9 @@ Partial Public Class EntityListView
                                     ' restored again afterwards. The handler is removed
                                     ' straight after, so later loads are unaffected.
                                     _lastChangeId = _viewId
-                                    If _columnsSource <> "" Then
+                                    If _viewSql <> "" Then
                                         AddHandler BeforeLoad, AddressOf RestoreSavedViewId
-                                        ExecuteViewSQL(_columnsSource)
+                                        ExecuteViewSQL(_viewSql)
                                         RemoveHandler BeforeLoad, AddressOf RestoreSavedViewId
                                     End If
                                     _viewId = _lastChangeId
@@ -620,7 +620,7 @@ Partial Public Class EntityListView
             If _pagingEnabled AndAlso Me.TotalPages > 1 Then
 
                 'execute the sql
-                If Me._countFromPart.Contains(Me._baseView & cPeriod) OrElse Me._columnsSource.Contains(Me._baseView & cCloseBracket) Then
+                If Me._fromSql.Contains(Me._baseView & cPeriod) OrElse Me._viewSql.Contains(Me._baseView & cCloseBracket) Then
                     Me._orderByClause = "ORDER BY " & Me._baseDatabase & ".dbo." & Me._baseView & "." & szColumnName
                 Else
                     Me._orderByClause = "ORDER BY " & CStr(e.Col)
@@ -631,7 +631,7 @@ Partial Public Class EntityListView
                 Else
                     Me._orderByClause &= " asc"
                 End If
-                Me.ExecuteViewSQL(Me._countSelectPart, Me._countFromPart, Me._whereSql, Me._orderByClause)
+                Me.ExecuteViewSQL(Me._selectSql, Me._fromSql, Me._whereSql, Me._orderByClause)
             End If
         End If
 

@@ -101,20 +101,20 @@ Inherits System.Windows.Forms.UserControl
                         ' is then empty, so neither the database call nor the success message
                         ' happens.
                         If sel.SelectedList.Count > 0 Then
-                            strSqlExecCopyListID = _columnsSource
+                            strSqlExecCopyListID = _viewSql
                             ' The source is rewritten only when it has the first token and lacks
                             ' the second. lCopyID + 6 assumes the located token is six characters
                             ' long. Substring(0, lCopyID - 1) drops that token and also the one
                             ' character before it. If the token is at index 0, the prefix becomes
                             ' empty.
-                            If (_columnsSource.IndexOf(StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ")) >= 0) AndAlso (_columnsSource.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹ")) < 0) Then
-                                lCopyID = _columnsSource.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
+                            If (_viewSql.IndexOf(StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ")) >= 0) AndAlso (_viewSql.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹ")) < 0) Then
+                                lCopyID = _viewSql.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
                                 If lCopyID > 0 Then
-                                    strSqlExecCopyListID = _columnsSource.Substring(0, lCopyID - 1)
+                                    strSqlExecCopyListID = _viewSql.Substring(0, lCopyID - 1)
                                 Else
                                     strSqlExecCopyListID = ""
                                 End If
-                                strSqlExecCopyListID &= StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉᒚᒙᒙᒉᒹᒮᒻᒬᒮᒷᒽ") & _columnsSource.Substring(lCopyID + 6)
+                                strSqlExecCopyListID &= StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉᒚᒙᒙᒉᒹᒮᒻᒬᒮᒷᒽ") & _viewSql.Substring(lCopyID + 6)
                             End If
                             ' If the grid already shows the entity's name field, the name is read
                             ' from the source query. Otherwise a subquery against the entity's

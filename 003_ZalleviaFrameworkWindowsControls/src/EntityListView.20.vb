@@ -377,13 +377,13 @@ Partial Public Class EntityListView
                 ' Columns are cleared only when the ELVColumns text differs from the last one,
                 ' ignoring case, so reconfiguring with the same text keeps the existing
                 ' columns.
-                If (String.Compare(_columnsSource, strNewElvColumnsProperty, True) <> 0) Then
+                If (String.Compare(_viewSql, strNewElvColumnsProperty, True) <> 0) Then
                     Me.Columns.Clear()
                 End If
             End If
 
             ' This is stored for the comparison on the next configuration.
-            _columnsSource = strNewElvColumnsProperty
+            _viewSql = strNewElvColumnsProperty
         End If
         ApplySkin()
     End Sub

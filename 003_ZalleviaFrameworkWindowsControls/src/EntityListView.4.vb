@@ -57,7 +57,7 @@ Partial Public Class EntityListView
 
     Private _viewId As Long = -1
 
-    Private _columnsSource As String = String.Empty
+    Private _viewSql As String = String.Empty
 
 
     Private _allowSelection As Boolean = True

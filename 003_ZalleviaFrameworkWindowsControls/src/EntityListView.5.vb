@@ -203,10 +203,10 @@ Partial Public Class EntityListView
         Set(ByVal Value As String)
             ' Existing columns are discarded only when the SQL text really changes. The
             ' comparison ignores case.
-            If Me.Columns.Count > 0 AndAlso String.Compare(_columnsSource, Value, True) <> 0 Then
+            If Me.Columns.Count > 0 AndAlso String.Compare(_viewSql, Value, True) <> 0 Then
                 Me.Columns.Clear()
             End If
-            _columnsSource = Value
+            _viewSql = Value
             ' -1 marks this control as SQL-driven rather than view-driven. The field is
             ' written directly, so the ViewID setter's view lookup does not run.
             _viewId = -1
@@ -214,7 +214,7 @@ Partial Public Class EntityListView
             _columnsLoaded = False
         End Set
         Get
-            Return _columnsSource
+            Return _viewSql
         End Get
     End Property
 

@@ -277,8 +277,8 @@ Partial Public Class EntityListView
         pr = New Prompt(Me)
         pr.UserCredential = _userCredentials
         ' Prompts are resolved against the view SQL before any filter is added.
-        _columnsSource = pr.ProcessPrompts(vi.ViewSQL)
-        If _columnsSource Is "" Then
+        _viewSql = pr.ProcessPrompts(vi.ViewSQL)
+        If _viewSql Is "" Then
             ' user cancelled out of process
             Me.ApplyViewLayout(False)
             Exit Sub
@@ -297,12 +297,12 @@ Partial Public Class EntityListView
             ' single statement execute
             If FilterSQL IsNot Nothing AndAlso FilterSQL.Trim.Length > 0 Then
                 'get the filter info from the SQL statement
-                ss = New SQLStatement(_columnsSource, _dataAction)
+                ss = New SQLStatement(_viewSql, _dataAction)
                 'append the filter sql to the sql statement
                 ss.AppendFilterSQL(FilterSQL)
 
                 'copy the sql statement back to the grid
-                _columnsSource = ss.SQL
+                _viewSql = ss.SQL
             End If
         End If
 
@@ -382,20 +382,20 @@ Partial Public Class EntityListView
         Dim fieldMeta As EntityFieldMetaData
 
         ' Resets every position so values from an earlier parse cannot leak into this one.
-        _firstVisibleRow = 0
+        _selectPosition = 0
         _fromIndex = 0
-        _currentPage3 = 0
-        _currentColumn = 0
+        _wherePosition = 0
+        _orderByPosition = 0
 
-        If _columnsSource Is Nothing OrElse _columnsSource.Length = 0 Then Throw New elvSQLSelectException(_columnsSource)
+        If _viewSql Is Nothing OrElse _viewSql.Length = 0 Then Throw New elvSQLSelectException(_viewSql)
 
-        mcMatches = _selectRegex.Matches(_columnsSource)
-        If mcMatches.Count = 0 Then Throw New elvSQLSelectException(_columnsSource)
+        mcMatches = _selectRegex.Matches(_viewSql)
+        If mcMatches.Count = 0 Then Throw New elvSQLSelectException(_viewSql)
 
-        mcFromMatches = _fromRegex.Matches(_columnsSource)
-        mcOrderByMatches = _orderByRegex.Matches(_columnsSource)
-        mcWhereMatches = _whereRegex.Matches(_columnsSource)
-        mcParenMatches = _bracketRegex.Matches(_columnsSource)
+        mcFromMatches = _fromRegex.Matches(_viewSql)
+        mcOrderByMatches = _orderByRegex.Matches(_viewSql)
+        mcWhereMatches = _whereRegex.Matches(_viewSql)
+        mcParenMatches = _bracketRegex.Matches(_viewSql)
 
         ' With a single _selectRegex match there is no nesting check: the first from match and the
         ' last order-by and where matches are taken as the clauses.
@@ -403,76 +403,76 @@ Partial Public Class EntityListView
             mt = mcMatches(0)
             ' If the match starts on one of the two compared characters, the position is Index + 1
             ' (Index 0 gives 1). Otherwise InStr searches forward from the match.
-            If _columnsSource(mt.Index) = StringLookup.Decode("ᒼ") OrElse _columnsSource(mt.Index) = StringLookup.Decode("ᓜ") Then
-                _firstVisibleRow = mt.Index + 1
+            If _viewSql(mt.Index) = StringLookup.Decode("ᒼ") OrElse _viewSql(mt.Index) = StringLookup.Decode("ᓜ") Then
+                _selectPosition = mt.Index + 1
             Else
-                _firstVisibleRow = InStr(mt.Index + 1, _columnsSource, StringLookup.Decode("ᓜ"), CompareMethod.Text)
+                _selectPosition = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓜ"), CompareMethod.Text)
             End If
             'if there is no non-ambiguous clause, we have a real problem.
-            If _firstVisibleRow = 0 Then Throw New elvSQLSelectException(_columnsSource)
+            If _selectPosition = 0 Then Throw New elvSQLSelectException(_viewSql)
 
             If mcFromMatches.Count > 0 Then
                 mt = mcFromMatches(0)
                 ' Starting InStr at Index + 1 turns the 0-based regex index into a 1-based start,
                 ' so the search begins at the match itself.
-                _fromIndex = InStr(mt.Index + 1, _columnsSource, StringLookup.Decode("ᓏ"), CompareMethod.Text)
+                _fromIndex = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓏ"), CompareMethod.Text)
             Else
                 _fromIndex = 0
             End If
 
             If mcOrderByMatches.Count = 0 Then
-                _currentColumn = 0
+                _orderByPosition = 0
             Else
                 ' The last match is used so that a clause inside an earlier subquery is not
                 ' chosen.
                 mt = mcOrderByMatches(mcOrderByMatches.Count - 1)
-                _currentColumn = InStr(mt.Index + 1, _columnsSource, StringLookup.Decode("ᓘ"), CompareMethod.Text)
+                _orderByPosition = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓘ"), CompareMethod.Text)
             End If
 
             If mcWhereMatches.Count = 0 Then
-                _currentPage3 = 0
+                _wherePosition = 0
             Else
                 mt = mcWhereMatches(mcWhereMatches.Count - 1)
-                _currentPage3 = InStr(mt.Index + 1, _columnsSource, StringLookup.Decode("ᓠ"), CompareMethod.Text)
+                _wherePosition = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓠ"), CompareMethod.Text)
             End If
 
         ElseIf mcMatches.Count > 1 Then
             mt = mcMatches(0)
-            If _columnsSource(mt.Index) = StringLookup.Decode("ᒼ") OrElse _columnsSource(mt.Index) = StringLookup.Decode("ᓜ") Then
-                _firstVisibleRow = mt.Index + 1
+            If _viewSql(mt.Index) = StringLookup.Decode("ᒼ") OrElse _viewSql(mt.Index) = StringLookup.Decode("ᓜ") Then
+                _selectPosition = mt.Index + 1
             Else
-                _firstVisibleRow = InStr(mt.Index + 1, _columnsSource, StringLookup.Decode("ᓜ"), CompareMethod.Text)
+                _selectPosition = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓜ"), CompareMethod.Text)
             End If
             'if there is no non-ambiguous clause, we have a real problem.
-            If _firstVisibleRow = 0 Then Throw New elvSQLSelectException(_columnsSource)
+            If _selectPosition = 0 Then Throw New elvSQLSelectException(_viewSql)
 
             ' collect all clause positions after the first match, sorted by position
             DictWhere = New SortedList
             For Each mt In mcParenMatches
-                If mt.Index > _firstVisibleRow Then
+                If mt.Index > _selectPosition Then
                     ' Brackets are added first. Only _selectRegex matches check for an existing
                     ' key; the later Add calls throw on a duplicate position, because
                     ' SortedList.Add rejects duplicate keys.
-                    DictWhere.Add(mt.Index, _columnsSource.Substring(mt.Index, 1))
+                    DictWhere.Add(mt.Index, _viewSql.Substring(mt.Index, 1))
                 End If
             Next
             For Each mt In mcMatches
-                If mt.Index > _firstVisibleRow AndAlso Not DictWhere.ContainsKey(mt.Index) Then
+                If mt.Index > _selectPosition AndAlso Not DictWhere.ContainsKey(mt.Index) Then
                     DictWhere.Add(mt.Index, StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
                 End If
             Next
             For Each mt In mcFromMatches
-                If mt.Index > _firstVisibleRow Then
+                If mt.Index > _selectPosition Then
                     DictWhere.Add(mt.Index, StringLookup.Decode("ᒯᒻᒸᒶ"))
                 End If
             Next
             For Each mt In mcWhereMatches
-                If mt.Index > _firstVisibleRow Then
+                If mt.Index > _selectPosition Then
                     DictWhere.Add(mt.Index, StringLookup.Decode("ᓀᒱᒮᒻᒮ"))
                 End If
             Next
             For Each mt In mcOrderByMatches
-                If mt.Index > _firstVisibleRow Then
+                If mt.Index > _selectPosition Then
                     DictWhere.Add(mt.Index, StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ"))
                 End If
             Next
@@ -492,13 +492,13 @@ Partial Public Class EntityListView
                     ' At base level
                     If _fromIndex = 0 Then
                         If sMatch = StringLookup.Decode("ᒯᒻᒸᒶ") Then
-                            _fromIndex = InStr(nStringLocation + 1, _columnsSource, StringLookup.Decode("ᓏ"), CompareMethod.Text)
+                            _fromIndex = InStr(nStringLocation + 1, _viewSql, StringLookup.Decode("ᓏ"), CompareMethod.Text)
                         End If
-                    ElseIf _currentColumn = 0 Then
+                    ElseIf _orderByPosition = 0 Then
                         If sMatch = StringLookup.Decode("ᓀᒱᒮᒻᒮ") Then
-                            _currentPage3 = InStr(nStringLocation + 1, _columnsSource, StringLookup.Decode("ᓠ"), CompareMethod.Text)
+                            _wherePosition = InStr(nStringLocation + 1, _viewSql, StringLookup.Decode("ᓠ"), CompareMethod.Text)
                         ElseIf sMatch = StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ") Then
-                            _currentColumn = InStr(nStringLocation + 1, _columnsSource, StringLookup.Decode("ᓘ"), CompareMethod.Text)
+                            _orderByPosition = InStr(nStringLocation + 1, _viewSql, StringLookup.Decode("ᓘ"), CompareMethod.Text)
                             Exit For
                         End If
                     End If
@@ -509,8 +509,8 @@ Partial Public Class EntityListView
         ' With no order-by, or one placed before the where, a default ordering is built only for a
         ' positive view ID or for SQL that names the base view. In every other case _orderByClause
         ' is left unchanged.
-        If _currentColumn = 0 Or _currentColumn < _currentPage3 Then
-            If Me.ViewID > 0 OrElse _columnsSource.Contains(_baseView & StringLookup.Decode("ᒉ")) OrElse _columnsSource.Contains(_baseView & StringLookup.Decode("ᒗ")) Then
+        If _orderByPosition = 0 Or _orderByPosition < _wherePosition Then
+            If Me.ViewID > 0 OrElse _viewSql.Contains(_baseView & StringLookup.Decode("ᒉ")) OrElse _viewSql.Contains(_baseView & StringLookup.Decode("ᒗ")) Then
                 If Not _useSubTypes Then
                     _orderByClause = StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂᒉ") & _baseDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & _baseView & StringLookup.Decode("ᒗᒲᒭᒉᒪᒼᒬ")
                 Else
@@ -530,19 +530,19 @@ Partial Public Class EntityListView
                     End If
                 End If
             End If
-        ElseIf _currentColumn > 0 And _currentColumn > _currentPage3 Then
-            _orderByClause = Mid(_columnsSource, _currentColumn)
-            _columnsSource = Strings.Left(_columnsSource, _currentColumn - 1)
+        ElseIf _orderByPosition > 0 And _orderByPosition > _wherePosition Then
+            _orderByClause = Mid(_viewSql, _orderByPosition)
+            _viewSql = Strings.Left(_viewSql, _orderByPosition - 1)
         End If
 
         ' An existing where part is cut out of the source, and a joiner is added to it only when a
         ' filter follows. Without an existing where, a prefix is used only when a filter is given.
-        If _currentPage3 > 0 Then
-            _whereSql = Mid(_columnsSource, _currentPage3)
+        If _wherePosition > 0 Then
+            _whereSql = Mid(_viewSql, _wherePosition)
             If strFilterSQL IsNot Nothing AndAlso strFilterSQL <> "" Then
                 _whereSql &= StringLookup.Decode("ᒉᓊᓗᓍᒉ")
             End If
-            _columnsSource = Strings.Left(_columnsSource, _currentPage3 - 1)
+            _viewSql = Strings.Left(_viewSql, _wherePosition - 1)
         ElseIf strFilterSQL Is Nothing OrElse strFilterSQL = "" Then
             _whereSql = ""
         Else
@@ -555,17 +555,17 @@ Partial Public Class EntityListView
         ' The select part ends just before the from position, and the from part runs to the end of
         ' the trimmed source.
         If _fromIndex > 0 Then
-            _countSelectPart = Strings.Left(_columnsSource, _fromIndex - 1)
-            _countFromPart = Mid(_columnsSource, _fromIndex)
+            _selectSql = Strings.Left(_viewSql, _fromIndex - 1)
+            _fromSql = Mid(_viewSql, _fromIndex)
         Else
-            _countSelectPart = _columnsSource
-            _countFromPart = ""
+            _selectSql = _viewSql
+            _fromSql = ""
         End If
 
         ' The separator is added only after non-empty from and where parts, so missing parts leave
         ' no gaps in the rebuilt SQL.
-        _columnsSource = _countSelectPart & StringLookup.Decode("ᑶᑳ") & _countFromPart & _
-            CStr(IIf(_countFromPart = "", "", StringLookup.Decode("ᑶᑳ"))) & _whereSql & _
+        _viewSql = _selectSql & StringLookup.Decode("ᑶᑳ") & _fromSql & _
+            CStr(IIf(_fromSql = "", "", StringLookup.Decode("ᑶᑳ"))) & _whereSql & _
             CStr(IIf(_whereSql = "", "", StringLookup.Decode("ᑶᑳ"))) & _orderByClause
     End Sub
 
@@ -633,11 +633,11 @@ Partial Public Class EntityListView
 
         ' Columns are cleared only when the SQL differs, ignoring case, so running the same SQL
         ' again keeps the current column setup.
-        If Columns.Count > 0 AndAlso String.Compare(_columnsSource, SQL, True) <> 0 Then
+        If Columns.Count > 0 AndAlso String.Compare(_viewSql, SQL, True) <> 0 Then
             Me.Columns.Clear()
         End If
 
-        _columnsSource = SQL
+        _viewSql = SQL
 
         If _pagingEnabled Then
             ' In paged mode the SQL is split with no extra filter.

@@ -68,24 +68,24 @@ Partial Public Class EntityListView
         End If
 
         ' set our module-level variables
-        _countSelectPart = SelectSQL
-        _countFromPart = FromSQL
+        _selectSql = SelectSQL
+        _fromSql = FromSQL
         _whereSql = WhereSQL
         _orderByClause = OrderBySQL
 
         ' build our string, which will uniquely identify our SQL Statement
-        strComparableSQLStatement = _countSelectPart & StringLookup.Decode("ᑶᑳ") & _
-            _countFromPart & CStr(IIf(_countFromPart = "", "", StringLookup.Decode("ᑶᑳ"))) & _
+        strComparableSQLStatement = _selectSql & StringLookup.Decode("ᑶᑳ") & _
+            _fromSql & CStr(IIf(_fromSql = "", "", StringLookup.Decode("ᑶᑳ"))) & _
             _whereSql & CStr(IIf(_whereSql = "", "", StringLookup.Decode("ᑶᑳ"))) & _orderByClause
 
         If (Columns.Count > 0) Then
             ' If the SQL statement has changed, clear the cols
             ' otherwise the old column structure will be used against the new statement
-            If (String.Compare(_columnsSource, strComparableSQLStatement, True) <> 0) Then
+            If (String.Compare(_viewSql, strComparableSQLStatement, True) <> 0) Then
                 Columns.Clear()
             End If
         End If
-        _columnsSource = strComparableSQLStatement
+        _viewSql = strComparableSQLStatement
         uToolbar.Tools(StringLookup.Decode("ᒹᓛᓘᓙᓎᓛᓝᓒᓎᓜ")).SharedProps.Enabled = False
         mnuViewProperties.Enabled = False
         ' Setup our toolbar to match our settings

@@ -62,12 +62,12 @@ Partial Public Class EntityListView
                     ' source text.
                     If nPage = 1 Then
                         'Executes the first page
-                        If _firstVisibleRow > 1 Then
-                            _countQuery = _countSelectPart.Substring(0, _firstVisibleRow - 1)
+                        If _selectPosition > 1 Then
+                            _countQuery = _selectSql.Substring(0, _selectPosition - 1)
                         Else
                             _countQuery = ""
                         End If
-                        _countQuery = _countQuery & StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉ") & _pageRowCount & Mid(_columnsSource, _firstVisibleRow + 6)
+                        _countQuery = _countQuery & StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉ") & _pageRowCount & Mid(_viewSql, _selectPosition + 6)
                     Else
                         ' This ordering is used when the view supplies no ORDER BY clause.
                         strLast = StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂᒉᒲᒭ")
@@ -79,15 +79,15 @@ Partial Public Class EntityListView
                         ' and 100, which leaves the 50 rows after the first 100.
                         strPagedSql = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉ") & (_pageRowCount * nPage) & Environment.NewLine & StringLookup.Decode("ᒉᒻᒸᓀᓈᒷᒾᒶᒫᒮᒻᒑᒒᒉᒸᒿᒮᒻᒑ") & strLast & StringLookup.Decode("ᒒᒉᒻᓘᓠᒷᓞᓖᓋᓎᓛᓈᓡᒕ") & Environment.NewLine
                         ' Mid counts from 1 and Substring from 0, so both paging branches
-                        ' resume at the same character of _columnsSource; with
-                        ' _firstVisibleRow = 1 both start at index 6.
-                        strPagedSql &= _columnsSource.Substring(_firstVisibleRow + 5)
+                        ' resume at the same character of _viewSql; with
+                        ' _selectPosition = 1 both start at index 6.
+                        strPagedSql &= _viewSql.Substring(_selectPosition + 5)
                         _countQuery = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉ") & _pageRowCount & StringLookup.Decode("ᒉᒓᒉᒯᒻᒸᒶᒉᒑ") & strPagedSql & StringLookup.Decode("ᒒᒉᒿᓒᓎᓠᒼᓞᓋᒺᓞᓎᓛᓢᒉ") & Environment.NewLine & StringLookup.Decode("ᓀᒱᒮᒻᒮᒉᒻᓘᓠᒷᓞᓖᓋᓎᓛᓈᓡᒉᒧᒉ") & (_pageRowCount * (nPage - 1)) & StringLookup.Decode("ᒉᒸᒻᒭᒮᒻᒉᒫᓂᒉᒻᓘᓠᒷᓞᓖᓋᓎᓛᓈᓡᒉᒪᒼᒬ")
                     End If
 
                 Else
                     ' With paging off, the full source query is run as it stands.
-                    _countQuery = _columnsSource
+                    _countQuery = _viewSql
                 End If
             End If
             ' only run when there is SQL to execute

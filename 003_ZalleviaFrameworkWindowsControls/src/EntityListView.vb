@@ -114,15 +114,15 @@ Partial Public Class EntityListView
     Private _currentPage2 As Integer
     Private _dataAction As DataAction
     Private _asyncRetrieveData As AsyncRetrieveData
-    Private _countSelectPart As String
-    Private _countFromPart As String
+    Private _selectSql As String
+    Private _fromSql As String
     Private _whereSql As String
     Private _orderByClause As String
     Private _countQuery As String
-    Private _firstVisibleRow As Integer
+    Private _selectPosition As Integer
     Private _fromIndex As Integer
-    Private _currentPage3 As Integer
-    Private _currentColumn As Integer
+    Private _wherePosition As Integer
+    Private _orderByPosition As Integer
     Private _loadStartTicks As Long
     Private _columnInfo As System.Collections.Hashtable
     ''' <summary>
