@@ -460,10 +460,10 @@ SkipRecordID:
             ' if not cancelled, then if there was an error then
             ' let the user know about it.
             ZalleviaMessageBox.ShowMsgBox(ELVConstants.ELVExceptionOccurredMessage(strExMsg), MsgBoxStyle.Information, ELVConstants.ELVExceptionOccurredCaption)
-        ElseIf _allowEdit AndAlso _currentPage > ELVConstants.iConst0 AndAlso rowIndex = _currentPage Then
-            ' The limit message shows only when editing is allowed, _currentPage is positive
-            ' and exactly _currentPage rows were read.
-            ZalleviaMessageBox.ShowMsgBox(ELVConstants.GetELVRecordsetQueryLimitMessage(_currentPage), MsgBoxStyle.Information, ELVConstants.ELVRecordsetQueryLimitCaption & ELVConstants.ELVEmptyStrSeparated & Me.Caption)
+        ElseIf _recordsetLimitEnabled AndAlso _recordsetQueryLimit > ELVConstants.iConst0 AndAlso rowIndex = _recordsetQueryLimit Then
+            ' The limit message shows only when the limit is enabled, _recordsetQueryLimit is positive
+            ' and exactly _recordsetQueryLimit rows were read.
+            ZalleviaMessageBox.ShowMsgBox(ELVConstants.GetELVRecordsetQueryLimitMessage(_recordsetQueryLimit), MsgBoxStyle.Information, ELVConstants.ELVRecordsetQueryLimitCaption & ELVConstants.ELVEmptyStrSeparated & Me.Caption)
         End If
     End Try
 End Sub

@@ -47,9 +47,9 @@ Partial Public Class EntityListView
 
 
     Private _useSubTypes As Boolean = False
-    Private _allowEdit As Boolean = False
+    Private _recordsetLimitEnabled As Boolean = False
 
-    Private _currentPage As Integer = 0
+    Private _recordsetQueryLimit As Integer = 0
 
     Private _synchronousMode As Boolean = False
 

@@ -105,10 +105,10 @@ Partial Public Class EntityListView
                 ' Any cancellation left over from a previous load is cleared.
                 _cancelRequested = False
 
-                ' When editing is allowed and a current page is set, the query is wrapped in
-                ' extra statements that carry _currentPage. Otherwise it runs unchanged.
-                If _allowEdit AndAlso _currentPage > 0 Then
-                    lsql = StringLookup.Decode("ᒼᒮᒽᒉᒻᒸᓀᒬᒸᒾᒷᒽᒉ") & _currentPage.ToString() & StringLookup.Decode("ᑶᑳ") & _countQuery & StringLookup.Decode("ᑶᑳᒼᒮᒽᒉᒻᒸᓀᒬᒸᒾᒷᒽᒉᒙ")
+                ' When the recordset limit is enabled and set, the query is wrapped in
+                ' extra statements that carry _recordsetQueryLimit. Otherwise it runs unchanged.
+                If _recordsetLimitEnabled AndAlso _recordsetQueryLimit > 0 Then
+                    lsql = StringLookup.Decode("ᒼᒮᒽᒉᒻᒸᓀᒬᒸᒾᒷᒽᒉ") & _recordsetQueryLimit.ToString() & StringLookup.Decode("ᑶᑳ") & _countQuery & StringLookup.Decode("ᑶᑳᒼᒮᒽᒉᒻᒸᓀᒬᒸᒾᒷᒽᒉᒙ")
                 Else
                     lsql = _countQuery
                 End If

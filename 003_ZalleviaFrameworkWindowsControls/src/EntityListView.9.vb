@@ -528,13 +528,13 @@ Partial Public Class EntityListView
         uToolbar.Tools.Item(StringLookup.Decode("ᒻᓎᓙᓘᓛᓝ")).SharedProps.Visible = Not _useSubTypes
         uToolbar.Tools.Item(StringLookup.Decode("ᒶᓊᓗᓊᓐᓎᒪᓕᓎᓛᓝᓜ")).SharedProps.Visible = Not _useSubTypes
 
-        ' This flag decides whether the record-limit procedure runs. Without it the page value
+        ' This flag decides whether the record-limit procedure runs. Without it the limit
         ' is 0.
-        _allowEdit = _zalleviaApplication.Entity(_entityName).EntityMetaData.EnableRecordsetQueryLimitation
+        _recordsetLimitEnabled = _zalleviaApplication.Entity(_entityName).EntityMetaData.EnableRecordsetQueryLimitation
 
         ' next, run the stored procedure based on the entity's id
-        If _allowEdit Then
-            Dim strTransactions As String = UserCredentials.EntitiesDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗᓜᓙᒰᓎᓝᒮᓗᓝᓒᓝᓢᒻᓎᓌᓘᓛᓍᓜᓎᓝᒺᓞᓎᓛᓢᒵᓒᓖᓒᓝ")
+        If _recordsetLimitEnabled Then
+            Dim strProcedure As String = UserCredentials.EntitiesDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗᓜᓙᒰᓎᓝᒮᓗᓝᓒᓝᓢᒻᓎᓌᓘᓛᓍᓜᓎᓝᒺᓞᓎᓛᓢᒵᓒᓖᓒᓝ")
             Dim p(1) As IDataParameter
             Try
                 ' The entity id goes in as BIGINT, and the limit comes back through the
@@ -542,21 +542,21 @@ Partial Public Class EntityListView
                 p(0) = GetDataAction.GetDataParameter(StringLookup.Decode("ᒩᒮᓗᓝᓒᓝᓢᒲᒭ"), SqlDbType.BigInt, _entityId)
                 p(1) = GetDataAction.GetDataParameter(StringLookup.Decode("ᒩᒻᓎᓌᓘᓛᓍᓜᓎᓝᒺᓞᓎᓛᓢᒵᓒᓖᓒᓝ"), SqlDbType.Int)
                 p(1).Direction = ParameterDirection.Output
-                GetDataAction.ExecuteNonQueryParametrized(strTransactions, CommandType.StoredProcedure, p)
+                GetDataAction.ExecuteNonQueryParametrized(strProcedure, CommandType.StoredProcedure, p)
 
                 ' A null or non-numeric output, as well as any failure below, leaves the value
                 ' at 0.
                 If Not IsNumeric(p(1).Value) Then
-                    _currentPage = 0
+                    _recordsetQueryLimit = 0
                 Else
-                    _currentPage = CType(p(1).Value, Integer)
+                    _recordsetQueryLimit = CType(p(1).Value, Integer)
                 End If
             Catch ex As Exception
                 ExceptionManagement.ExceptionManager.Publish(ex)
-                _currentPage = 0
+                _recordsetQueryLimit = 0
             End Try
         Else
-            _currentPage = 0
+            _recordsetQueryLimit = 0
         End If
 
     End Sub
