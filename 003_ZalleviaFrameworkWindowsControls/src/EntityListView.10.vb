@@ -353,7 +353,7 @@ SkipRecordID:
                 ' the cache; a short page is itself the total. For example, with a page size
                 ' of 500, reading 500 rows runs the query, while reading 320 sets the total to
                 ' 320.
-                If _currentPage2 = 1 Then
+                If _currentPage = 1 Then
                     If _pagingEnabled AndAlso rowIndex >= _pageRowCount Then
                         Me._countQuery = ELVConstants.CountQueryPrefix & _selectSql & ELVConstants.ELVEmptyStr & _fromSql & ELVConstants.ELVEmptyStr & _whereSql & ELVConstants.CountQuerySuffix
 
@@ -377,7 +377,7 @@ SkipRecordID:
                 If _pagingEnabled AndAlso _totalRecordCount >= _pageRowCount Then
                     _statusBarVisible = True
                     Me.sBar.Visible = True
-                    SetStatusPanelText(ELVConstants.lTotalRecords, CStr(_currentPage2))
+                    SetStatusPanelText(ELVConstants.lTotalRecords, CStr(_currentPage))
                     With sBar.Panels
                         .Item(ELVConstants.lCount).Visible = True
                         .Item(ELVConstants.lPageNumber).Visible = True
@@ -389,7 +389,7 @@ SkipRecordID:
 
                     SetStatusPanelText(ELVConstants.lGrandTotal, String.Format(CultureUtility.GetCultureLocal(ELVConstants.maxRecordsLoaded_FMT, ELVConstants.ResultsFromResourceFile, UserCredentials), CStr(TotalPages)).Trim)
                     UpdateRecordCountLabel()
-                ElseIf _currentPage2 = 1 Then
+                ElseIf _currentPage = 1 Then
                     With Me.sBar.Panels
                         .Item(ELVConstants.lCount).Visible = False
                         .Item(ELVConstants.lPageNumber).Visible = False

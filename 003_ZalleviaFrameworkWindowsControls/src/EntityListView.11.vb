@@ -444,7 +444,7 @@ Partial Public Class EntityListView
                     RaiseEvent BeforeDoubleClick(bCancel)
                     If Not bCancel Then
                         'on readonly grid always display the record form
-                        If Me._entityPermissions.Read = EntityPermissionType.ReadPermission AndAlso Me._allowColumnResize AndAlso Me.InPlaceEditMode = ELVInPlaceEditMode.NoEditMode _
+                        If Me._entityPermissions.Read = EntityPermissionType.ReadPermission AndAlso Me._allowOpenRecord AndAlso Me.InPlaceEditMode = ELVInPlaceEditMode.NoEditMode _
                             AndAlso Me._isCancelRequested2 Then
                             Me.DisplayEntityRecord(Me.fgMain.Row, False)
                         End If

@@ -359,9 +359,9 @@ Partial Public Class EntityListView
                     bOpenAndDelete = True
                 End If
             End If
-            mnuNew.Enabled = _entityPermissions.Create = EntityPermissionType.Allow And Me._allowColumnMove And Not Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode
+            mnuNew.Enabled = _entityPermissions.Create = EntityPermissionType.Allow And Me._allowNewRecord And Not Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode
 
-            mnuOpen.Enabled = _entityPermissions.Read = EntityPermissionType.Allow And Me._allowColumnResize And bOpenAndDelete And Not Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode
+            mnuOpen.Enabled = _entityPermissions.Read = EntityPermissionType.Allow And Me._allowOpenRecord And bOpenAndDelete And Not Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode
             mnuDelete.Enabled = _entityPermissions.Delete = EntityPermissionType.Allow And Me._allowDeleteRecords And bOpenAndDelete And Not Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode
             ' Subtype lists hide every record-level report, history, merge, viewer and list item.
             If _useSubTypes Then

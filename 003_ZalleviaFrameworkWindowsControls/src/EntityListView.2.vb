@@ -126,7 +126,7 @@ Partial Public Class EntityListView
     ''' </summary>
     <Browsable(True), Category("Zallevia")> Public Property AllowTogglePreview() As Boolean
         Get
-            Return _isInitialized
+            Return _allowTogglePreview
         End Get
         Set(ByVal value As Boolean)
             ' Without a view or a parent record there is nothing to preview, so toggling is always
@@ -134,7 +134,7 @@ Partial Public Class EntityListView
             If Me.ViewID < 1 AndAlso Me.ParentRecordID < 1 Then
                 value = False
             End If
-            _isInitialized = value
+            _allowTogglePreview = value
             ' Shows or hides the toggle button and makes ApplyPreviewToggle its click handler.
             TogglePreviewPaneButtonVisible(value, New ClickTogglePreviewPaneDelegate(AddressOf ApplyPreviewToggle))
         End Set

@@ -44,10 +44,10 @@ Partial Public Class EntityListView
     ''' <remarks>If a Report is passed to the execute method, it is used in place of the view name</remarks>
     Public Property ReportName() As String Implements IZalleviaViewExecuteNonUI.ReportName
         Get
-            Return Me._customText
+            Return Me._reportName
         End Get
         Set(ByVal value As String)
-            Me._customText = value
+            Me._reportName = value
         End Set
     End Property
 

@@ -53,9 +53,9 @@ Partial Public Class EntityListView
 #Region "Cancel Ability and In Place Editing"
     Private Sub HandleEnterKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles fgMain.KeyDown
         ' Enter opens the current record only when in-place editing is off, read access is
-        ' AllowAccess and _allowColumnResize is True. Otherwise the key goes on to the grid
+        ' AllowAccess and _allowOpenRecord is True. Otherwise the key goes on to the grid
         ' unhandled. The permission check is reached only after the editing check passes.
-        If e.KeyCode = Keys.Enter AndAlso AllowInPlaceEditing = False AndAlso _entityPermissions.Read = EntityPermissionType.AllowAccess AndAlso _allowColumnResize = True Then
+        If e.KeyCode = Keys.Enter AndAlso AllowInPlaceEditing = False AndAlso _entityPermissions.Read = EntityPermissionType.AllowAccess AndAlso _allowOpenRecord = True Then
             ' If we have a nonrich list control behavior for the spacebar (default is enter), enter will
             ' exhibit open behaviour.
             Select Case Me.InPlaceEditMode

@@ -355,7 +355,7 @@ Partial Public Class EntityListView
         Me._isEnabledState = False
 
         Me.UserCredentials = ApplicationObject.UserCredentials
-        Me._formRecordId = PartID
+        Me._partId = PartID
         Me._zalleviaApplication = ApplicationObject
         Me._dashboardArea = Area
         Me._componentOrientation = Orientation
@@ -430,7 +430,7 @@ Partial Public Class EntityListView
     Public ReadOnly Property ID() As Long Implements IDashboardComponent.ID
         Get
             ' Returns the PartID given to Config.
-            Return Me._formRecordId
+            Return Me._partId
         End Get
     End Property
 

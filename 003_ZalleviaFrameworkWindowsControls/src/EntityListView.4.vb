@@ -60,19 +60,19 @@ Partial Public Class EntityListView
     Private _viewSql As String = String.Empty
 
 
-    Private _allowSelection As Boolean = True
+    Private _showToolbar As Boolean = True
 
 
-    Private _allowMultiSelect As Boolean = True
+    Private _showCaption As Boolean = True
     Private _statusBarVisible As Boolean = True
 
-    Private _allowFilter As Boolean = True
-    Private _allowColumnMove As Boolean = True
+    Private _allowSorting As Boolean = True
+    Private _allowNewRecord As Boolean = True
 
 
 
 
-    Private _allowColumnResize As Boolean = True
+    Private _allowOpenRecord As Boolean = True
     Private _allowDeleteRecords As Boolean = True
 
     Private _inPlaceEditMode As ELVInPlaceEditMode = ELVInPlaceEditMode.NoEditMode
@@ -94,7 +94,7 @@ Partial Public Class EntityListView
 #End Region
 
 
-    Private _isCancelRequested As Boolean = False
+    Private _displayRecordAsModal As Boolean = False
     Private _isElapsedTimerRunning As Boolean = False
 
     Private _cancelRequested As Boolean = False
@@ -150,7 +150,7 @@ Partial Public Class EntityListView
     Private _loadLock As Object = New Object()
     Private _refreshLock As Object = New Object()
 
-    Private _currencyCode As String = String.Empty
+    Private _currencyFormatString As String = String.Empty
 
     Private _currencyTypeId As Integer = -1
 

@@ -334,11 +334,11 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property CurrencyFormatString() As String
         Get
-            Return _currencyCode
+            Return _currencyFormatString
         End Get
         Set(ByVal Value As String)
-            If Value <> _currencyCode Then
-                _currencyCode = Value
+            If Value <> _currencyFormatString Then
+                _currencyFormatString = Value
                 ' More than one grid column is taken as the sign that data columns exist.
                 ' Otherwise the new format is only stored.
                 If Me.fgMain.Cols.Count > 1 Then
@@ -533,12 +533,12 @@ Partial Public Class EntityListView
     <Category("Zallevia"), Browsable(True)> _
     Public Property ShowToolbar() As Boolean
         Get
-            Return _allowSelection
+            Return _showToolbar
         End Get
         Set(ByVal Value As Boolean)
-            ' Backed by _allowSelection. The layout is re-applied on every set, even when the
+            ' Backed by _showToolbar. The layout is re-applied on every set, even when the
             ' value does not change.
-            _allowSelection = Value
+            _showToolbar = Value
             ApplyViewLayout(False)
         End Set
     End Property
@@ -551,11 +551,11 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property ShowCaption() As Boolean
         Get
-            Return (_allowMultiSelect)
+            Return (_showCaption)
         End Get
         Set(ByVal Value As Boolean)
-            ' Backed by _allowMultiSelect. The layout is re-applied on every set.
-            _allowMultiSelect = Value
+            ' Backed by _showCaption. The layout is re-applied on every set.
+            _showCaption = Value
             ApplyViewLayout(False)
         End Set
     End Property
@@ -585,8 +585,8 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property AllowSorting() As Boolean Implements IZalleviaViewExecuteNonUI.AllowSorting
         Set(ByVal Value As Boolean)
-            _allowFilter = Value
-            If _allowFilter Then
+            _allowSorting = Value
+            If _allowSorting Then
                 ' Only single-column sorting is offered when sorting is allowed.
                 Me.fgMain.AllowSorting = C1.Win.C1FlexGrid.AllowSortingEnum.SingleColumn
             Else
@@ -594,7 +594,7 @@ Partial Public Class EntityListView
             End If
         End Set
         Get
-            Return _allowFilter
+            Return _allowSorting
         End Get
     End Property
 
@@ -606,11 +606,11 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property AllowNewRecord() As Boolean Implements IZalleviaViewExecuteNonUI.AllowNewRecord
         Set(ByVal Value As Boolean)
-            ' Backed by _allowColumnMove.
-            _allowColumnMove = Value
+            ' Backed by _allowNewRecord.
+            _allowNewRecord = Value
         End Set
         Get
-            Return _allowColumnMove
+            Return _allowNewRecord
         End Get
     End Property
 
@@ -622,11 +622,11 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property AllowOpenRecord() As Boolean Implements IZalleviaViewExecuteNonUI.AllowOpenRecord
         Set(ByVal Value As Boolean)
-            ' Backed by _allowColumnResize.
-            _allowColumnResize = Value
+            ' Backed by _allowOpenRecord.
+            _allowOpenRecord = Value
         End Set
         Get
-            Return _allowColumnResize
+            Return _allowOpenRecord
         End Get
     End Property
 
@@ -638,7 +638,7 @@ Partial Public Class EntityListView
     <Browsable(True), Category("Zallevia")> _
     Public Property AllowInPlaceEditing() As Boolean
         Get
-            Return _allowFind
+            Return _allowInPlaceEditing
         End Get
         Set(ByVal Value As Boolean)
             ' The value actually applied, not the requested one, decides the edit button's
@@ -648,8 +648,8 @@ Partial Public Class EntityListView
                 ' Must be base view.  Never allow editing.
                 Value = False
             End If
-            ' Backed by _allowFind.
-            _allowFind = Value
+            ' Backed by _allowInPlaceEditing.
+            _allowInPlaceEditing = Value
             ToggleInPlaceEditingButtonVisible(Value, AddressOf Me.HandleInPlaceEditClick)
         End Set
     End Property
@@ -716,11 +716,11 @@ Partial Public Class EntityListView
     <[ReadOnly](True), Browsable(False), Category("Zallevia")> _
     Public Property CurrentPage() As Integer
         Get
-            Return _currentPage2
+            Return _currentPage
         End Get
         Set(ByVal Value As Integer)
             ' Setting the page that is already current does nothing, so no reload happens.
-            If Not (_currentPage2 = Value) Then
+            If Not (_currentPage = Value) Then
                 ' Pages are 1-based and must lie in 1..TotalPages. When TotalPages is 0, every
                 ' value throws.
                 If Value <= 0 Or Value > Me.TotalPages Then
@@ -737,7 +737,7 @@ Partial Public Class EntityListView
                 End Try
                 ' The page is stored only after LoadData, and before Caption is reassigned,
                 ' because the caption text reads CurrentPage.
-                _currentPage2 = Value
+                _currentPage = Value
 
                 ' Reassigning the same value rebuilds the label so the "page x of y" suffix
                 ' shows the new page number.
@@ -769,11 +769,11 @@ Partial Public Class EntityListView
     <Category("Zallevia"), DefaultValue(False), Browsable(True)> _
     Public Property DisplayEntityRecordAsModal() As Boolean
         Get
-            Return _isCancelRequested
+            Return _displayRecordAsModal
         End Get
         Set(ByVal Value As Boolean)
-            ' Backed by _isCancelRequested.
-            _isCancelRequested = Value
+            ' Backed by _displayRecordAsModal.
+            _displayRecordAsModal = Value
         End Set
     End Property
 

@@ -94,7 +94,7 @@ Partial Public Class EntityListView
             If _countQuery.Length > 0 Then
 
                 ' The requested page is recorded so that column setup only happens on page 1.
-                _currentPage2 = nPage
+                _currentPage = nPage
 
                 ' show the waiting label
                 lblWaiting.Text = CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒹᓘᓙᓞᓕᓊᓝᓎᒰᓛᓒᓍᒗᒻᓞᓗᓗᓒᓗᓐᒿᓒᓎᓠ"), StringLookup.Decode("ᒻᓞᓗᓗᓒᓗᓐᒉᒿᓒᓎᓠᒗᒗᒗ"), UserCredentials).Trim()
@@ -122,7 +122,7 @@ Partial Public Class EntityListView
                         ' been built yet. Without a view they are taken from the reader's own
                         ' fields.
                         If _viewId > 0 Then
-                            If _currentPage2 = 1 AndAlso Not _isElapsedTimerRunning Then
+                            If _currentPage = 1 AndAlso Not _isElapsedTimerRunning Then
                                 ProcessReader(Nothing, bUsingPagingTool)
                             End If
                         Else
@@ -162,7 +162,7 @@ Partial Public Class EntityListView
                     ' For a view, the columns come from the view definition and not from the
                     ' reader, so they are built here while the query is still running. Rows
                     ' arrive later through QueueDataReader.
-                    If _currentPage2 = 1 AndAlso Not _isElapsedTimerRunning AndAlso _viewId > 0 Then
+                    If _currentPage = 1 AndAlso Not _isElapsedTimerRunning AndAlso _viewId > 0 Then
                         ProcessReader(Nothing, bUsingPagingTool)
                     End If
 

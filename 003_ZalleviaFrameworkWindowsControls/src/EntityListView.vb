@@ -102,8 +102,8 @@ Partial Public Class EntityListView
     Private _viewTypeId As Long
     Private _entityPermissions As EntityPermissions
     Private _allowSort As Boolean
-    Private _allowFind As Boolean
-    Private _isInitialized As Boolean
+    Private _allowInPlaceEditing As Boolean
+    Private _allowTogglePreview As Boolean
     Private _captionText As String
     ''' <summary>
     ''' A Color field starts as Color.Empty, not Black, so code reading it before assignment
@@ -111,7 +111,7 @@ Partial Public Class EntityListView
     ''' </summary>
     Private _highlightColor As System.Drawing.Color
     Private _totalRecordCount As Integer
-    Private _currentPage2 As Integer
+    Private _currentPage As Integer
     Private _dataAction As DataAction
     Private _asyncRetrieveData As AsyncRetrieveData
     Private _selectSql As String
@@ -165,7 +165,7 @@ Partial Public Class EntityListView
     Private _formTemplate As FormTemplateLayout
     Private _formComponent As IFormComponent
     Private _formContext As ZalleviaFormTemplateContext
-    Private _formRecordId As Long
+    Private _partId As Long
     Private _dashboardArea As IDashboardArea
     Private _componentOrientation As ComponentOrientation
     Private _components As System.ComponentModel.IContainer
@@ -181,7 +181,7 @@ Partial Public Class EntityListView
     Private _clickInPlaceEditDelegate As ClickInPlaceEditModeDelegate
     Private _clickTogglePreviewPane As ClickTogglePreviewPaneDelegate
     Private _activeTemplateContext As ZalleviaFormTemplateContext
-    Private _customText As String
+    Private _reportName As String
     Private _pageSettings As PageSettings
     Private _printerSettings As PrinterSettings
     ''' <summary>
