@@ -170,7 +170,7 @@ SkipRecordID:
                     _recordKeys.Add(rsEntities(ELVConstants.KeyELVRecordID))
                     ' add a row for this record
                     rowCurrent = .Rows.Add
-                    _columnCount = -1
+                    _previewRowIndex = -1
 
                     rowCurrent.AllowMerging = False
                     rowCurrent.HeightDisplay = _rowHeight

@@ -368,13 +368,13 @@ Partial Public Class EntityListView
             ' For ADD messages RecordID is never parsed, so 0 is passed to the preview pane.
             ' After a delete the pane is reshown with 0 in place of the removed record.
             If UCase(Action) = "DELETE" Then
-                If Not SplitContainer1.Panel2Collapsed AndAlso _parentRecordId2 > 0 Then
-                    ShowFormTemplate(CInt(_parentRecordId2), 0)
-                    _allowSort = True
+                If Not SplitContainer1.Panel2Collapsed AndAlso _previewTemplateId > 0 Then
+                    ShowFormTemplate(CInt(_previewTemplateId), 0)
+                    _forcePreviewReload = True
                 End If
-            ElseIf Not SplitContainer1.Panel2Collapsed AndAlso _parentRecordId2 > 0 Then
-                _allowSort = True
-                ShowFormTemplate(CInt(_parentRecordId2), CInt(RecordID))
+            ElseIf Not SplitContainer1.Panel2Collapsed AndAlso _previewTemplateId > 0 Then
+                _forcePreviewReload = True
+                ShowFormTemplate(CInt(_previewTemplateId), CInt(RecordID))
             End If
         End If
     End Sub

@@ -93,15 +93,15 @@ Partial Public Class EntityListView
                         SplitContainer1.Panel2Collapsed = False
                         'Set Preview Pane layout
                         If SplitContainer1.Panel2Collapsed = False Then
-                            If _parentRecordId2 > 0 Then
-                                ShowFormTemplate(CInt(_parentRecordId2), _
+                            If _previewTemplateId > 0 Then
+                                ShowFormTemplate(CInt(_previewTemplateId), _
                                                  CInt(fgMain.Rows(fgMain.Selection.r1)("ID")))
 
                             End If
                         End If
-                        ' _columnCount holds the row shown in the pane; -2 below marks that no row
+                        ' _previewRowIndex holds the row shown in the pane; -2 below marks that no row
                         ' is shown.
-                        _columnCount = _currentRowIndex
+                        _previewRowIndex = _currentRowIndex
                         Exit Sub
                     End If
                     SplitContainer1.Panel2Collapsed = True
@@ -115,7 +115,7 @@ Partial Public Class EntityListView
                 ExceptionManager.Publish(ex)
             End Try
         Else
-            _columnCount = -2
+            _previewRowIndex = -2
             SavePreviewPaneState(False)
             SplitContainer1.Panel2Collapsed = True
         End If
@@ -188,14 +188,14 @@ Partial Public Class EntityListView
                 ' nothing, so the form is not reloaded over edits in progress.
                 If e.NewRange.r1 = e.OldRange.r1 And _
                 (SplitContainer1.Panel2Collapsed = False AndAlso _
-                _parentRecordId2 > 0) Then
+                _previewTemplateId > 0) Then
                     Exit Sub
                 End If
 
                 If e.NewRange.r1 > 0 Then
 
                     If DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked AndAlso _
-                    _parentRecordId2 > 0 Then 'If the preview pane is expanded
+                    _previewTemplateId > 0 Then 'If the preview pane is expanded
                         'Check Dirty
                         If SplitContainer1.Panel2.Controls.Count > 0 Then
                             Dim vLayout As FormTemplateLayout = TryCast(SplitContainer1.Panel2.Controls(0), FormTemplateLayout)
@@ -225,9 +225,9 @@ Partial Public Class EntityListView
                         End If
 
                         Me._currentRowIndex = e.NewRange.r1
-                        ShowFormTemplate(CInt(_parentRecordId2), _
+                        ShowFormTemplate(CInt(_previewTemplateId), _
                                          CInt(fgMain.Rows(e.NewRange.r1)("ID")))
-                        Me._columnCount = e.NewRange.r1
+                        Me._previewRowIndex = e.NewRange.r1
                     End If
                 End If
             End If

@@ -236,7 +236,7 @@ Partial Public Class EntityListView
             If ViewID > 0 AndAlso topELV.ViewID = ViewID Then
                 tempView = _zalleviaApplication.View(ViewID, True)
                 'Check if Related Data Mode is on
-                If CType(topELV.uToolbar.Tools("RelatedDataMode"), Infragistics.Win.UltraWinToolbars.StateButtonTool).Checked AndAlso _parentRecordId2 > 0 AndAlso Not IsNothing(Me.Controls("TableControl").Controls("SplitControl").Controls(1)) AndAlso Me.Controls("TableControl").Controls("SplitControl").Controls(1).Controls.Count > 0 Then
+                If CType(topELV.uToolbar.Tools("RelatedDataMode"), Infragistics.Win.UltraWinToolbars.StateButtonTool).Checked AndAlso _previewTemplateId > 0 AndAlso Not IsNothing(Me.Controls("TableControl").Controls("SplitControl").Controls(1)) AndAlso Me.Controls("TableControl").Controls("SplitControl").Controls(1).Controls.Count > 0 Then
                     'taken the object from the SplitControl of Related Data Mode
                     Dim FTLayout As FormTemplateLayout = TryCast(Me.Controls("TableControl").Controls("SplitControl").Controls(1).Controls(0), FormTemplateLayout)
                     Dim comp As IFormComponent
@@ -251,7 +251,7 @@ Partial Public Class EntityListView
                             If comp.FormTemplateContext.GE.IsDirty Then
                                 If ZalleviaMessageBox.CultureMsgBox("EntityListView.AskUserIfSaveRelatedFormWhenChange", "The related record has changed. Do you want to save the changes?", UserCredentials, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "", "", Nothing) = MsgBoxResult.Yes Then
                                     ' A failed save ends the handler here, which skips the
-                                    ' refresh and leaves _isDataLoaded unchanged.
+                                    ' refresh and leaves _fitSplitterToTemplate unchanged.
                                     If Not comp.FormTemplateContext.GE.Save(True) Then
                                         Exit Sub
                                     End If
@@ -269,7 +269,7 @@ Partial Public Class EntityListView
                 End If
             End If
             ' This is reached only when no exception occurred and no save failed.
-            Me._isDataLoaded = True
+            Me._fitSplitterToTemplate = True
 
         Catch ex As Exception
             ExceptionManager.Publish(ex)

@@ -191,17 +191,17 @@ Partial Public Class EntityListView
             If formTemplateID <> _formTemplate.FormTemplateID Then
                 ' force creation of new layout control
                 _formTemplate = Nothing
-                ' Setting _isDataLoaded makes the new layout resize the splitter once, and
-                ' _allowSort forces the create branch below even when the other condition is
+                ' Setting _fitSplitterToTemplate makes the new layout resize the splitter once, and
+                ' _forcePreviewReload forces the create branch below even when the other condition is
                 ' false.
-                _isDataLoaded = True
-                _allowSort = True
+                _fitSplitterToTemplate = True
+                _forcePreviewReload = True
             End If
         End If
         ' The row argument is passed on as a record ID to GetEntityObject, not used as a grid
         ' index; row <= 0 never loads a record here.
-        Dim condition As Boolean = (_columnCount <> _currentRowIndex) AndAlso (row > 0)
-        If condition Or _allowSort Then
+        Dim condition As Boolean = (_previewRowIndex <> _currentRowIndex) AndAlso (row > 0)
+        If condition Or _forcePreviewReload Then
             ' An existing layout is reused: only its entity is replaced and it is refreshed,
             ' with no controls rebuilt.
             If Not _formContext Is Nothing AndAlso Not _formTemplate Is Nothing AndAlso Not _formComponent Is Nothing Then
@@ -231,7 +231,7 @@ Partial Public Class EntityListView
                     _formComponent = _formTemplate
                     _formComponent.FormComponentConfig(_formContext)
                     _formComponent.Show()
-                    If _isDataLoaded Then
+                    If _fitSplitterToTemplate Then
                         ' Example: a SplitContainer height of 600 and a template height of 250
                         ' put the splitter at 350, leaving panel 2 the template's own height;
                         ' nothing moves if the template is taller.
@@ -239,12 +239,12 @@ Partial Public Class EntityListView
                         If iDiff > 0 Then
                             SplitContainer1.SplitterDistance = iDiff
                         End If
-                        _isDataLoaded = False
+                        _fitSplitterToTemplate = False
                     End If
                 End If
                 ' Cleared so later calls with the same template only swap the entity and
                 ' refresh.
-                _allowSort = False
+                _forcePreviewReload = False
             End If
         Else
             If row <= 0 AndAlso Not SplitContainer1.Panel2Collapsed Then

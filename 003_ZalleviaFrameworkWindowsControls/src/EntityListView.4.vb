@@ -30,7 +30,7 @@ Partial Public Class EntityListView
     Private Const WhereClausePattern As String = "\bWHERE\b"
     Private Const OrderByClausePattern As String = "\bORDER\s+BY\b"
     Private Const BracketPattern As String = "[()]"
-    Private _isDataLoaded As Boolean = True
+    Private _fitSplitterToTemplate As Boolean = True
     Private _isDataRefreshing As Boolean = True
     Private _columnResizing As Boolean = False
     Private _caption As String = String.Empty
@@ -140,7 +140,7 @@ Partial Public Class EntityListView
     Private _asyncLoadStarted As Boolean = False
 
 
-    Private _parentRecordId2 As Long = -1
+    Private _previewTemplateId As Long = -1
 
     Private _informUserOnCancel As Boolean = True
     ''' <summary>

@@ -294,8 +294,8 @@ Partial Public Class EntityListView
                 AllowInPlaceEditing = False
             End If
             ' A positive template id enables the preview toggle.
-            _parentRecordId2 = GetPreviewPaneTemplateId()
-            If _parentRecordId2 > 0 Then
+            _previewTemplateId = GetPreviewPaneTemplateId()
+            If _previewTemplateId > 0 Then
                 AllowTogglePreview = True
             Else
                 AllowTogglePreview = False

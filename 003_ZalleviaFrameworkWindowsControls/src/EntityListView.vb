@@ -101,7 +101,7 @@ Partial Public Class EntityListView
     Private _newRecordParameters As String
     Private _viewTypeId As Long
     Private _entityPermissions As EntityPermissions
-    Private _allowSort As Boolean
+    Private _forcePreviewReload As Boolean
     Private _allowInPlaceEditing As Boolean
     Private _allowTogglePreview As Boolean
     Private _captionText As String
@@ -157,7 +157,7 @@ Partial Public Class EntityListView
     Private _currencyType As CurrencyTypeData
     Private _entityPlugIn As EntityPlugIn
     Private _viewExtension As IZalleviaViewExtension
-    Private _columnCount As Integer
+    Private _previewRowIndex As Integer
     Private _currentRowIndex As Integer
     Private _recordKeys As System.Collections.ArrayList
     Private _viewInfo As ViewInfo
