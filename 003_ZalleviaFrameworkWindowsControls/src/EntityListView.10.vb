@@ -107,7 +107,7 @@ Private Sub PopulateGrid(ByRef rsEntities As IDataReader)
             ' Other code must set this flag to True before any row is read. The loop only
             ' yields with Sleep(0) and has no timeout, so this thread waits here until the
             ' flag is set.
-            Do Until _isElapsedTimerRunning = True
+            Do Until _gridPrepared = True
                 Thread.Sleep(0)
             Loop
         End If

@@ -124,10 +124,10 @@ Partial Public Class EntityListView
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub GrowToFitResults()
-        _flushPending = True
-        ' _flushPending is always True at this point, so only a started async load skips the
+        _growToFitPending = True
+        ' _growToFitPending is always True at this point, so only a started async load skips the
         ' sizing. The flag then stays set until FitSizeToGrid clears it.
-        If _flushPending And Not _asyncLoadStarted Then
+        If _growToFitPending And Not _asyncLoadStarted Then
             FitSizeToGrid()
         End If
     End Sub
@@ -188,7 +188,7 @@ Partial Public Class EntityListView
         Finally
 
             ' Finally clears the flag even when setting the size or raising the event fails.
-            _flushPending = False
+            _growToFitPending = False
         End Try
     End Sub
 

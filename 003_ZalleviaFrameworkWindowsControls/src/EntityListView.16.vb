@@ -274,7 +274,7 @@ Partial Public Class EntityListView
     Private Sub RestoreSavedViewId(ByRef Cancel As Boolean)
         ' This is attached to BeforeLoad only while ExecuteViewSQL runs from an ADD message.
         ' It puts back the view ID saved before the load. Cancel is never set.
-        Me._viewId = Me._lastChangeId
+        Me._viewId = Me._savedViewId
     End Sub
 
     ''' <summary>
@@ -313,13 +313,13 @@ Partial Public Class EntityListView
                                     ' restored by the BeforeLoad handler during the load, and
                                     ' restored again afterwards. The handler is removed
                                     ' straight after, so later loads are unaffected.
-                                    _lastChangeId = _viewId
+                                    _savedViewId = _viewId
                                     If _viewSql <> "" Then
                                         AddHandler BeforeLoad, AddressOf RestoreSavedViewId
                                         ExecuteViewSQL(_viewSql)
                                         RemoveHandler BeforeLoad, AddressOf RestoreSavedViewId
                                     End If
-                                    _viewId = _lastChangeId
+                                    _viewId = _savedViewId
                                     _columnsLoaded = True
                                     uToolbar.Tools(StringLookup.Decode("ᒹᓛᓘᓙᓎᓛᓝᓒᓎᓜ")).SharedProps.Enabled = True
                                     mnuViewProperties.Enabled = True
@@ -528,7 +528,7 @@ Partial Public Class EntityListView
 
             'resize all the rows to try to be consistent
             fgMain.Redraw = False
-            Me._columnChangeNotified = True
+            Me._rowHeightChanged = True
             Me._rowHeight = fgMain.Rows(e.Row).HeightDisplay
             For Each GridRow In fgMain.Rows
                 ' The header and nested node rows keep their own heights. Only ordinary rows

@@ -383,7 +383,7 @@ Partial Public Class EntityListView
     Private Sub HandleAfterColumnResize(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles fgMain.AfterResizeColumn
         RaiseEvent AfterResizeColumn(e.Col)
         ' Cleared only after the host has handled AfterResizeColumn.
-        _columnResizing = False
+        _autoResizeColumns = False
     End Sub
 
     ''' <summary>

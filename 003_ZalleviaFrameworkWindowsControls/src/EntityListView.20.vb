@@ -307,7 +307,7 @@ Partial Public Class EntityListView
             Throw New ArgumentNullException("FormTemplateContext")
         End If
 
-        Me._isEnabledState = False
+        Me._updateMruList = False
         Me._activeTemplateContext = FormTemplateContext
         ' FormTemplateContext.GE must not be Nothing, because its credentials are read here.
         _zalleviaApplication = New Zallevia.Framework.Application.ZalleviaApplication(FormTemplateContext.GE.UserCredentials)

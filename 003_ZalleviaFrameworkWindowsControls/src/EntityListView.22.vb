@@ -106,9 +106,9 @@ Partial Public Class EntityListView
                                     Dim sSetting As String = Me._zalleviaApplication.GetUserValue(-1, -1, _
                                         StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ") & UserCredentials.SQLLogin.ToString() & StringLookup.Decode("ᓈ") & ViewID, StringLookup.Decode("ᒽᒻᒾᒮ"))
                                     If sSetting = StringLookup.Decode("ᒽᒻᒾᒮ") Then
-                                        _columnResizing = True
+                                        _autoResizeColumns = True
                                     Else
-                                        _columnResizing = False
+                                        _autoResizeColumns = False
                                     End If
                                     ' False loads the full view definition, not only its
                                     ' settings.

@@ -72,7 +72,7 @@ Partial Public Class EntityListView
     Private Sub HandleRefreshRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAutoResizeColumn.Click
         ' The flag is set before the refresh so that pass can see that columns are to be
         ' auto-sized.
-        _columnResizing = True
+        _autoResizeColumns = True
         Refresh(False)
     End Sub
 #End Region

@@ -352,7 +352,7 @@ Partial Public Class EntityListView
         If ApplicationObject Is Nothing Then
             Throw New ArgumentNullException("ApplicationObject")
         End If
-        Me._isEnabledState = False
+        Me._updateMruList = False
 
         Me.UserCredentials = ApplicationObject.UserCredentials
         Me._partId = PartID

@@ -31,8 +31,8 @@ Partial Public Class EntityListView
     Private Const OrderByClausePattern As String = "\bORDER\s+BY\b"
     Private Const BracketPattern As String = "[()]"
     Private _fitSplitterToTemplate As Boolean = True
-    Private _isDataRefreshing As Boolean = True
-    Private _columnResizing As Boolean = False
+    Private _layoutUnchanged As Boolean = True
+    Private _autoResizeColumns As Boolean = False
     Private _caption As String = String.Empty
 
     Private _entityId As Long = -1
@@ -95,7 +95,7 @@ Partial Public Class EntityListView
 
 
     Private _displayRecordAsModal As Boolean = False
-    Private _isElapsedTimerRunning As Boolean = False
+    Private _gridPrepared As Boolean = False
 
     Private _cancelRequested As Boolean = False
 
@@ -114,7 +114,7 @@ Partial Public Class EntityListView
 
     Private _isCancelRequested2 As Boolean = False
 
-    Private _columnChangeNotified As Boolean = False
+    Private _rowHeightChanged As Boolean = False
 
     Private _isSaving As Boolean = False
 
@@ -134,7 +134,7 @@ Partial Public Class EntityListView
     Private _findDirection As Integer = -1
 
 
-    Private _flushPending As Boolean = False
+    Private _growToFitPending As Boolean = False
 
 
     Private _asyncLoadStarted As Boolean = False
@@ -158,7 +158,7 @@ Partial Public Class EntityListView
     Private _bringToFrontOnExecute As Boolean = True
 
 
-    Private _isEnabledState As Boolean = True
+    Private _updateMruList As Boolean = True
 
     Private _isReadOnly As Boolean = False
 
@@ -176,14 +176,14 @@ Partial Public Class EntityListView
     Private _accentColor As Color = SystemColors.Control
     Private _baseViewName As String = String.Empty
 
-    Private _defaultCaption As String = String.Empty
+    Private _readerError As String = String.Empty
 
     Private _callbackPending As Boolean = False
 
     Private _cellPadding As Integer = 4
 
 
-    Private _lastChangeId As Long = -1
+    Private _savedViewId As Long = -1
 
 
 

@@ -149,13 +149,13 @@ Partial Public Class EntityListView
 
         ' The key joins a fixed prefix, the SQL login and the view ID, so the stored setting is
         ' separate for each user and view. Only when the returned value equals the compared string
-        ' is _columnResizing turned off; any other value turns it on.
+        ' is _autoResizeColumns turned off; any other value turns it on.
         If _zalleviaApplication.GetUserValue(-1, -1, StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ") & _
         Me.UserCredentials.SQLLogin.ToString() & StringLookup.Decode("ᓈ") & _currentViewId, StringLookup.Decode("ᒽᒻᒾᒮ")) = StringLookup.Decode("ᒯᒪᒵᒼᒮ") Then
             'Sort preferences have not been set. Use these only the first time.
-            _columnResizing = False
+            _autoResizeColumns = False
         Else
-            _columnResizing = True
+            _autoResizeColumns = True
         End If
 
         ' set up things needed for execution.
@@ -317,7 +317,7 @@ Partial Public Class EntityListView
         Me.mnuViewProperties.Enabled = True
         Me.UpdateToolbarVisibility()
 
-        _isElapsedTimerRunning = False
+        _gridPrepared = False
 
         ' The sub-view tool is shown only when the view has sub-views.
         Me.uToolbar.Tools(StringLookup.Decode("ᒱᓒᓎᓛᓊᓛᓌᓑᓢᒬᓕᓘᓜᓎ")).SharedProps.Visible = HasSubViews()
@@ -335,7 +335,7 @@ Partial Public Class EntityListView
         End If
 
         ' update MRU list 
-        If _isEnabledState AndAlso Not _initialized Then
+        If _updateMruList AndAlso Not _initialized Then
             Dim st As New DataAction(Me.UserCredentials)
             Dim sb As New System.Text.StringBuilder
             ' make sure we have a view id that is not in the current session
@@ -653,7 +653,7 @@ Partial Public Class EntityListView
         ' setup the form
         Me.UpdateToolbarVisibility()
 
-        _isElapsedTimerRunning = False
+        _gridPrepared = False
 
         ' this is only needed the first time, not every subsequent time
         If Not _zalleviaApplication Is Nothing AndAlso Not _zalleviaApplication.UserCredentials Is Nothing AndAlso _zalleviaApplication.UserCredentials.CultureID > -1 Then

@@ -91,7 +91,7 @@ Partial Public Class EntityListView
         ' Setup our toolbar to match our settings
         UpdateToolbarVisibility()
 
-        _isElapsedTimerRunning = False
+        _gridPrepared = False
 
         If Not (_zalleviaApplication Is Nothing) AndAlso Not (_zalleviaApplication.UserCredentials Is Nothing) AndAlso _zalleviaApplication.UserCredentials.CultureID > -1 Then
             ApplyLocalizedText()
@@ -153,7 +153,7 @@ Partial Public Class EntityListView
                                 iSaveIndex = CInt(IIf(blnIncludeSequenceNumber, col.Index, IIf(col.Index > iFirstVisibleColumnIndex, col.Index - 1, col.Index)))
                                 If iSaveIndex <> cnfg.Width Then
                                     HasColumnSizeChanged = True
-                                    _isDataRefreshing = False
+                                    _layoutUnchanged = False
                                     Exit For
                                 End If
                             End If
@@ -170,7 +170,7 @@ Partial Public Class EntityListView
                                 If (HasColumnSizeChanged OrElse ((iSaveIndex <> cnfg.Width) OrElse (Math.Abs(cnfg.Height - col.Width) > 1))) Then
                                     sb.AppendFormat(StringLookup.Decode("ᓎᓡᓎᓌᒉᓤᒙᓦᒗᓍᓋᓘᒗᓜᓙᒾᓙᓍᓊᓝᓎᒿᓒᓎᓠᒯᓒᓎᓕᓍᒉᒩᒿᓒᓎᓠᒲᒭᒦᓤᒚᓦᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᓤᒛᓦᒕᒩᒷᓊᓖᓎᒦᒐᓤᒜᓦᒐᒕᒩᓀᓒᓍᓝᓑᒦᓤᒝᓦᒕᒩᒷᓎᓠᒼᓎᓚᒦ"), _
                                         strViewsDatabase, ViewID, cnfg.Width, col.Name, col.Width)
-                                    _isDataRefreshing = False
+                                    _layoutUnchanged = False
                                     If HasColumnSizeChanged Then
                                         sb.Append(iSaveIndex + _columnInfo.Count)
                                     Else
@@ -187,11 +187,11 @@ Partial Public Class EntityListView
                             StringLookup.Decode("ᒗᓍᓋᓘᒗᓜᓙᒿᓒᓎᓠᒯᓒᓎᓕᓍᓜᒻᓎᓜᓎᓚᓞᓎᓗᓌᓎᒉᒩᒿᓒᓎᓠᒲᒭᒦ"), ViewID, Environment.NewLine))
                     End If
 
-                    If _columnChangeNotified Then
+                    If _rowHeightChanged Then
                         sb.AppendFormat(StringLookup.Decode("ᓎᓡᓎᓌᒉᓤᒙᓦᒗᓍᓋᓘᒗᓜᓙᒾᓙᓍᓊᓝᓎᒿᓒᓎᓠᒉᒩᒲᒭᒦᓤᒚᓦᒕᒩᒻᓘᓠᒱᓎᓒᓐᓑᓝᒦᓤᒛᓦ") & Environment.NewLine, _
                             strViewsDatabase, ViewID, _rowHeight)
-                        _columnChangeNotified = False
-                        _isDataRefreshing = False
+                        _rowHeightChanged = False
+                        _layoutUnchanged = False
                     End If
 
                     If fgMain.Cols("ID") IsNot Nothing AndAlso fgMain.TopRow > 0 AndAlso fgMain.Rows.Count > fgMain.TopRow Then
@@ -237,13 +237,13 @@ Partial Public Class EntityListView
             ' this instance, so that we don't do it more than once,
             ' and don't do it at all in the case of an error.
 
-            If (Not (Me._isDataRefreshing) AndAlso Not (Me._columnResizing)) Then
+            If (Not (Me._layoutUnchanged) AndAlso Not (Me._autoResizeColumns)) Then
                 _zalleviaApplication.SetUserValue(-1, -1, _
                     StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ") & UserCredentials.SQLLogin.ToString & StringLookup.Decode("ᓈ") & CStr(Me.ViewID), StringLookup.Decode("ᒯᒪᒵᒼᒮ"))
-                Me._isDataRefreshing = True
+                Me._layoutUnchanged = True
                 Return
             Else
-                If (Me._columnResizing) Then
+                If (Me._autoResizeColumns) Then
                     _zalleviaApplication.SetUserValue(-1, -1, _
                         StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ") & UserCredentials.SQLLogin.ToString & StringLookup.Decode("ᓈ") & CStr(Me.ViewID), StringLookup.Decode("ᒽᒻᒾᒮ"))
                 End If
@@ -264,7 +264,7 @@ Partial Public Class EntityListView
         Try
             _callbackState = nState
             _dataReader = datareader
-            _defaultCaption = strAdditionalErrorInfo
+            _readerError = strAdditionalErrorInfo
             ' Are we a window?
             If Me.IsHandleCreated Then
                 _callbackPending = False
@@ -281,7 +281,7 @@ Partial Public Class EntityListView
     Protected Overridable Sub OnDataReaderCallback()
         Dim reader As IDataReader
         reader = _dataReader
-        Dim strError As String = _defaultCaption
+        Dim strError As String = _readerError
         Try
             If reader Is Nothing AndAlso strError.Length = 0 Then
                 Return
@@ -318,7 +318,7 @@ Partial Public Class EntityListView
             End If
             ApplyViewLayout(False)
             _asyncLoadStarted = False
-            If _flushPending Then
+            If _growToFitPending Then
                 FitSizeToGrid()
             End If
             Cursor = Cursors.Default

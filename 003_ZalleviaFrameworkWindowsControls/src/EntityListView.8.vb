@@ -122,7 +122,7 @@ Partial Public Class EntityListView
                         ' been built yet. Without a view they are taken from the reader's own
                         ' fields.
                         If _viewId > 0 Then
-                            If _currentPage = 1 AndAlso Not _isElapsedTimerRunning Then
+                            If _currentPage = 1 AndAlso Not _gridPrepared Then
                                 ProcessReader(Nothing, bUsingPagingTool)
                             End If
                         Else
@@ -162,7 +162,7 @@ Partial Public Class EntityListView
                     ' For a view, the columns come from the view definition and not from the
                     ' reader, so they are built here while the query is still running. Rows
                     ' arrive later through QueueDataReader.
-                    If _currentPage = 1 AndAlso Not _isElapsedTimerRunning AndAlso _viewId > 0 Then
+                    If _currentPage = 1 AndAlso Not _gridPrepared AndAlso _viewId > 0 Then
                         ProcessReader(Nothing, bUsingPagingTool)
                     End If
 
@@ -222,7 +222,7 @@ Partial Public Class EntityListView
         Try
             ' Grid setup runs only once per control. The flag is set below before the columns
             ' are rebuilt, so later pages refresh only the tools.
-            If Not _isElapsedTimerRunning Then
+            If Not _gridPrepared Then
                 PrepareGrid()
 
 
@@ -236,7 +236,7 @@ Partial Public Class EntityListView
                     End If
                 End If
 
-                _isElapsedTimerRunning = True
+                _gridPrepared = True
                 RebuildGridColumns()
                 ' This runs after the columns are rebuilt because it looks up the sort column
                 ' by name.
