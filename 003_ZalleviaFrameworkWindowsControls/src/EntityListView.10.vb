@@ -441,14 +441,14 @@ SkipRecordID:
         ' layout and sort are always applied.
         tmrWaiting.Stop()
         ApplyViewLayout(False)
-        ' _isCellEditing is held True for the length of ApplySortOrder and the sort.
-        _isCellEditing = True
+        ' _isApplyingSort is held True for the length of ApplySortOrder and the sort.
+        _isApplyingSort = True
         ApplySortOrder()
-        If _findDirection >= 0 Then
+        If _sortColumn >= 0 Then
             ' if we've set a sort column, then do the sort
-            fgMain.Sort(_sortFlags, _findDirection)
+            fgMain.Sort(_sortFlags, _sortColumn)
         End If
-        _isCellEditing = False
+        _isApplyingSort = False
 
         ' if the operation was canceled by the user via the Cancel button,
         ' then notify the user that it was cancelled.

@@ -205,8 +205,8 @@ Partial Public Class EntityListView
         If e.KeyCode = Keys.Back Or (e.KeyCode = Keys.Delete AndAlso _
             Me.fgMain.Cols(lCol).DataType.ToString = "System.DateTime") Then
 
-            If Me._captionText = Nothing Then
-                Me._captionText = DateSerial(1900, 1, 1).ToString
+            If Me._valueBeforeEdit = Nothing Then
+                Me._valueBeforeEdit = DateSerial(1900, 1, 1).ToString
             End If
 
             Me.fgMain.Rows(lrow).Item(lCol) = Nothing
@@ -234,10 +234,10 @@ Partial Public Class EntityListView
 
     Private Sub HandleGridMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgMain.MouseUp
 
-        ' The first mouse-up after a save is consumed and does nothing else; the flag is cleared
+        ' The first mouse-up after a row resize is consumed and does nothing else; the flag is cleared
         ' so the next click is handled normally.
-        If Me._isSaving Then
-            Me._isSaving = False
+        If Me._ignoreNextMouseUp Then
+            Me._ignoreNextMouseUp = False
             Exit Sub
         End If
 
@@ -251,7 +251,7 @@ Partial Public Class EntityListView
 
             ' Records whether this mouse-up landed on a data row. HandleDoubleClick requires it
             ' before opening the record form.
-            Me._isCancelRequested2 = hitInfo.Row > 0
+            Me._lastClickOnDataRow = hitInfo.Row > 0
 
             ' In column 0 of a data row, a click toggles the sub-view node. "=" marks an expanded
             ' row and "-" a collapsed one, and MouseMove reads these glyphs.
@@ -284,7 +284,7 @@ Partial Public Class EntityListView
                 Else
                     ' A top-level row with no children gets its sub-view rows built on first
                     ' click.
-                    If Not Me._isClosing AndAlso clickedRow.Node.Level = 0 AndAlso clickedRow.Node.Children = 0 Then
+                    If Not Me._isAddingSubViewRows AndAlso clickedRow.Node.Level = 0 AndAlso clickedRow.Node.Children = 0 Then
                         'At this point, the current row has no child rows. 
                         Me.AddSubViewRows(clickedRow)
                         ' With exactly one sub-view, its row is expanded at once and its
@@ -348,8 +348,8 @@ Partial Public Class EntityListView
     End Sub
 
     Private Sub CancelInvalidRowSelection(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles fgMain.BeforeCollapse
-        ' Collapse requests for negative rows are refused except while closing.
-        If Not Me._isClosing AndAlso e.Row < 0 Then
+        ' Collapse requests for negative rows are refused except while sub-view rows are being added.
+        If Not Me._isAddingSubViewRows AndAlso e.Row < 0 Then
             e.Cancel = True
         End If
     End Sub
@@ -365,7 +365,7 @@ Partial Public Class EntityListView
             liCol = el.MouseCol
             If Me.HasSubViews() Then
                 'TreeView Support Code
-                If Not (liRow = Me._findMatchColumn AndAlso liCol = Me._findCount) Then
+                If Not (liRow = Me._lastMouseRow AndAlso liCol = Me._lastMouseCol) Then
                     If liRow >= 0 And _
                         liRow < el.Rows.Count Then
                         'Reset the previous collapsed row
@@ -396,8 +396,8 @@ Partial Public Class EntityListView
                             Me._expandedRowIndex = liRow
                         End If
                     End If
-                    Me._findMatchColumn = liRow
-                    Me._findCount = liCol
+                    Me._lastMouseRow = liRow
+                    Me._lastMouseCol = liCol
                 End If
             End If
 
@@ -445,7 +445,7 @@ Partial Public Class EntityListView
                     If Not bCancel Then
                         'on readonly grid always display the record form
                         If Me._entityPermissions.Read = EntityPermissionType.ReadPermission AndAlso Me._allowOpenRecord AndAlso Me.InPlaceEditMode = ELVInPlaceEditMode.NoEditMode _
-                            AndAlso Me._isCancelRequested2 Then
+                            AndAlso Me._lastClickOnDataRow Then
                             Me.DisplayEntityRecord(Me.fgMain.Row, False)
                         End If
                         ' The after events are raised even when the conditions above keep the

@@ -448,7 +448,7 @@ Partial Public Class EntityListView
     Private Sub AddSubViewRows(ByVal parentRow As C1.Win.C1FlexGrid.Row)
         ' The flag stays set while the rows are being inserted and is cleared at the end.
         ' Redraw is turned back on at that same point.
-        _isClosing = True
+        _isAddingSubViewRows = True
         fgMain.Redraw = False
         parentRow.Item(0) = StringLookup.Decode("ᒖ")
         Dim subView As ELVSubView
@@ -523,7 +523,7 @@ Partial Public Class EntityListView
         Next
 
         fgMain.Redraw = True
-        _isClosing = False
+        _isAddingSubViewRows = False
     End Sub
 
 End Class

@@ -473,7 +473,7 @@ Partial Public Class EntityListView
     'VI 15616
     Private Sub OnColumnSortRequested(ByVal sender As Object, ByVal e As SortColEventArgs) Handles fgMain.BeforeSort
         'Fix to avoid Column Index out of range exception when sorting by clicking column header
-        If _isCellEditing Then
+        If _isApplyingSort Then
 
             'By clicking on a header in the header row along the top we may cause a sort.  Prior versions of
             'this code did nothing to abort sorting in the case of a click on the header, but we must be very careful
@@ -502,7 +502,7 @@ Partial Public Class EntityListView
             End If
         End If
         'save the last sort eventargs so it can be applied after printing
-        _findDirection = e.Col
+        _sortColumn = e.Col
         _sortFlags = e.Order
 
     End Sub
@@ -521,10 +521,10 @@ Partial Public Class EntityListView
             e.Cancel = True
         ElseIf fgMain.Rows(e.Row).IsNode AndAlso fgMain.Rows(e.Row).Node.Level > 0 Then
             ' VI 14648: Don't permit resize on sub-levels of nodes.
-            Me._isSaving = True
+            Me._ignoreNextMouseUp = True
         ElseIf Not fgMain.Rows(e.Row).IsNode OrElse (fgMain.Rows(e.Row).IsNode AndAlso fgMain.Rows(e.Row).Node.Level = 0) Then
             ' Restrict top-level nodes and regular grid rows.
-            Me._isSaving = True
+            Me._ignoreNextMouseUp = True
 
             'resize all the rows to try to be consistent
             fgMain.Redraw = False

@@ -98,8 +98,8 @@ Partial Public Class EntityListView
                 End If
             End If
             ' Find state is reset to -1 whenever the mouse leaves a grid that has sub-views.
-            _findMatchColumn = -1
-            _findCount = -1
+            _lastMouseRow = -1
+            _lastMouseCol = -1
         End If
     End Sub
 
@@ -239,7 +239,7 @@ Partial Public Class EntityListView
             sNewEdit = CStr(fgMain.GetData(e.Row, e.Col))
             ' Only the value captured in BeforeEdit is compared, after trimming. An edit that
             ' changes nothing but surrounding spaces is not queued.
-            If Trim(_captionText) <> Trim(sNewEdit) Then
+            If Trim(_valueBeforeEdit) <> Trim(sNewEdit) Then
                 Dim sFieldName As String
                 Dim vi As Zallevia.Framework.Application.ViewInfo = _zalleviaApplication.View(ViewID)
                 ' Base views name their columns after entity fields. Other views map the
@@ -259,7 +259,7 @@ Partial Public Class EntityListView
 
             ' Always cleared, so a stale captured value is never compared against the next
             ' edit.
-            _captionText = ""
+            _valueBeforeEdit = ""
         Catch ex As Exception
             ExceptionManager.Publish(ex)
         End Try
@@ -279,7 +279,7 @@ Partial Public Class EntityListView
             e.Cancel = True
         Else
             ' Stores the value before the edit for AddPendingCellChange to compare with.
-            _captionText = CStr(fgMain.GetData(e.Row, e.Col))
+            _valueBeforeEdit = CStr(fgMain.GetData(e.Row, e.Col))
         End If
         fRow = Nothing
 

@@ -112,11 +112,11 @@ Partial Public Class EntityListView
     Private _parentRecordId As Long = -1
 
 
-    Private _isCancelRequested2 As Boolean = False
+    Private _lastClickOnDataRow As Boolean = False
 
     Private _rowHeightChanged As Boolean = False
 
-    Private _isSaving As Boolean = False
+    Private _ignoreNextMouseUp As Boolean = False
 
     Private _highlightedRecordId As Long = -1
 
@@ -128,10 +128,10 @@ Partial Public Class EntityListView
 
     Private _expandedRowIndex As Integer = -1
 
-    Private _isCellEditing As Boolean = False
+    Private _isApplyingSort As Boolean = False
 
 
-    Private _findDirection As Integer = -1
+    Private _sortColumn As Integer = -1
 
 
     Private _growToFitPending As Boolean = False

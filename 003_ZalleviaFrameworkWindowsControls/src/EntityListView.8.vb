@@ -503,17 +503,17 @@ Partial Public Class EntityListView
             'If NullSort
             If v.PrimarySortField = "" Then
 
-                _findDirection = -1
+                _sortColumn = -1
 
             ElseIf fgMain.Cols.Contains(v.PrimarySortField) Then
-                _findDirection = fgMain.Cols(v.PrimarySortField).Index
+                _sortColumn = fgMain.Cols(v.PrimarySortField).Index
                 If v.PrimarySortAsc Then
                     _sortFlags = SortFlags.Ascending
                 Else
                     _sortFlags = SortFlags.Descending
                 End If
             Else
-                _findDirection = -1
+                _sortColumn = -1
             End If
 
             v = Nothing

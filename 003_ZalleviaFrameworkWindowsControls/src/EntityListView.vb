@@ -104,7 +104,7 @@ Partial Public Class EntityListView
     Private _forcePreviewReload As Boolean
     Private _allowInPlaceEditing As Boolean
     Private _allowTogglePreview As Boolean
-    Private _captionText As String
+    Private _valueBeforeEdit As String
     ''' <summary>
     ''' A Color field starts as Color.Empty, not Black, so code reading it before assignment
     ''' should test IsEmpty.
@@ -139,8 +139,8 @@ Partial Public Class EntityListView
     Private _findPattern As String
     Private _findStartRow As Integer
     Private _findColumnIndex As Integer
-    Private _findMatchColumn As Integer
-    Private _findCount As Integer
+    Private _lastMouseRow As Integer
+    Private _lastMouseCol As Integer
     Private _sortFlags As SortFlags
     ''' <summary>
     ''' These Regex fields are Shared, so one assignment affects every view. They are Nothing
@@ -177,7 +177,7 @@ Partial Public Class EntityListView
     ''' </summary>
     Private _dataReader As System.Data.IDataReader
     Private _isAutoSizing As Boolean
-    Private _isClosing As Boolean
+    Private _isAddingSubViewRows As Boolean
     Private _clickInPlaceEditDelegate As ClickInPlaceEditModeDelegate
     Private _clickTogglePreviewPane As ClickTogglePreviewPaneDelegate
     Private _activeTemplateContext As ZalleviaFormTemplateContext
