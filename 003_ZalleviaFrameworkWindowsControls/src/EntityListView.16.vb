@@ -259,8 +259,8 @@ Partial Public Class EntityListView
         End If
         'Remove this view from all view dependencies
         _newRecordActions.Remove(GetTopLevelELV)
-        _activeInvokers.Remove(GetTopLevelELV)
-        _deferredInvokers.Remove(GetTopLevelELV)
+        _openRecordActions.Remove(GetTopLevelELV)
+        _deleteRecordsActions.Remove(GetTopLevelELV)
         UpdateUserSettings()
 
     End Sub

@@ -308,15 +308,15 @@ Partial Public Class EntityListView
             Else
                 _newRecordActions.Add(currentTopLevelELV, AddressOf DisplayNewEntityRecord)
             End If
-            If (_activeInvokers.ContainsKey(currentTopLevelELV)) Then
-                _activeInvokers(currentTopLevelELV) = AddressOf DisplayCurrentRecord
+            If (_openRecordActions.ContainsKey(currentTopLevelELV)) Then
+                _openRecordActions(currentTopLevelELV) = AddressOf DisplayCurrentRecord
             Else
-                _activeInvokers.Add(currentTopLevelELV, AddressOf DisplayCurrentRecord)
+                _openRecordActions.Add(currentTopLevelELV, AddressOf DisplayCurrentRecord)
             End If
-            If (_deferredInvokers.ContainsKey(currentTopLevelELV)) Then
-                _deferredInvokers(currentTopLevelELV) = AddressOf DeleteSelectedRecords
+            If (_deleteRecordsActions.ContainsKey(currentTopLevelELV)) Then
+                _deleteRecordsActions(currentTopLevelELV) = AddressOf DeleteSelectedRecords
             Else
-                _deferredInvokers.Add(currentTopLevelELV, AddressOf DeleteSelectedRecords)
+                _deleteRecordsActions.Add(currentTopLevelELV, AddressOf DeleteSelectedRecords)
             End If
             Dim fRow As C1.Win.C1FlexGrid.Row
             Try

@@ -42,17 +42,17 @@ Partial Public Class EntityListView
                         End If
                     Case StringLookup.Decode("ᒸᓙᓎᓗ")
                         Dim topLevelEntityListView As EntityListView = GetTopLevelELV()
-                        If _activeInvokers.ContainsKey(topLevelEntityListView) = False Then
+                        If _openRecordActions.ContainsKey(topLevelEntityListView) = False Then
                             DisplayCurrentRecord()
                         Else
-                            _activeInvokers(topLevelEntityListView).Invoke()
+                            _openRecordActions(topLevelEntityListView).Invoke()
                         End If
                     Case StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ")
                         Dim topLevelEntityListView As EntityListView = GetTopLevelELV()
-                        If _deferredInvokers.ContainsKey(topLevelEntityListView) = False Then
+                        If _deleteRecordsActions.ContainsKey(topLevelEntityListView) = False Then
                             DeleteSelectedRecords()
                         Else
-                            _deferredInvokers(topLevelEntityListView).Invoke()
+                            _deleteRecordsActions(topLevelEntityListView).Invoke()
                         End If
                     Case StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ")
                         If Me._clickInPlaceEditDelegate IsNot Nothing Then

@@ -195,8 +195,8 @@ Partial Public Class EntityListView
     ''' Dictionary does not synchronize access, so any use of this table off the UI thread needs
     ''' its own locking.
     ''' </summary>
-    Private Shared _activeInvokers As New Dictionary(Of EntityListView, System.Windows.Forms.MethodInvoker)(8)
-    Private Shared _deferredInvokers As New Dictionary(Of EntityListView, System.Windows.Forms.MethodInvoker)(8)
+    Private Shared _openRecordActions As New Dictionary(Of EntityListView, System.Windows.Forms.MethodInvoker)(8)
+    Private Shared _deleteRecordsActions As New Dictionary(Of EntityListView, System.Windows.Forms.MethodInvoker)(8)
 
 #End Region
 
