@@ -195,7 +195,7 @@ Partial Public Class EntityListView
         Me.pnlWaiting.Size = Me.Size
     End Sub
 
-    Private Sub ClearCellOnKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles fgMain.KeyUp
+    Private Sub ClearCellOnKeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles fgMain.KeyUp
         Dim lrow As Integer
         Dim lCol As Integer
 
@@ -232,7 +232,7 @@ Partial Public Class EntityListView
         End Try
     End Sub
 
-    Private Sub HandleGridMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgMain.MouseUp
+    Private Sub HandleGridMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgMain.MouseUp
 
         ' The first mouse-up after a row resize is consumed and does nothing else; the flag is cleared
         ' so the next click is handled normally.
@@ -347,7 +347,7 @@ Partial Public Class EntityListView
 
     End Sub
 
-    Private Sub CancelInvalidRowSelection(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles fgMain.BeforeCollapse
+    Private Sub CancelInvalidCollapse(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RowColEventArgs) Handles fgMain.BeforeCollapse
         ' Collapse requests for negative rows are refused except while sub-view rows are being added.
         If Not Me._isAddingSubViewRows AndAlso e.Row < 0 Then
             e.Cancel = True
