@@ -176,7 +176,7 @@ Partial Public Class EntityListView
 
 #Region "Execute View"
 
-    Private Sub ShowFormTemplate(ByVal formTemplateID As Integer, ByVal row As Integer)
+    Private Sub ShowFormTemplate(ByVal formTemplateID As Integer, ByVal recordID As Integer)
         Dim pnl As Panel = SplitContainer1.Panel2
         pnl.SuspendLayout()
         ' make sure formtemplateID is correct for row
@@ -198,15 +198,15 @@ Partial Public Class EntityListView
                 _forcePreviewReload = True
             End If
         End If
-        ' The row argument is passed on as a record ID to GetEntityObject, not used as a grid
-        ' index; row <= 0 never loads a record here.
-        Dim condition As Boolean = (_previewRowIndex <> _currentRowIndex) AndAlso (row > 0)
+        ' recordID is passed on to GetEntityObject as the record to show, not used as a grid
+        ' index; recordID <= 0 never loads a record here.
+        Dim condition As Boolean = (_previewRowIndex <> _currentRowIndex) AndAlso (recordID > 0)
         If condition Or _forcePreviewReload Then
             ' An existing layout is reused: only its entity is replaced and it is refreshed,
             ' with no controls rebuilt.
             If Not _formContext Is Nothing AndAlso Not _formTemplate Is Nothing AndAlso Not _formComponent Is Nothing Then
                 SplitContainer1.Panel2Collapsed = False
-                _formContext.GE = _zalleviaApplication.GetEntityObject(EntityName, CType(row, Long))
+                _formContext.GE = _zalleviaApplication.GetEntityObject(EntityName, CType(recordID, Long))
                 _formComponent.Refresh()
             Else
                 ' form doesn't exist yet...
@@ -218,7 +218,7 @@ Partial Public Class EntityListView
                 _formTemplate.Dock = DockStyle.Fill
                 _formTemplate.Visible = True
                 _formTemplate.BringToFront()
-                _formContext = New ZalleviaFormTemplateContext(_zalleviaApplication.GetEntityObject(EntityName, CType(row, Long)))
+                _formContext = New ZalleviaFormTemplateContext(_zalleviaApplication.GetEntityObject(EntityName, CType(recordID, Long)))
                 ' No record collapses the pane and leaves _formComponent unset, so the next
                 ' call builds the layout again instead of refreshing it.
                 If _formContext.GE.RecordID <= 0 Then
@@ -247,7 +247,7 @@ Partial Public Class EntityListView
                 _forcePreviewReload = False
             End If
         Else
-            If row <= 0 AndAlso Not SplitContainer1.Panel2Collapsed Then
+            If recordID <= 0 AndAlso Not SplitContainer1.Panel2Collapsed Then
                 SplitContainer1.Panel2Collapsed = True
             End If
         End If

@@ -27,8 +27,8 @@ Partial Public Class EntityListView
 #End Region
     ''' <summary>Loads a page of data into the list view.</summary>
     ''' <param name="nPage">The page to load, starting at 1.</param>
-    ''' <param name="bUsingPagingTool">Passed on when the view layout is processed.</param>
-    Private Sub LoadPage(ByVal nPage As Integer, ByVal bUsingPagingTool As Boolean)
+    ''' <param name="bForceRefresh">Reload the view from the server when its columns are built.</param>
+    Private Sub LoadPage(ByVal nPage As Integer, ByVal bForceRefresh As Boolean)
         Dim bCancel As Boolean = False
         Dim strPagedSql As String
         Dim strLast As String
@@ -123,7 +123,7 @@ Partial Public Class EntityListView
                         ' fields.
                         If _viewId > 0 Then
                             If _currentPage = 1 AndAlso Not _gridPrepared Then
-                                ProcessReader(Nothing, bUsingPagingTool)
+                                ProcessReader(Nothing, bForceRefresh)
                             End If
                         Else
                             ProcessReader(r)
@@ -163,7 +163,7 @@ Partial Public Class EntityListView
                     ' reader, so they are built here while the query is still running. Rows
                     ' arrive later through QueueDataReader.
                     If _currentPage = 1 AndAlso Not _gridPrepared AndAlso _viewId > 0 Then
-                        ProcessReader(Nothing, bUsingPagingTool)
+                        ProcessReader(Nothing, bForceRefresh)
                     End If
 
                     ' set waiting flag
@@ -217,7 +217,7 @@ Partial Public Class EntityListView
     Private Sub ProcessReader(ByRef r As IDataReader)
         ProcessReader(r, False)
     End Sub
-    Private Sub ProcessReader(ByRef r As IDataReader, ByVal bIsClockedView As Boolean)
+    Private Sub ProcessReader(ByRef r As IDataReader, ByVal bForceRefresh As Boolean)
 
         Try
             ' Grid setup runs only once per control. The flag is set below before the columns
@@ -227,7 +227,7 @@ Partial Public Class EntityListView
 
 
                 If _viewId > 0 Then
-                    LoadColumns(bIsClockedView)
+                    LoadColumns(bForceRefresh)
                 Else
                     If Not r Is Nothing Then
                         AddColumnsFromReader(r)
@@ -344,9 +344,9 @@ Partial Public Class EntityListView
     ''' <summary>
     ''' Setup the columns in the grid from the view
     ''' </summary>
-    ''' <param name="bIsClockedView">Passed on when the view is retrieved</param>
+    ''' <param name="bForceRefresh">Reload the view from the server</param>
     ''' <remarks></remarks>
-    Private Sub LoadColumns(ByVal bIsClockedView As Boolean)
+    Private Sub LoadColumns(ByVal bForceRefresh As Boolean)
 
         Dim lngColLoop As Integer
         Dim viewInfo As ViewInfo
@@ -358,7 +358,7 @@ Partial Public Class EntityListView
 
 
         ' Get the view specified CustomRowHeight.
-        viewInfo = _zalleviaApplication.View(_viewId, bIsClockedView)
+        viewInfo = _zalleviaApplication.View(_viewId, bForceRefresh)
         ' A row height of zero or less in the view falls back to DEFAULT_ROW_Height (18).
         If viewInfo.RowHeight > 0 Then
             _rowHeight = viewInfo.RowHeight
