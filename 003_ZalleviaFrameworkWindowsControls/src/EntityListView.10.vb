@@ -503,15 +503,15 @@ Private Function AutoSizeRowHeight(ByVal iRowIndex As Integer) As Integer
 
     Dim iRowHeight As Integer
 
-    Dim iWidthCtr As Integer
-    Dim iDivisionFactor As Double
-    Dim iQuotient As Double = ELVConstants.iConst0  'If uninitialized, warning is display as "possible use  of unassigned variable"
+    Dim iLineCount As Integer
+    Dim overflowRatio As Double
+    Dim maxOverflowRatio As Double = ELVConstants.iConst0  'If uninitialized, warning is display as "possible use  of unassigned variable"
     Dim g As Graphics
     Dim stringWidth As Single   ' width of string being measured
 
-    Dim iDefaultWidth As Integer
+    Dim iColumnWidth As Integer
     Dim sizeText As SizeF = New SizeF
-    Dim fBrush As Font
+    Dim cellFont As Font
     g = Me.CreateGraphics
 
     ' Column 0 is skipped. The font is the row style's, else the grid's, so cell styles play
@@ -520,26 +520,26 @@ Private Function AutoSizeRowHeight(ByVal iRowIndex As Integer) As Integer
         If Not fgMain.Rows(iRowIndex)(colCt) Is Nothing AndAlso fgMain.Cols(colCt).Visible Then
 
             If Not fgMain.Rows(iRowIndex).Style Is Nothing Then
-                fBrush = fgMain.Rows(iRowIndex).Style.Font
+                cellFont = fgMain.Rows(iRowIndex).Style.Font
             Else
-                fBrush = fgMain.Font
+                cellFont = fgMain.Font
             End If
-            sizeText = g.MeasureString(fgMain.Rows(iRowIndex)(colCt).ToString.Trim, fBrush)
+            sizeText = g.MeasureString(fgMain.Rows(iRowIndex)(colCt).ToString.Trim, cellFont)
 
             stringWidth = sizeText.Width
 
-            iDefaultWidth = fgMain.Cols(colCt).Width
+            iColumnWidth = fgMain.Cols(colCt).Width
 
             ' The cell with the largest overflow ratio decides the line count. For example,
             ' text 240 wide in a column 104 wide with padding 4 gives 2.4. Only that cell is
             ' passed to CountWrappedLines.
-            iDivisionFactor = stringWidth / (iDefaultWidth - _cellPadding)
-            If iDivisionFactor > iQuotient Then
-                iQuotient = iDivisionFactor
-                iWidthCtr = CountWrappedLines(colCt, iRowIndex, fBrush, g)
+            overflowRatio = stringWidth / (iColumnWidth - _cellPadding)
+            If overflowRatio > maxOverflowRatio Then
+                maxOverflowRatio = overflowRatio
+                iLineCount = CountWrappedLines(colCt, iRowIndex, cellFont, g)
                 ' The height is the wrapped line count times the text height, rounded up, plus
                 ' iConst2 per line.
-                iRowHeight = CInt(Math.Ceiling(CType(iWidthCtr * sizeText.Height, Double)) + (ELVConstants.iConst2 * iWidthCtr))
+                iRowHeight = CInt(Math.Ceiling(CType(iLineCount * sizeText.Height, Double)) + (ELVConstants.iConst2 * iLineCount))
             End If
 
         End If
@@ -564,11 +564,11 @@ End Function
 ''' <param name="iColCtr">Represents the index of the column</param>
 ''' <param name="iRowIdx">Represents the index of the row</param>
 ''' <returns>Returns an integer which represents the number of lines of the same string that can fit in the width of the column</returns>
-Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As Integer, ByVal fBrush As Font, ByRef grCurrent As Graphics, Optional ByVal strContent As String = "") As Integer
+Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As Integer, ByVal cellFont As Font, ByRef grCurrent As Graphics, Optional ByVal strContent As String = "") As Integer
 
     Dim inumberOfLines As Integer = ELVConstants.iConst0
     Dim stringWidth As Single   ' width of string being measured
-    Dim iDefaultWidth As Integer
+    Dim iColumnWidth As Integer
     Dim sizeText As SizeF = New SizeF
     Dim strContentLines() As String
     Dim iLength As Integer
@@ -580,14 +580,14 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
     End If
 
 
-    sizeText = grCurrent.MeasureString(strContent.Trim, fBrush)
+    sizeText = grCurrent.MeasureString(strContent.Trim, cellFont)
 
     stringWidth = sizeText.Width
 
-    iDefaultWidth = fgMain.Cols(iColCtr).Width
+    iColumnWidth = fgMain.Cols(iColCtr).Width
 
     ' The text fits on one line when the column is wider than the text plus padding.
-    If (iDefaultWidth > (stringWidth + _cellPadding)) Then
+    If (iColumnWidth > (stringWidth + _cellPadding)) Then
         inumberOfLines = ELVConstants.iConst1
     Else
         If strContent.Contains(ELVConstants.ELVEmptyStr) Then
@@ -602,15 +602,15 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
 
             strLine = strContentLines(iLength)
 
-            sizeText = grCurrent.MeasureString(strLine, fBrush)
+            sizeText = grCurrent.MeasureString(strLine, cellFont)
             stringWidth = sizeText.Width
 
-            While (iLength < strContentLines.Length - ELVConstants.iConst1) AndAlso (iDefaultWidth >= (stringWidth + _cellPadding))
+            While (iLength < strContentLines.Length - ELVConstants.iConst1) AndAlso (iColumnWidth >= (stringWidth + _cellPadding))
 
                 iLength = iLength + ELVConstants.iConst1
                 strLine = strLine & ELVConstants.ELVEmptyStr & strContentLines(iLength)
 
-                sizeText = grCurrent.MeasureString(strLine.Trim, fBrush)
+                sizeText = grCurrent.MeasureString(strLine.Trim, cellFont)
                 stringWidth = sizeText.Width
 
             End While
@@ -619,7 +619,7 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
             ' character in a recursive call, and counting resumes at the second word.
             If iLength = ELVConstants.iConst0 Then
 
-                inumberOfLines = CountWrappedLines(iColCtr, iRowIdx, fBrush, grCurrent, strContentLines(ELVConstants.iConst0))
+                inumberOfLines = CountWrappedLines(iColCtr, iRowIdx, cellFont, grCurrent, strContentLines(ELVConstants.iConst0))
                 iLength = ELVConstants.iConst1
 
             Else
@@ -633,7 +633,7 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
             Next
 
             If Not String.IsNullOrEmpty(strRemainingContent) Then
-                inumberOfLines = inumberOfLines + CountWrappedLines(iColCtr, iRowIdx, fBrush, grCurrent, strRemainingContent)
+                inumberOfLines = inumberOfLines + CountWrappedLines(iColCtr, iRowIdx, cellFont, grCurrent, strRemainingContent)
             End If
 
         Else
@@ -645,15 +645,15 @@ Private Function CountWrappedLines(ByVal iColCtr As Integer, ByVal iRowIdx As In
             ' the next starts at the ninth.
             Do
                 characterCt = characterCt + 1
-                sizeText = grCurrent.MeasureString(strContent.Trim.Substring(0, characterCt).Trim, fBrush)
+                sizeText = grCurrent.MeasureString(strContent.Trim.Substring(0, characterCt).Trim, cellFont)
                 stringWidth = sizeText.Width
 
-            Loop While (iDefaultWidth > (stringWidth + _cellPadding))
+            Loop While (iColumnWidth > (stringWidth + _cellPadding))
 
             If (characterCt + 1) >= strContent.Length Then
                 inumberOfLines = ELVConstants.iConst1
             Else
-                inumberOfLines = ELVConstants.iConst1 + CountWrappedLines(iColCtr, iRowIdx, fBrush, grCurrent, strContent.Trim.Substring(Math.Max(characterCt - ELVConstants.iConst1, ELVConstants.iConst1)))
+                inumberOfLines = ELVConstants.iConst1 + CountWrappedLines(iColCtr, iRowIdx, cellFont, grCurrent, strContent.Trim.Substring(Math.Max(characterCt - ELVConstants.iConst1, ELVConstants.iConst1)))
             End If
 
         End If

@@ -168,16 +168,16 @@ Partial Public Class EntityListView
 
     Private Sub OnBeforeSelChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgMain.BeforeSelChange
         Dim elv As EntityListView = GetTopLevelELV()
-        Dim viewInfo1 As ViewInfo
+        Dim viewInfo As ViewInfo
 
         Try
             ' Only the top-level list showing this same view drives the preview; nested lists with
             ' other views skip all of this.
             If (Me.ViewID > 0) AndAlso (elv.ViewID = Me.ViewID) Then
-                viewInfo1 = _zalleviaApplication.View(Me.ViewID, True)
+                viewInfo = _zalleviaApplication.View(Me.ViewID, True)
                 ' Syncs the toggle button with the stored view setting on every selection change,
                 ' before the button is read below.
-                If (viewInfo1.ShowPreviewPane) Then
+                If (viewInfo.ShowPreviewPane) Then
                     DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = True
                 Else
                     DirectCast(elv.uToolbar.Tools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ")), StateButtonTool).Checked = False
@@ -237,7 +237,7 @@ Partial Public Class EntityListView
             SplitContainer1.Panel2Collapsed = True
             ExceptionManager.Publish(ex)
         Finally
-            viewInfo1 = Nothing
+            viewInfo = Nothing
         End Try
 
     End Sub

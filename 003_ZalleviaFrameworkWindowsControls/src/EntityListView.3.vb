@@ -25,20 +25,20 @@ Partial Public Class EntityListView
             Throw New ArgumentOutOfRangeException(StringLookup.Decode("ᒰᒮ"), StringLookup.Decode("ᒶᓞᓜᓝᒉᓋᓎᒉᓜᓎᓝᒉᓝᓘᒉᓊᒉᓟᓊᓕᓒᓍᒉᓛᓎᓏᓎᓛᓎᓗᓌᓎᒗ"))
         End If
         Dim iRow As Integer = -1
-        Dim x As Integer
-        Dim k As Integer
+        Dim iIdCol As Integer
+        Dim iImageHeight As Integer
         ' check recordid col first since it is not a field normally
         If fgMain.Cols.Contains(StringLookup.Decode("ᒲᒭ")) Then
-            x = fgMain.Cols(StringLookup.Decode("ᒲᒭ")).Index
-            If RowIndex >= 0 AndAlso IsNumeric(fgMain.Rows(RowIndex)(x)) Then
-                If CLng(fgMain.Rows(RowIndex)(x)) = GE.RecordID Then
+            iIdCol = fgMain.Cols(StringLookup.Decode("ᒲᒭ")).Index
+            If RowIndex >= 0 AndAlso IsNumeric(fgMain.Rows(RowIndex)(iIdCol)) Then
+                If CLng(fgMain.Rows(RowIndex)(iIdCol)) = GE.RecordID Then
                     iRow = RowIndex
                 End If
             End If
             ' The lookup tries the given row, then the grid's current row, and only then scans
             ' every row; a match found earlier skips the later steps.
-            If iRow = -1 AndAlso IsNumeric(fgMain.Rows(fgMain.Row)(x)) Then
-                If CLng(fgMain.Rows(fgMain.Row)(x)) = GE.RecordID Then
+            If iRow = -1 AndAlso IsNumeric(fgMain.Rows(fgMain.Row)(iIdCol)) Then
+                If CLng(fgMain.Rows(fgMain.Row)(iIdCol)) = GE.RecordID Then
                     iRow = fgMain.Row
                 End If
             End If
@@ -46,8 +46,8 @@ Partial Public Class EntityListView
                 ' The scan starts at row 1 and stops at the first match, so with duplicate IDs
                 ' only the first row is updated; no match leaves the grid unchanged.
                 For j As Integer = 1 To fgMain.Rows.Count - 1
-                    If IsNumeric(fgMain.Rows(j)(x)) Then
-                        If CLng(fgMain.Rows(j)(x)) = GE.RecordID Then
+                    If IsNumeric(fgMain.Rows(j)(iIdCol)) Then
+                        If CLng(fgMain.Rows(j)(iIdCol)) = GE.RecordID Then
                             iRow = j
                             Exit For
                         End If
@@ -63,7 +63,7 @@ Partial Public Class EntityListView
                 Dim iLast As Integer = fgMain.Cols.Count - 1
                 Dim strField As String
                 Dim bOK As Boolean
-                Dim strCaption As String
+                Dim strImageError As String
                 If fgMain.Cols.Contains(StringLookup.Decode("ᓧᒼᓞᓋᒿᓒᓎᓠᒬᓊᓙᓝᓒᓘᓗ")) Then
                     iLast = iLast - 1
                     jStart = 2
@@ -105,13 +105,13 @@ Partial Public Class EntityListView
                                     End If
                                 ElseIf LCase(GE.Fields(strField).SQLDataType) = StringLookup.Decode("ᓟᓊᓛᓋᓒᓗᓊᓛᓢ") OrElse LCase(GE.Fields(strField).SQLDataType) = StringLookup.Decode("ᓟᓊᓛᓋᓒᓗᓊᓛᓢᒑᓖᓊᓡᒒ") Then
                                     ' special condition, image data
-                                    strCaption = ""
+                                    strImageError = ""
                                     ' The image goes to the column found by field name, not to
-                                    ' column j; the caption replaces the cell text only when
+                                    ' column j; the error text replaces the cell text only when
                                     ' one is returned.
-                                    fgMain.SetCellImage(iRow, fgMain.Cols(strField).SafeIndex, byteArrayToImage(TryCast(GE.GetValue(strField), Byte()), k, strCaption))
-                                    If Not String.IsNullOrEmpty(strCaption) Then
-                                        fgMain.SetData(iRow, fgMain.Cols(strField).SafeIndex, strCaption, False)
+                                    fgMain.SetCellImage(iRow, fgMain.Cols(strField).SafeIndex, byteArrayToImage(TryCast(GE.GetValue(strField), Byte()), iImageHeight, strImageError))
+                                    If Not String.IsNullOrEmpty(strImageError) Then
+                                        fgMain.SetData(iRow, fgMain.Cols(strField).SafeIndex, strImageError, False)
                                     End If
                                 ElseIf GE.Fields(strField).EncryptData Then
                                     ' field data is encrypted, we shouldn't decrypt it here

@@ -13,34 +13,34 @@ Partial Public Class EntityListView
     ''' </summary>
     Public Sub DoToolBarAction(ByVal iToolBar As ELVToolbarEnum)
         Dim oItem As Infragistics.Win.UltraWinToolbars.ToolBase = Nothing
-        Dim oToolsColColumns As Infragistics.Win.UltraWinToolbars.RootToolsCollection = Me.uToolbar.Tools
+        Dim oTools As Infragistics.Win.UltraWinToolbars.RootToolsCollection = Me.uToolbar.Tools
         Select Case iToolBar
             Case ELVToolbarEnum.DoAddToList
-                oItem = oToolsColColumns(StringLookup.Decode("ᒪᓍᓍᒽᓘᒵᓒᓜᓝ"))
+                oItem = oTools(StringLookup.Decode("ᒪᓍᓍᒽᓘᒵᓒᓜᓝ"))
             Case ELVToolbarEnum.DoBulkMessaging
-                oItem = oToolsColColumns(StringLookup.Decode("ᒶᓎᓜᓜᓊᓐᓒᓗᓐ"))
+                oItem = oTools(StringLookup.Decode("ᒶᓎᓜᓜᓊᓐᓒᓗᓐ"))
             Case ELVToolbarEnum.DoDelete
-                oItem = oToolsColColumns(StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ"))
+                oItem = oTools(StringLookup.Decode("ᒭᓎᓕᓎᓝᓎ"))
             Case ELVToolbarEnum.DoExcel
-                oItem = oToolsColColumns(StringLookup.Decode("ᒮᓡᓌᓎᓕ"))
+                oItem = oTools(StringLookup.Decode("ᒮᓡᓌᓎᓕ"))
             Case ELVToolbarEnum.DoFindDialog
-                oItem = oToolsColColumns(StringLookup.Decode("ᒯᓒᓗᓍ"))
+                oItem = oTools(StringLookup.Decode("ᒯᓒᓗᓍ"))
             Case ELVToolbarEnum.DoInPlaceEdit
-                oItem = oToolsColColumns(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ"))
+                oItem = oTools(StringLookup.Decode("ᒲᓗᒹᓕᓊᓌᓎᒮᓍᓒᓝ"))
             Case ELVToolbarEnum.DoNew
-                oItem = oToolsColColumns(StringLookup.Decode("ᒷᓎᓠ"))
+                oItem = oTools(StringLookup.Decode("ᒷᓎᓠ"))
             Case ELVToolbarEnum.DoOpen
-                oItem = oToolsColColumns(StringLookup.Decode("ᒸᓙᓎᓗ"))
+                oItem = oTools(StringLookup.Decode("ᒸᓙᓎᓗ"))
             Case ELVToolbarEnum.DoPropertiesDialog
-                oItem = oToolsColColumns(StringLookup.Decode("ᒹᓛᓘᓙᓎᓛᓝᓒᓎᓜ"))
+                oItem = oTools(StringLookup.Decode("ᒹᓛᓘᓙᓎᓛᓝᓒᓎᓜ"))
             Case ELVToolbarEnum.DoRefresh
-                oItem = oToolsColColumns(StringLookup.Decode("ᒻᓎᓏᓛᓎᓜᓑ"))
+                oItem = oTools(StringLookup.Decode("ᒻᓎᓏᓛᓎᓜᓑ"))
             Case ELVToolbarEnum.DoReportWizard
-                oItem = oToolsColColumns(StringLookup.Decode("ᒻᓎᓙᓘᓛᓝ"))
+                oItem = oTools(StringLookup.Decode("ᒻᓎᓙᓘᓛᓝ"))
             Case ELVToolbarEnum.DoPreviewToggle
-                oItem = oToolsColColumns(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ"))
+                oItem = oTools(StringLookup.Decode("ᒹᓛᓎᓟᓒᓎᓠ"))
         End Select
-        oToolsColColumns = Nothing
+        oTools = Nothing
 
         Dim args As New Infragistics.Win.UltraWinToolbars.ToolClickEventArgs(oItem, Nothing)
         Me.HandleToolClick(Me, args)
@@ -368,7 +368,7 @@ Partial Public Class EntityListView
 
     ' pre-parse the parts of the SQL statement before any paged execute is performed.
     Private Sub SplitSqlParts(ByVal strFilterSQL As String)
-        Dim mcMatches As System.Text.RegularExpressions.MatchCollection
+        Dim mcSelectMatches As System.Text.RegularExpressions.MatchCollection
         Dim mcFromMatches As System.Text.RegularExpressions.MatchCollection
         Dim mcOrderByMatches As System.Text.RegularExpressions.MatchCollection
         Dim mcWhereMatches As System.Text.RegularExpressions.MatchCollection
@@ -376,7 +376,7 @@ Partial Public Class EntityListView
         Dim mt As System.Text.RegularExpressions.Match
         Dim nLevelCount As Integer
         Dim nStringLocation As Integer
-        Dim DictWhere As SortedList
+        Dim dictClauses As SortedList
         Dim sMatch As String
         Dim de As DictionaryEntry
         Dim fieldMeta As EntityFieldMetaData
@@ -389,8 +389,8 @@ Partial Public Class EntityListView
 
         If _viewSql Is Nothing OrElse _viewSql.Length = 0 Then Throw New elvSQLSelectException(_viewSql)
 
-        mcMatches = _selectRegex.Matches(_viewSql)
-        If mcMatches.Count = 0 Then Throw New elvSQLSelectException(_viewSql)
+        mcSelectMatches = _selectRegex.Matches(_viewSql)
+        If mcSelectMatches.Count = 0 Then Throw New elvSQLSelectException(_viewSql)
 
         mcFromMatches = _fromRegex.Matches(_viewSql)
         mcOrderByMatches = _orderByRegex.Matches(_viewSql)
@@ -399,8 +399,8 @@ Partial Public Class EntityListView
 
         ' With a single _selectRegex match there is no nesting check: the first from match and the
         ' last order-by and where matches are taken as the clauses.
-        If mcMatches.Count = 1 Then
-            mt = mcMatches(0)
+        If mcSelectMatches.Count = 1 Then
+            mt = mcSelectMatches(0)
             ' If the match starts on one of the two compared characters, the position is Index + 1
             ' (Index 0 gives 1). Otherwise InStr searches forward from the match.
             If _viewSql(mt.Index) = StringLookup.Decode("ᒼ") OrElse _viewSql(mt.Index) = StringLookup.Decode("ᓜ") Then
@@ -436,8 +436,8 @@ Partial Public Class EntityListView
                 _wherePosition = InStr(mt.Index + 1, _viewSql, StringLookup.Decode("ᓠ"), CompareMethod.Text)
             End If
 
-        ElseIf mcMatches.Count > 1 Then
-            mt = mcMatches(0)
+        ElseIf mcSelectMatches.Count > 1 Then
+            mt = mcSelectMatches(0)
             If _viewSql(mt.Index) = StringLookup.Decode("ᒼ") OrElse _viewSql(mt.Index) = StringLookup.Decode("ᓜ") Then
                 _selectPosition = mt.Index + 1
             Else
@@ -447,40 +447,40 @@ Partial Public Class EntityListView
             If _selectPosition = 0 Then Throw New elvSQLSelectException(_viewSql)
 
             ' collect all clause positions after the first match, sorted by position
-            DictWhere = New SortedList
+            dictClauses = New SortedList
             For Each mt In mcParenMatches
                 If mt.Index > _selectPosition Then
                     ' Brackets are added first. Only _selectRegex matches check for an existing
                     ' key; the later Add calls throw on a duplicate position, because
                     ' SortedList.Add rejects duplicate keys.
-                    DictWhere.Add(mt.Index, _viewSql.Substring(mt.Index, 1))
+                    dictClauses.Add(mt.Index, _viewSql.Substring(mt.Index, 1))
                 End If
             Next
-            For Each mt In mcMatches
-                If mt.Index > _selectPosition AndAlso Not DictWhere.ContainsKey(mt.Index) Then
-                    DictWhere.Add(mt.Index, StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
+            For Each mt In mcSelectMatches
+                If mt.Index > _selectPosition AndAlso Not dictClauses.ContainsKey(mt.Index) Then
+                    dictClauses.Add(mt.Index, StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
                 End If
             Next
             For Each mt In mcFromMatches
                 If mt.Index > _selectPosition Then
-                    DictWhere.Add(mt.Index, StringLookup.Decode("ᒯᒻᒸᒶ"))
+                    dictClauses.Add(mt.Index, StringLookup.Decode("ᒯᒻᒸᒶ"))
                 End If
             Next
             For Each mt In mcWhereMatches
                 If mt.Index > _selectPosition Then
-                    DictWhere.Add(mt.Index, StringLookup.Decode("ᓀᒱᒮᒻᒮ"))
+                    dictClauses.Add(mt.Index, StringLookup.Decode("ᓀᒱᒮᒻᒮ"))
                 End If
             Next
             For Each mt In mcOrderByMatches
                 If mt.Index > _selectPosition Then
-                    DictWhere.Add(mt.Index, StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ"))
+                    dictClauses.Add(mt.Index, StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ"))
                 End If
             Next
 
             ' One bracket character raises the depth and the other lowers it. Keywords count only
             ' at depth 0.
             nLevelCount = 0
-            For Each de In DictWhere
+            For Each de In dictClauses
                 nStringLocation = CInt(de.Key)
                 sMatch = Convert.ToString(de.Value)
 

@@ -145,14 +145,14 @@ Partial Public Class EntityListView
                         End If
                     End If
                     'Check first if there is any change in column order
-                    Dim HasColumnSizeChanged As Boolean = False
+                    Dim HasColumnOrderChanged As Boolean = False
                     For Each col In fgMain.Cols
                         If col.Index > 0 Then
                             If Not _columnInfo Is Nothing AndAlso _columnInfo.Contains(col.Name) Then
                                 Dim cnfg As ColumnState = DirectCast(_columnInfo(col.Name), ColumnState)
                                 iSaveIndex = CInt(IIf(blnIncludeSequenceNumber, col.Index, IIf(col.Index > iFirstVisibleColumnIndex, col.Index - 1, col.Index)))
                                 If iSaveIndex <> cnfg.Width Then
-                                    HasColumnSizeChanged = True
+                                    HasColumnOrderChanged = True
                                     _layoutUnchanged = False
                                     Exit For
                                 End If
@@ -167,11 +167,11 @@ Partial Public Class EntityListView
                                 iSaveIndex = CInt(IIf(blnIncludeSequenceNumber, col.Index, IIf(col.Index > iFirstVisibleColumnIndex, col.Index - 1, col.Index)))
                                 'Case 1- Column Order changed
                                 'Case 2- Column Order or Column size changed for this column
-                                If (HasColumnSizeChanged OrElse ((iSaveIndex <> cnfg.Width) OrElse (Math.Abs(cnfg.Height - col.Width) > 1))) Then
+                                If (HasColumnOrderChanged OrElse ((iSaveIndex <> cnfg.Width) OrElse (Math.Abs(cnfg.Height - col.Width) > 1))) Then
                                     sb.AppendFormat(StringLookup.Decode("ᓎᓡᓎᓌᒉᓤᒙᓦᒗᓍᓋᓘᒗᓜᓙᒾᓙᓍᓊᓝᓎᒿᓒᓎᓠᒯᓒᓎᓕᓍᒉᒩᒿᓒᓎᓠᒲᒭᒦᓤᒚᓦᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᓤᒛᓦᒕᒩᒷᓊᓖᓎᒦᒐᓤᒜᓦᒐᒕᒩᓀᓒᓍᓝᓑᒦᓤᒝᓦᒕᒩᒷᓎᓠᒼᓎᓚᒦ"), _
                                         strViewsDatabase, ViewID, cnfg.Width, col.Name, col.Width)
                                     _layoutUnchanged = False
-                                    If HasColumnSizeChanged Then
+                                    If HasColumnOrderChanged Then
                                         sb.Append(iSaveIndex + _columnInfo.Count)
                                     Else
                                         sb.Append(iSaveIndex)
@@ -182,7 +182,7 @@ Partial Public Class EntityListView
                         End If
                     Next
 
-                    If HasColumnSizeChanged Then
+                    If HasColumnOrderChanged Then
                         sb.Append(String.Concat(StringLookup.Decode("ᓎᓡᓎᓌᒉ"), strViewsDatabase, _
                             StringLookup.Decode("ᒗᓍᓋᓘᒗᓜᓙᒿᓒᓎᓠᒯᓒᓎᓕᓍᓜᒻᓎᓜᓎᓚᓞᓎᓗᓌᓎᒉᒩᒿᓒᓎᓠᒲᒭᒦ"), ViewID, Environment.NewLine))
                     End If
@@ -215,14 +215,14 @@ Partial Public Class EntityListView
 
                             _zalleviaApplication.View(ViewID, True).ToString()
                             'Execute Process flow for Save Preference  
-                            Dim lViewID As Long = _zalleviaApplication.GetEntityRecordIDFromRecordName(StringLookup.Decode("ᒹᓛᓘᓌᓎᓜᓜᒉᒯᓕᓘᓠᓜ"), StringLookup.Decode("ᒰᓎᓗᓎᓛᓊᓝᓎᒉᒿᓒᓎᓠᒉᒶᓎᓝᓊᓍᓊᓝᓊ"))
-                            If lViewID > 0 Then
-                                Dim flowinfo As ProcessFlowInfo = DirectCast(InfoCache.ItemInfo(GetType(ProcessFlowInfo), lViewID, True, _zalleviaApplication), ProcessFlowInfo)
+                            Dim lProcessFlowID As Long = _zalleviaApplication.GetEntityRecordIDFromRecordName(StringLookup.Decode("ᒹᓛᓘᓌᓎᓜᓜᒉᒯᓕᓘᓠᓜ"), StringLookup.Decode("ᒰᓎᓗᓎᓛᓊᓝᓎᒉᒿᓒᓎᓠᒉᒶᓎᓝᓊᓍᓊᓝᓊ"))
+                            If lProcessFlowID > 0 Then
+                                Dim flowinfo As ProcessFlowInfo = DirectCast(InfoCache.ItemInfo(GetType(ProcessFlowInfo), lProcessFlowID, True, _zalleviaApplication), ProcessFlowInfo)
                                 If Not (flowinfo Is Nothing) Then
                                     Dim oContext As New ZalleviaContext
                                     oContext.Properties.AddProperty(StringLookup.Decode("ᒿᓒᓎᓠᓜᒽᓘᒰᓎᓗᓎᓛᓊᓝᓎᒼᓎᓕᓎᓌᓝᓒᓘᓗᒽᓢᓙᓎ"), StringLookup.Decode("ᒿᓒᓎᓠᒲᒭ"))
                                     oContext.Properties.AddProperty(StringLookup.Decode("ᒿᓒᓎᓠᒲᒭᓜᒽᓘᒰᓎᓗᓎᓛᓊᓝᓎ"), ViewID)
-                                    Dim result As String = ProcessFlowEngine.ExecuteProcessFlow(_zalleviaApplication, lViewID, oContext).ResultCode.ToString()
+                                    Dim result As String = ProcessFlowEngine.ExecuteProcessFlow(_zalleviaApplication, lProcessFlowID, oContext).ResultCode.ToString()
                                 End If
                             End If
 

@@ -215,15 +215,15 @@ LoadVF:
     End Sub
 
     Private Function HasMultipleCurrencyTypes() As Boolean
-        Dim currId As Integer
+        Dim nCurrencyTypes As Integer
         Dim Action As New DataAction(_userCredentials)
         Dim sCommandText As String
 
         ' True only when vwCurrencyTypes holds more than one row.
         sCommandText = "Select Count(*) from " & _zalleviaApplication.GetEntityBaseDatabase("Currency Types") & "..vwCurrencyTypes"
-        currId = CInt(Action.ExecuteScalar(sCommandText))
+        nCurrencyTypes = CInt(Action.ExecuteScalar(sCommandText))
 
-        If currId > 1 Then
+        If nCurrencyTypes > 1 Then
             Return True
         End If
         Return False
