@@ -251,8 +251,8 @@ SkipRecordID:
                                         Try
 
                                             'Check for linked CurrencyTypeID field in the Grid
-                                            If Not fgMain.Cols(fieldName) Is Nothing AndAlso Not CType(fgMain.Cols(fieldName), C1.Win.C1FlexGrid.Column).UserData Is Nothing Then
-                                                def = CType(CType(fgMain.Cols(fieldName), C1.Win.C1FlexGrid.Column).UserData, ELVColumn)
+                                            If Not fgMain.Cols(fieldName) Is Nothing AndAlso Not fgMain.Cols(fieldName).UserData Is Nothing Then
+                                                def = CType(fgMain.Cols(fieldName).UserData, ELVColumn)
                                                 ' The linked name must be both a grid column and a
                                                 ' reader field. Its value is read from the current
                                                 ' record, and only this one cell gets the currency

@@ -260,7 +260,7 @@ Partial Public Class EntityListView
                 If clickedRow.Node.Expanded AndAlso clickedRow.Node.Children > 0 Then
                     clickedRow.Node.Expanded = False
                     clickedRow.Item(0) = "-"
-                    .SetCellImage(CInt(clickedRow.Index), 0, Me.imgELV.Images("GROUP_PLUS"))
+                    .SetCellImage(clickedRow.Index, 0, Me.imgELV.Images("GROUP_PLUS"))
                     ' Stored so the next mouse move can restore this row's glyph.
                     Me._expandedRowIndex = clickedRow.Index
                 ElseIf (clickedRow.Node.Children > 0) Then
@@ -272,9 +272,9 @@ Partial Public Class EntityListView
                     End If
                     clickedRow.Node.Expanded = True
                     clickedRow.Item(0) = "="
-                    .SetCellImage(CInt(clickedRow.Index), 0, Me.imgELV.Images("GROUP_MINUS"))
+                    .SetCellImage(clickedRow.Index, 0, Me.imgELV.Images("GROUP_MINUS"))
                 ElseIf clickedRow.Node.Expanded AndAlso clickedRow.Node.Children = 0 AndAlso clickedRow.Item(1) IsNot Nothing AndAlso clickedRow.Item(1).ToString = K_ELV_MSG_NORECORDS Then
-                    .SetCellImage(CInt(clickedRow.Index), 0, Nothing)
+                    .SetCellImage(clickedRow.Index, 0, Nothing)
                     ' Clicking a no-records row collapses the node row directly above it.
                     Dim parentRow As C1.Win.C1FlexGrid.Row = Me.fgMain.Rows(clickedRow.Index - 1)
                     parentRow.Node.Expanded = False

@@ -200,8 +200,7 @@ Partial Public Class EntityListView
         End If
         ' recordID is passed on to GetEntityObject as the record to show, not used as a grid
         ' index; recordID <= 0 never loads a record here.
-        Dim condition As Boolean = (_previewRowIndex <> _currentRowIndex) AndAlso (recordID > 0)
-        If condition Or _forcePreviewReload Then
+        If ((_previewRowIndex <> _currentRowIndex) AndAlso (recordID > 0)) Or _forcePreviewReload Then
             ' An existing layout is reused: only its entity is replaced and it is refreshed,
             ' with no controls rebuilt.
             If Not _formContext Is Nothing AndAlso Not _formTemplate Is Nothing AndAlso Not _formComponent Is Nothing Then

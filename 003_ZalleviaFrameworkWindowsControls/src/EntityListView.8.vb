@@ -181,9 +181,7 @@ Partial Public Class EntityListView
         ' Only view-based queries get the read-uncommitted rewrite. Ad hoc SQL passes through
         ' as given.
         If ViewID > 0 Then
-            Dim m_view As ViewInfo
-            m_view = _zalleviaApplication.View(ViewID, False)
-            Return m_view.SetIsolationReadUncommitted(sSQL)
+            Return _zalleviaApplication.View(ViewID, False).SetIsolationReadUncommitted(sSQL)
         Else
             Return sSQL
         End If
