@@ -19,7 +19,7 @@ Partial Public Class EntityListView
     'Extended events that pass the double-clicked row to the handler
 
 #Region "Non-event Member Variables"
-    ' The load message's panel, the sub-view placeholder text (.12 AddSubViewRows) and the record ID column.
+    ' The load message's panel, the sub-view placeholder text (AddSubViewRows) and the record ID column.
     Private Shared ReadOnly K_ELV_PANEL_STATUS As String = ELVConstants.lMessage
     Private Shared ReadOnly K_ELV_MSG_WAITING As String = StringLookup.Decode("ᒵᓘᓊᓍᓒᓗᓐᒗᒗᒗ")
     Private Const K_ELV_MSG_NORECORDS As String = "K_ELV_MSG_NORECORDS"

@@ -24,7 +24,7 @@ Partial Public Class EntityListView
     Implements IZalleviaViewPlugIn, DigitalDashboard.IDashboardComponent, IZalleviaViewExecuteNonUI, IFormComponent
 
 #Region "Class Level Variables"
-    ' SplitSqlParts (.6) finds the clauses of the view SQL with these: select, from, where, order by, brackets.
+    ' SplitSqlParts finds the clauses of the view SQL with these: select, from, where, order by, brackets.
     Private Const SelectClausePattern As String = "\bSELECT\b"
     Private Const FromClausePattern As String = "\bFROM\b"
     Private Const WhereClausePattern As String = "\bWHERE\b"
