@@ -120,7 +120,7 @@ Partial Friend Class EntityListForm
     End Function
 
 
-    Private Sub AppLogOutRequestMessageHandler(ByVal sender As Object, ByVal e As ComponentModel.CancelEventArgs) Handles Me.Closing
+    Private Sub EntityListForm_Closing(ByVal sender As Object, ByVal e As ComponentModel.CancelEventArgs) Handles Me.Closing
 
     End Sub
 

@@ -6,7 +6,7 @@ Partial Public Class EntityListView
 
 #Region "Undocumented/Internal APIs"
 
-    Private Sub HandleGridMouseDown2(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgMain.MouseDown
+    Private Sub BeginInPlaceEditOnMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles fgMain.MouseDown
         Try
             ' see if the InPlaceEditingButton should be visible:
             ToggleInPlaceEditingButtonVisible(Me.AllowInPlaceEditing, AddressOf HandleInPlaceEditClick)
@@ -50,7 +50,7 @@ Partial Public Class EntityListView
         End Try
     End Sub
 
-    Private Sub HandleCurrentRowChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuObjectViewer.Click
+    Private Sub HandleObjectViewerClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuObjectViewer.Click
         ' open the currently selected entity
         DisplayEntityRecord(fgMain.Row, True)
     End Sub

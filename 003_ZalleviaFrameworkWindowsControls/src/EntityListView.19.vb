@@ -56,7 +56,7 @@ Partial Public Class EntityListView
     ''' <param name="sender">Originator of the event</param>
     ''' <param name="e">Event arguments</param>
     ''' <remarks>When selecting a new row in hierarchical grid do not allow adding a record on levels greater then 2.</remarks>
-    Private Sub UpdateContextMenuState(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgMain.RowColChange
+    Private Sub UpdateRecordToolsState(ByVal sender As Object, ByVal e As System.EventArgs) Handles fgMain.RowColChange
         Try
             _findColumnIndex = fgMain.Col
             ' Row 0 and indexes outside the row collection disable all three tools. The -1 set
@@ -120,7 +120,7 @@ Partial Public Class EntityListView
         End Try
     End Sub
 
-    Private Sub OnRefreshRequested(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuReportWizard.Click
+    Private Sub OnReportWizardClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuReportWizard.Click
         ShowReportWizard()
     End Sub
 
@@ -395,7 +395,7 @@ Partial Public Class EntityListView
         RaiseEvent AfterContextMenu()
     End Sub
 
-    Private Sub UpdateStatusBarText(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ClearStatusPanelText(ByVal sender As Object, ByVal e As System.EventArgs)
         ' The panel text is cleared only while the status bar is visible.
         If sBar.Visible Then
             SetStatusPanelText(StringLookup.Decode("ᒼᓝᓊᓝᓞᓜ"), "")
@@ -403,7 +403,7 @@ Partial Public Class EntityListView
 
     End Sub
 
-    Private Sub OnViewReset(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMessaging.Click
+    Private Sub OnMessagingClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuMessaging.Click
         ShowMessages()
     End Sub
 

@@ -69,7 +69,7 @@ Partial Public Class EntityListView
 #End Region
 
 #Region "Reset"
-    Private Sub HandleRefreshRequested(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAutoResizeColumn.Click
+    Private Sub HandleAutoResizeColumnClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAutoResizeColumn.Click
         ' The flag is set before the refresh so that pass can see that columns are to be
         ' auto-sized.
         _autoResizeColumns = True
