@@ -14,41 +14,41 @@ Inherits System.Windows.Forms.UserControl
     ''' Adds Selected records to a list
     ''' </summary>
     Private Sub AddSelectedToList(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuAddToList.Click
-        Dim sListName As String, sMsg As String
+        Dim sPrompt As String, sEntityDisplayName As String
         Dim msgResponse As MsgBoxResult
         Dim i As Integer, u As Integer
         Dim sel As SelMultLists
-        Dim bListLinkItems As Boolean
-        Dim bRecordExistsInList As Boolean
-        Dim bDuplicatesFound As Boolean
-        Dim iAction As Zallevia.Framework.DataServices.DataAction
+        Dim bUseSequence As Boolean
+        Dim bGridHasNameField As Boolean
+        Dim bUseSharedSequence As Boolean
+        Dim oDataAction As Zallevia.Framework.DataServices.DataAction
         Dim lID As Long
         Dim iTimeout As Integer
         Dim sSQL As StringBuilder
-        Dim strListAttributeName As String
-        Dim strListItemAttributeName As String
+        Dim strNameField As String
+        Dim strAddToListProc As String
         Dim strListID As String
-        Dim strRecordDisplayAttributeName As String
+        Dim strListUpdateProc As String
         Dim strRecordName As String
-        Dim strExistCheckSQL As String
-        Dim strExistCheckSQL2 As String
-        Dim strAddToListConfirm As String
-        Dim strSqlExecCopyListID As String
-        Dim lCopyID As Integer
-        Dim dictSelectedRecords As Dictionary(Of Integer, Integer)
-        Dim strIDs As String
-        Dim dtRecs As DataTable
-        Dim rowGrouped As DataRow
+        Dim strListsDatabase As String
+        Dim strRecordNameSQL As String
+        Dim strTimeoutSetting As String
+        Dim strSourceSQL As String
+        Dim nTokenPos As Integer
+        Dim dictListCounts As Dictionary(Of Integer, Integer)
+        Dim strCountSQL As String
+        Dim dtCounts As DataTable
+        Dim drCount As DataRow
         Dim kvp As KeyValuePair(Of Integer, Integer)
         Dim kvpRecord As KeyValuePair(Of Integer, Integer)
         Try
             ' Auto refresh stays off while the batch is built and run. Finally turns it back on on
             ' every path, including the early Exit Sub calls and exceptions.
             OnDisableAutoRefresh(EventArgs.Empty)
-            sListName = ""
-            sListName = CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒻᓎᓌᓘᓛᓍᓜᒲᓗᒽᓑᓎᒿᓒᓎᓠᒽᓘᒵᓒᓜᓝ"), _
+            sPrompt = ""
+            sPrompt = CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒻᓎᓌᓘᓛᓍᓜᒲᓗᒽᓑᓎᒿᓒᓎᓠᒽᓘᒵᓒᓜᓝ"), _
                                                        StringLookup.Decode("ᒪᓍᓍᒉᓊᓕᓕᒉᓘᓏᒉᓝᓑᓎᒉᓛᓎᓌᓘᓛᓍᓜᒉᓒᓗᒉᓝᓑᓎᒉᓟᓒᓎᓠᒉᓝᓘᒉᓝᓑᓒᓜᒉᓕᓒᓜᓝᒨᓤᓋᓛᓦᓤᓋᓛᓦᒬᓕᓒᓌᓔᒉᓂᓎᓜᒉᓝᓘᒉᓊᓍᓍᒉᓊᓕᓕᒉᓛᓎᓌᓘᓛᓍᓜᒉᓒᓗᒉᓝᓑᓎᒉᓟᓒᓎᓠᒉᓝᓘᒉᓝᓑᓎᒉᓕᓒᓜᓝᒗᓤᓋᓛᓦᒬᓕᓒᓌᓔᒉᒷᓘᒉᓝᓘᒉᓊᓍᓍᒉᓘᓗᓕᓢᒉᓝᓑᓎᒉᓜᓎᓕᓎᓌᓝᓎᓍᒉᓛᓘᓠᓜᒉᓝᓘᒉᓝᓑᓎᒉᓕᓒᓜᓝᒗᓤᓋᓛᓦᒬᓕᓒᓌᓔᒉᒬᓊᓗᓌᓎᓕᒉᓝᓘᒉᓗᓘᓝᒉᓊᓍᓍᒉᓊᓗᓢᒉᓛᓎᓌᓘᓛᓍᓜᒉᓝᓘᒉᓝᓑᓎᒉᓕᓒᓜᓝᒗ"), _userCredentials)
-            sMsg = _zalleviaApplication.Entity(EntityName).DisplayNameWCulture
+            sEntityDisplayName = _zalleviaApplication.Entity(EntityName).DisplayNameWCulture
 
             ' The same column is read at 239 as each record's ID. Without it, rows cannot be
             ' keyed, so the command stops here with a message.
@@ -59,7 +59,7 @@ Inherits System.Windows.Forms.UserControl
                 ZalleviaMessageBox.CultureMsgBox(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝ"), _
                                                StringLookup.Decode("ᓤᒙᓦᒉᓛᓎᓚᓞᓒᓛᓎᓜᒉᓊᓗᒉᒲᒭᒉᓌᓘᓕᓞᓖᓗᒉᓊᓗᓍᒉᓝᓑᓎᒉᓌᓞᓛᓛᓎᓗᓝᒉᓟᓒᓎᓠᒉᓍᓘᓎᓜᒉᓗᓘᓝᒉᓑᓊᓟᓎᒉᓊᓗᒉᒲᒭᒉᓌᓘᓕᓞᓖᓗᒗ"), _
                                                UserCredentials, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, _
-                                               String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sMsg), _
+                                               String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sEntityDisplayName), _
                                                "", strTextMsg)
                 Exit Sub
             End If
@@ -68,8 +68,8 @@ Inherits System.Windows.Forms.UserControl
             If fgMain.Rows.Selected.Count = 0 Then
                 msgResponse = MsgBoxResult.Yes
             Else
-                msgResponse = ZalleviaMessageBox.ShowMsgBox(_userCredentials, sListName, MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, _
-                                                          String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sMsg))
+                msgResponse = ZalleviaMessageBox.ShowMsgBox(_userCredentials, sPrompt, MsgBoxStyle.OkCancel Or MsgBoxStyle.AbortRetryIgnore Or MsgBoxStyle.Question, _
+                                                          String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sEntityDisplayName))
             End If
             ' Only Yes (whole view) or No (selected rows) go on. Any other answer returns without
             ' changes.
@@ -77,21 +77,21 @@ Inherits System.Windows.Forms.UserControl
                 sel = New SelMultLists(_zalleviaApplication.UserCredentials)
                 If sel.SelectMultipleLists(EntityName, Nothing, "", -1, -1, True, True, True) Then
                     System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-                    strListAttributeName = _zalleviaApplication.Entity(EntityName).NameField
-                    bRecordExistsInList = fgMain.Cols.Contains(strListAttributeName)
+                    strNameField = _zalleviaApplication.Entity(EntityName).NameField
+                    bGridHasNameField = fgMain.Cols.Contains(strNameField)
 
-                    strListItemAttributeName = _zalleviaApplication.Entity(EntityName).spAddToList
+                    strAddToListProc = _zalleviaApplication.Entity(EntityName).spAddToList
                     ' If the entity has no configured name, or only whitespace, the default
                     ' procedure name is used.
-                    If Trim(strListItemAttributeName) = String.Empty Then strListItemAttributeName = StringLookup.Decode("ᓜᓙᒬᓛᓎᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓀᓒᓝᓑᒼᓎᓚᓞᓎᓗᓌᓎᒹᓊᓛᓊᓖᓎᓝᓎᓛ")
-                    strExistCheckSQL = _zalleviaApplication.GetEntityBaseDatabase(StringLookup.Decode("ᒵᓒᓜᓝᓜ"))
-                    strRecordDisplayAttributeName = StringLookup.Decode("ᓜᓙᒾᓙᓍᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᒯᓘᓛᒵᓒᓜᓝᒬᓘᓞᓗᓝ")
-                    ' bListLinkItems decides whether the batch keeps a running sequence for each
+                    If Trim(strAddToListProc) = String.Empty Then strAddToListProc = StringLookup.Decode("ᓜᓙᒬᓛᓎᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓀᓒᓝᓑᒼᓎᓚᓞᓎᓗᓌᓎᒹᓊᓛᓊᓖᓎᓝᓎᓛ")
+                    strListsDatabase = _zalleviaApplication.GetEntityBaseDatabase(StringLookup.Decode("ᒵᓒᓜᓝᓜ"))
+                    strListUpdateProc = StringLookup.Decode("ᓜᓙᒾᓙᓍᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᒯᓘᓛᒵᓒᓜᓝᒬᓘᓞᓗᓝ")
+                    ' bUseSequence decides whether the batch keeps a running sequence for each
                     ' list. Every sequence statement below is emitted only when it is true.
-                    bListLinkItems = EntityRecordExists(strExistCheckSQL, strListItemAttributeName, StringLookup.Decode("ᒩᒼᓎᓚᓞᓎᓗᓌᓎ"))
+                    bUseSequence = EntityRecordExists(strListsDatabase, strAddToListProc, StringLookup.Decode("ᒩᒼᓎᓚᓞᓎᓗᓌᓎ"))
 
                     sSQL = New StringBuilder
-                    bDuplicatesFound = False
+                    bUseSharedSequence = False
 
                     ' With Yes, the batch adds every record of the view's source query in one
                     ' set-based pass. With No, it adds only the rows selected in the grid, one
@@ -101,34 +101,34 @@ Inherits System.Windows.Forms.UserControl
                         ' is then empty, so neither the database call nor the success message
                         ' happens.
                         If sel.SelectedList.Count > 0 Then
-                            strSqlExecCopyListID = _viewSql
+                            strSourceSQL = _viewSql
                             ' The source is rewritten only when it has the first token and lacks
-                            ' the second. lCopyID + 6 assumes the located token is six characters
-                            ' long. Substring(0, lCopyID - 1) drops that token and also the one
+                            ' the second. nTokenPos + 6 assumes the located token is six characters
+                            ' long. Substring(0, nTokenPos - 1) drops that token and also the one
                             ' character before it. If the token is at index 0, the prefix becomes
                             ' empty.
                             If (_viewSql.IndexOf(StringLookup.Decode("ᒸᒻᒭᒮᒻᒉᒫᓂ")) >= 0) AndAlso (_viewSql.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹ")) < 0) Then
-                                lCopyID = _viewSql.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
-                                If lCopyID > 0 Then
-                                    strSqlExecCopyListID = _viewSql.Substring(0, lCopyID - 1)
+                                nTokenPos = _viewSql.IndexOf(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽ"))
+                                If nTokenPos > 0 Then
+                                    strSourceSQL = _viewSql.Substring(0, nTokenPos - 1)
                                 Else
-                                    strSqlExecCopyListID = ""
+                                    strSourceSQL = ""
                                 End If
-                                strSqlExecCopyListID &= StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉᒚᒙᒙᒉᒹᒮᒻᒬᒮᒷᒽ") & _viewSql.Substring(lCopyID + 6)
+                                strSourceSQL &= StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒽᒸᒹᒉᒚᒙᒙᒉᒹᒮᒻᒬᒮᒷᒽ") & _viewSql.Substring(nTokenPos + 6)
                             End If
                             ' If the grid already shows the entity's name field, the name is read
                             ' from the source query. Otherwise a subquery against the entity's
                             ' base view supplies it, and that view is looked up by the record's
                             ' ID.
-                            If bRecordExistsInList Then
-                                strSqlExecCopyListID = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕ") & strListAttributeName & StringLookup.Decode("ᒉᒷᓊᓖᓎᒉᒯᒻᒸᒶᒉᒑ") & _
-                                                       strSqlExecCopyListID & StringLookup.Decode("ᒒᒉᓟᓠᒪᓍᓍᒽᓘᒵᓒᓜᓝᒼᓘᓞᓛᓌᓎ")
+                            If bGridHasNameField Then
+                                strSourceSQL = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕ") & strNameField & StringLookup.Decode("ᒉᒷᓊᓖᓎᒉᒯᒻᒸᒶᒉᒑ") & _
+                                                       strSourceSQL & StringLookup.Decode("ᒒᒉᓟᓠᒪᓍᓍᒽᓘᒵᓒᓜᓝᒼᓘᓞᓛᓌᓎ")
                             Else
-                                strExistCheckSQL2 = StringLookup.Decode("ᒑᒼᒮᒵᒮᒬᒽᒉᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒼᓞᓋᒺᓞᓎᓛᓢᒗ") & strListAttributeName & StringLookup.Decode("ᒉᒯᒻᒸᒶᒉ") & _
+                                strRecordNameSQL = StringLookup.Decode("ᒑᒼᒮᒵᒮᒬᒽᒉᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒼᓞᓋᒺᓞᓎᓛᓢᒗ") & strNameField & StringLookup.Decode("ᒉᒯᒻᒸᒶᒉ") & _
                                                     _zalleviaApplication.GetEntityBaseDatabase(_entityName) & StringLookup.Decode("ᒗᒗ") & _zalleviaApplication.GetEntityBaseView(_entityName) & _
                                                     StringLookup.Decode("ᒉᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒼᓞᓋᒺᓞᓎᓛᓢᒉᓀᒱᒮᒻᒮᒉᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒼᓞᓋᒺᓞᓎᓛᓢᒗᒲᒭᒉᒦᒉᓟᓠᒪᓍᓍᒽᓘᒵᓒᓜᓝᒼᓘᓞᓛᓌᓎᒗᒲᒭᒒᒉᒷᓊᓖᓎ")
-                                strSqlExecCopyListID = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕ") & strExistCheckSQL2 & StringLookup.Decode("ᒉᒷᓊᓖᓎᒉᒯᒻᒸᒶᒉᒑ") & _
-                                                       strSqlExecCopyListID & StringLookup.Decode("ᒒᒉᓟᓠᒪᓍᓍᒽᓘᒵᓒᓜᓝᒼᓘᓞᓛᓌᓎ")
+                                strSourceSQL = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕ") & strRecordNameSQL & StringLookup.Decode("ᒉᒷᓊᓖᓎᒉᒯᒻᒸᒶᒉᒑ") & _
+                                                       strSourceSQL & StringLookup.Decode("ᒒᒉᓟᓠᒪᓍᓍᒽᓘᒵᓒᓜᓝᒼᓘᓞᓛᓌᓎ")
                             End If
 
                             sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒷᒸᒬᒸᒾᒷᒽᒉᒸᒷ"))
@@ -136,45 +136,45 @@ Inherits System.Windows.Forms.UserControl
                             sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒩᒮᓗᓝᓒᓝᓢᒲᒭᒦ") & CStr(EntityID))
 
                             'To generate comma separated list of ListIDs
-                            dictSelectedRecords = New Dictionary(Of Integer, Integer)(sel.SelectedList.Count)
+                            dictListCounts = New Dictionary(Of Integer, Integer)(sel.SelectedList.Count)
                             ' The IDs go inside the trailing brackets with a separator between
                             ' them but not after the last. For lists 4 and 9 the loop appends 4,
                             ' the separator, then 9.
-                            strIDs = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕᒉᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝᒉᒯᒻᒸᒶᒉ") & strExistCheckSQL & StringLookup.Decode("ᒗᒗᓟᓠᒵᓒᓜᓝᓜᒉᓀᒱᒮᒻᒮᒉᒲᒭᒉᒲᒷᒉᒑ")
+                            strCountSQL = StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒲᒭᒕᒉᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝᒉᒯᒻᒸᒶᒉ") & strListsDatabase & StringLookup.Decode("ᒗᒗᓟᓠᒵᓒᓜᓝᓜᒉᓀᒱᒮᒻᒮᒉᒲᒭᒉᒲᒷᒉᒑ")
                             For u = 0 To sel.SelectedList.Count - 1
-                                strIDs &= sel.SelectedList(u).ToString()
+                                strCountSQL &= sel.SelectedList(u).ToString()
                                 If u < sel.SelectedList.Count - 1 Then
-                                    strIDs &= StringLookup.Decode("ᒕ")
+                                    strCountSQL &= StringLookup.Decode("ᒕ")
                                 End If
                                 ' Add throws if the selection holds the same list ID twice. The
                                 ' outer Catch then publishes the error, and no batch is run.
-                                dictSelectedRecords.Add(CInt(sel.SelectedList(u)), 0)
+                                dictListCounts.Add(CInt(sel.SelectedList(u)), 0)
                             Next
-                            strIDs &= StringLookup.Decode("ᒒ")
+                            strCountSQL &= StringLookup.Decode("ᒒ")
 
-                            If bListLinkItems Then
+                            If bUseSequence Then
                                 ' The cache is bypassed so the counts reflect the list details as
                                 ' they are now, not as an earlier read left them.
-                                dtRecs = GetDataAction().GetDataTable(strIDs, Zallevia.Framework.DataServices.IZalleviaDataAction.DSLCacheSetting.BypassCache)
+                                dtCounts = GetDataAction().GetDataTable(strCountSQL, Zallevia.Framework.DataServices.IZalleviaDataAction.DSLCacheSetting.BypassCache)
 
-                                For Each rowGrouped In dtRecs.Rows
-                                    If IsNumeric(rowGrouped(StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ"))) Then
+                                For Each drCount In dtCounts.Rows
+                                    If IsNumeric(drCount(StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ"))) Then
                                         ' Only lists returned with a numeric count are updated. A
                                         ' list with no row or a non-numeric count keeps the 0 set
                                         ' at 124.
-                                        dictSelectedRecords(CInt(rowGrouped(StringLookup.Decode("ᒲᒭ")))) = CInt(rowGrouped(StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ")))
+                                        dictListCounts(CInt(drCount(StringLookup.Decode("ᒲᒭ")))) = CInt(drCount(StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ")))
                                     End If
                                 Next
                                 ' Lists whose count is still 0 do not get their own variables.
                                 ' They all share the single counter declared at 152, and that
                                 ' counter is advanced once per source row at 193.
-                                For Each kvp In dictSelectedRecords
+                                For Each kvp In dictListCounts
                                     If kvp.Value = 0 Then
-                                        bDuplicatesFound = True
+                                        bUseSharedSequence = True
                                     Else
                                         strListID = kvp.Key.ToString()
                                         sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒬᒵᒪᒻᒮᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒉᓒᓗᓝᒦᒙᒕᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒉᓒᓗᓝ"))
-                                        sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒶᒪᓁᒑᒼᓎᓚᓞᓎᓗᓌᓎᒒᒉᒯᒻᒸᒶᒉ") & strExistCheckSQL & _
+                                        sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒶᒪᓁᒑᒼᓎᓚᓞᓎᓗᓌᓎᒒᒉᒯᒻᒸᒶᒉ") & strListsDatabase & _
                                                         StringLookup.Decode("ᒗᒗᓟᓠᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᒉᓀᒱᒮᒻᒮᒉᒵᓒᓜᓝᒲᒭᒦ") & strListID)
                                         sSQL.AppendLine(StringLookup.Decode("ᒲᒯᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒉᒲᒼᒉᒷᒾᒵᒵ"))
                                         sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒼᒮᒽᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒚ"))
@@ -183,7 +183,7 @@ Inherits System.Windows.Forms.UserControl
                                     End If
                                 Next
 
-                                If bDuplicatesFound Then
+                                If bUseSharedSequence Then
                                     sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒬᒵᒪᒻᒮᒉᒩᒼᓎᓚᓞᓎᓗᓌᓎᒉᒲᒷᒽ"))
                                     sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒩᒼᓎᓚᓞᓎᓗᓌᓎᒉᒦᒉᒚ"))
                                 End If
@@ -202,27 +202,27 @@ Inherits System.Windows.Forms.UserControl
                             Next
                             sSQL.AppendLine()
 
-                            sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒬᒵᒪᒻᒮᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎᒉᒬᒾᒻᒼᒸᒻᒉᒵᒸᒬᒪᒵᒉᒯᒪᒼᒽᓈᒯᒸᒻᓀᒪᒻᒭᒉᒯᒸᒻᒉ") & strSqlExecCopyListID)
+                            sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒬᒵᒪᒻᒮᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎᒉᒬᒾᒻᒼᒸᒻᒉᒵᒸᒬᒪᒵᒉᒯᒪᒼᒽᓈᒯᒸᒻᓀᒪᒻᒭᒉᒯᒸᒻᒉ") & strSourceSQL)
                             sSQL.AppendLine(StringLookup.Decode("ᒸᒹᒮᒷᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎ"))
                             sSQL.AppendLine(StringLookup.Decode("ᒯᒮᒽᒬᒱᒉᒷᒮᓁᒽᒉᒯᒻᒸᒶᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎᒉᒲᒷᒽᒸᒉᒩᒻᓎᓌᓘᓛᓍᒲᒭᒕᒩᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎ"))
                             sSQL.AppendLine(StringLookup.Decode("ᓀᒱᒲᒵᒮᒉᒩᒩᒯᒮᒽᒬᒱᓈᒼᒽᒪᒽᒾᒼᒉᒦᒉᒙ"))
                             sSQL.AppendLine(StringLookup.Decode("ᒉᒫᒮᒰᒲᒷ"))
                             sSQL.AppendLine(StringLookup.Decode("ᒉᑲᒼᒮᒽᒉᒩᒻᓎᓌᓘᓛᓍᒲᒭᒼᓝᓛᒉᒦᒉᒬᒸᒷᒿᒮᒻᒽᒑᓟᓊᓛᓌᓑᓊᓛᒑᒞᒙᒒᒕᒩᒻᓎᓌᓘᓛᓍᒲᒭᒒ"))
-                            For Each kvpRecord In dictSelectedRecords
+                            For Each kvpRecord In dictListCounts
                                 strListID = kvpRecord.Key.ToString()
                                 ' A list's own sequence variable is declared at 141 only when its
                                 ' count is above zero. This test must match the one at 137, or the
                                 ' batch will reference a variable it never declared.
-                                If bListLinkItems AndAlso kvpRecord.Value > 0 Then
+                                If bUseSequence AndAlso kvpRecord.Value > 0 Then
                                     sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒼᒮᒽᒉᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒦᒩᒵᓒᓜᓝ") & strListID & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
                                 End If
                                 ' For each selected list, this writes one call to
-                                ' strListItemAttributeName into the block that repeats for every
-                                ' row of strSqlExecCopyListID.
-                                sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒮᓁᒮᒬᒉ") & strExistCheckSQL & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & strListItemAttributeName)
+                                ' strAddToListProc into the block that repeats for every
+                                ' row of strSourceSQL.
+                                sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒮᓁᒮᒬᒉ") & strListsDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & strAddToListProc)
                                 sSQL.Append(StringLookup.Decode("ᒉᒉᒉᒉᒉᒉᒩᒵᓒᓜᓝᒲᒭᒦ") & strListID & StringLookup.Decode("ᒕ"))
                                 sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒉᒉᒉᒉᒩᒮᓗᓝᓒᓝᓢᒲᒭᒦᒩᒮᓗᓝᓒᓝᓢᒲᒭᒕᒩᒻᓎᓌᓘᓛᓍᒲᒭᒦᒩᒻᓎᓌᓘᓛᓍᒲᒭᒕᒩᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒦᒩᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒕᒩᒻᓎᓌᓘᓛᓍᒲᒭᒼᓝᓛᒦᒩᒻᓎᓌᓘᓛᓍᒲᒭᒼᓝᓛ"))
-                                If bListLinkItems Then
+                                If bUseSequence Then
                                     If kvpRecord.Value = 0 Then
                                         sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒉᒉᒉᒉᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᒩᒼᓎᓚᓞᓎᓗᓌᓎ"))
                                     Else
@@ -232,7 +232,7 @@ Inherits System.Windows.Forms.UserControl
                                     End If
                                 End If
                             Next
-                            If bDuplicatesFound Then
+                            If bUseSharedSequence Then
                                 sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒼᒮᒽᒉᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᒩᒼᓎᓚᓞᓎᓗᓌᓎᒔᒚ"))
                             End If
                             sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒯᒮᒽᒬᒱᒉᒷᒮᓁᒽᒉᒯᒻᒸᒶᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎᒉᒲᒷᒽᒸᒉᒩᒻᓎᓌᓘᓛᓍᒲᒭᒕᒩᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎ"))
@@ -241,23 +241,23 @@ Inherits System.Windows.Forms.UserControl
                             sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒪᒵᒵᒸᒬᒪᒽᒮᒉᓌᓞᓛᓜᓘᓛᒼᓘᓞᓛᓌᓎ"))
                             sSQL.AppendLine(StringLookup.Decode("ᒭᒻᒸᒹᒉᒽᒪᒫᒵᒮᒉᒌᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒽᓛᓒᓐᓐᓎᓛᒬᓘᓗᓝᓛᓘᓕ"))
                             For u = 0 To sel.SelectedList.Count - 1
-                                ' This runs strRecordDisplayAttributeName once for each selected
+                                ' This runs strListUpdateProc once for each selected
                                 ' list after all inserts, in both branches.
-                                sSQL.AppendLine(StringLookup.Decode("ᒮᓁᒮᒬᒉ") & strExistCheckSQL & StringLookup.Decode("ᒗᒗ") & strRecordDisplayAttributeName & StringLookup.Decode("ᒉᒩᒵᓒᓜᓝᒲᒭᒦ") & sel.SelectedList(u).ToString())
+                                sSQL.AppendLine(StringLookup.Decode("ᒮᓁᒮᒬᒉ") & strListsDatabase & StringLookup.Decode("ᒗᒗ") & strListUpdateProc & StringLookup.Decode("ᒉᒩᒵᓒᓜᓝᒲᒭᒦ") & sel.SelectedList(u).ToString())
                             Next
                             sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒷᒸᒬᒸᒾᒷᒽᒉᒸᒯᒯ"))
                         End If
                     Else
-                        ' From here on, strListItemAttributeName holds a String.Format template,
+                        ' From here on, strAddToListProc holds a String.Format template,
                         ' not a procedure name. The calls below fill it with the list ID, the
                         ' record ID, the escaped record name and the record ID as text. Only when
-                        ' bListLinkItems is true do they also pass a fifth value, the list's
+                        ' bUseSequence is true do they also pass a fifth value, the list's
                         ' sequence variable name, which the text added at 210 uses.
-                        strListItemAttributeName = StringLookup.Decode("ᒮᓁᒮᒬᒉ") & UserCredentials.EntitiesDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & strListItemAttributeName & _
+                        strAddToListProc = StringLookup.Decode("ᒮᓁᒮᒬᒉ") & UserCredentials.EntitiesDatabase & StringLookup.Decode("ᒗᓍᓋᓘᒗ") & strAddToListProc & _
                                                    StringLookup.Decode("ᒉᒩᒵᓒᓜᓝᒲᒭᒦᓤᒙᓦᒕᒩᒮᓗᓝᓒᓝᓢᒲᒭᒦ") & EntityID.ToString() & _
                                                    StringLookup.Decode("ᒕᒩᒻᓎᓌᓘᓛᓍᒲᒭᒦᓤᒚᓦᒕᒩᒻᓎᓌᓘᓛᓍᒷᓊᓖᓎᒦᒐᓤᒛᓦᒐᒕᒩᒻᓎᓌᓘᓛᓍᒲᒭᒼᓝᓛᒦᒐᓤᒜᓦᒐᑶᑳ")
-                        If bListLinkItems Then
-                            strListItemAttributeName &= StringLookup.Decode("ᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᓤᒝᓦᒉᒸᒾᒽᑶᑳ")
+                        If bUseSequence Then
+                            strAddToListProc &= StringLookup.Decode("ᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᓤᒝᓦᒉᒸᒾᒽᑶᑳ")
                         End If
                         sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒷᒸᒬᒸᒾᒷᒽᒉᒸᒷ"))
                         sSQL.AppendLine(StringLookup.Decode("ᒲᒯᒉᒸᒫᒳᒮᒬᒽᓈᒲᒭᒑᒐᓝᓎᓖᓙᓍᓋᒗᒗᒌᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒽᓛᓒᓐᓐᓎᓛᒬᓘᓗᓝᓛᓘᓕᒐᒒᒉᒲᒼᒉᒷᒾᒵᒵ"))
@@ -270,10 +270,10 @@ Inherits System.Windows.Forms.UserControl
                             End If
                         Next
                         sSQL.AppendLine()
-                        If bListLinkItems Then
+                        If bUseSequence Then
                             For u = 0 To sel.SelectedList.Count - 1
                                 sSQL.AppendLine(StringLookup.Decode("ᒭᒮᒬᒵᒪᒻᒮᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒉᓒᓗᓝᒦᒙᒕᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒉᓒᓗᓝ"))
-                                sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒶᒪᓁᒑᒼᓎᓚᓞᓎᓗᓌᓎᒒᒉᒯᒻᒸᒶᒉ") & strExistCheckSQL & _
+                                sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒵᒮᒬᒽᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒶᒪᓁᒑᒼᓎᓚᓞᓎᓗᓌᓎᒒᒉᒯᒻᒸᒶᒉ") & strListsDatabase & _
                                                 StringLookup.Decode("ᒗᒗᓟᓠᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᒉᓀᒱᒮᒻᒮᒉᒵᓒᓜᓝᒲᒭᒦ") & sel.SelectedList(u).ToString())
                                 sSQL.AppendLine(StringLookup.Decode("ᒲᒯᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒉᒲᒼᒉᒷᒾᒵᒵ"))
                                 sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒼᒮᒽᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒚ"))
@@ -289,8 +289,8 @@ Inherits System.Windows.Forms.UserControl
                                     ' Grouping rows at deeper node levels are skipped.
                                     If Not pRow.IsNode OrElse pRow.Node.Level = 0 Then
                                         lID = CLng(pRow.Item(StringLookup.Decode("ᒲᒭ")))
-                                        If bRecordExistsInList Then
-                                            strRecordName = Convert.ToString(pRow.Item(strListAttributeName))
+                                        If bGridHasNameField Then
+                                            strRecordName = Convert.ToString(pRow.Item(strNameField))
                                         Else
                                             ' Without the name column, this looks up the name once
                                             ' for every selected row and for every list. Large
@@ -299,18 +299,18 @@ Inherits System.Windows.Forms.UserControl
                                             strRecordName = _zalleviaApplication.GetEntityRecordName(EntityName, lID)
                                         End If
 
-                                        If bListLinkItems Then
+                                        If bUseSequence Then
                                             sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒦᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎ"))
                                             ' Replace doubles a character in the record name
                                             ' before it goes into the template, so a name that
                                             ' contains that character does not break the generated
                                             ' statement.
-                                            sSQL.Append(String.Format(strListItemAttributeName, sel.SelectedList(u), lID, Replace(strRecordName, StringLookup.Decode("ᒐ"), StringLookup.Decode("ᒐᒐ")), lID.ToString(), _
+                                            sSQL.Append(String.Format(strAddToListProc, sel.SelectedList(u), lID, Replace(strRecordName, StringLookup.Decode("ᒐ"), StringLookup.Decode("ᒐᒐ")), lID.ToString(), _
                                                                       StringLookup.Decode("ᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗ")))
                                             sSQL.AppendLine(StringLookup.Decode("ᒲᒯᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒉᒧᒉᒙ"))
                                             sSQL.AppendLine(StringLookup.Decode("ᒉᒉᒼᒮᒽᒉᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒦᒩᒵᓒᓜᓝ") & sel.SelectedList(u).ToString() & StringLookup.Decode("ᒼᓎᓚᓞᓎᓗᓌᓎᒻᓎᓝᓞᓛᓗᒔᒚ"))
                                         Else
-                                            sSQL.Append(String.Format(strListItemAttributeName, sel.SelectedList(u), lID, Replace(strRecordName, StringLookup.Decode("ᒐ"), StringLookup.Decode("ᒐᒐ")), lID.ToString()))
+                                            sSQL.Append(String.Format(strAddToListProc, sel.SelectedList(u), lID, Replace(strRecordName, StringLookup.Decode("ᒐ"), StringLookup.Decode("ᒐᒐ")), lID.ToString()))
                                         End If
                                     End If
                                     pRow = Nothing
@@ -319,31 +319,31 @@ Inherits System.Windows.Forms.UserControl
                         Next
                         sSQL.AppendLine(StringLookup.Decode("ᒭᒻᒸᒹᒉᒽᒪᒫᒵᒮᒉᒌᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒽᓛᓒᓐᓐᓎᓛᒬᓘᓗᓝᓛᓘᓕ"))
                         For u = 0 To sel.SelectedList.Count - 1
-                            sSQL.AppendLine(StringLookup.Decode("ᒮᓁᒮᒬᒉ") & strExistCheckSQL & StringLookup.Decode("ᒗᒗ") & strRecordDisplayAttributeName & StringLookup.Decode("ᒉᒩᒵᓒᓜᓝᒲᒭᒦ") & sel.SelectedList(u).ToString())
+                            sSQL.AppendLine(StringLookup.Decode("ᒮᓁᒮᒬᒉ") & strListsDatabase & StringLookup.Decode("ᒗᒗ") & strListUpdateProc & StringLookup.Decode("ᒉᒩᒵᓒᓜᓝᒲᒭᒦ") & sel.SelectedList(u).ToString())
                         Next
                         sSQL.AppendLine(StringLookup.Decode("ᒼᒮᒽᒉᒷᒸᒬᒸᒾᒷᒽᒉᒸᒯᒯ"))
                     End If
 
                     iTimeout = 600
-                    strAddToListConfirm = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒵᓒᓜᓝᓜ"), StringLookup.Decode("ᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓛᓎᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒼᒺᒵᒽᓒᓖᓎᓘᓞᓝ"))
+                    strTimeoutSetting = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒵᓒᓜᓝᓜ"), StringLookup.Decode("ᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓛᓎᓊᓝᓎᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒼᒺᒵᒽᓒᓖᓎᓘᓞᓝ"))
 
                     Try
                         ' Only a positive integer setting replaces the default of 600. For
                         ' example, "45" gives 45, while "0" or "abc" keeps 600. "1e10" passes
                         ' IsNumeric but overflows CInt, and the empty Catch also keeps 600.
-                        If IsNumeric(strAddToListConfirm) AndAlso CInt(strAddToListConfirm) > 0 Then
-                            iTimeout = CInt(strAddToListConfirm)
+                        If IsNumeric(strTimeoutSetting) AndAlso CInt(strTimeoutSetting) > 0 Then
+                            iTimeout = CInt(strTimeoutSetting)
                         End If
                     Catch
                     End Try
 
-                    iAction = New Zallevia.Framework.DataServices.DataAction(UserCredentials)
+                    oDataAction = New Zallevia.Framework.DataServices.DataAction(UserCredentials)
                     Dim sCommand As String = sSQL.ToString
                     ' The batch is sent as one command, so it succeeds or fails as a single call.
                     If sCommand.Length > 0 Then
 
                         Try
-                            iAction.ExecuteNonQuery(sCommand, iTimeout)
+                            oDataAction.ExecuteNonQuery(sCommand, iTimeout)
                         Catch ex As Exception
                             Try
                                 ' This sends the same command the batch ends with at 199 and 260.
@@ -351,7 +351,7 @@ Inherits System.Windows.Forms.UserControl
                                 ' behind for the next attempt. Any failure of this cleanup is
                                 ' ignored so that the original exception is still the one
                                 ' published.
-                                iAction.ExecuteNonQuery(StringLookup.Decode("ᒭᒻᒸᒹᒉᒽᒪᒫᒵᒮᒉᒌᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒽᓛᓒᓐᓐᓎᓛᒬᓘᓗᓝᓛᓘᓕ"))
+                                oDataAction.ExecuteNonQuery(StringLookup.Decode("ᒭᒻᒸᒹᒉᒽᒪᒫᒵᒮᒉᒌᒵᓒᓜᓝᒭᓎᓝᓊᓒᓕᓈᒽᓛᓒᓐᓐᓎᓛᒬᓘᓗᓝᓛᓘᓕ"))
                             Catch
                             End Try
 
@@ -361,7 +361,7 @@ Inherits System.Windows.Forms.UserControl
                             ZalleviaMessageBox.CultureMsgBox(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒮᓛᓛᓘᓛᒲᓗᒪᓍᓍᓒᓗᓐᒽᓘᒵᓒᓜᓝ"), _
                                                            StringLookup.Decode("ᒽᓑᓎᓛᓎᒉᓠᓎᓛᓎᒉᓙᓛᓘᓋᓕᓎᓖᓜᒉᓊᓍᓍᓒᓗᓐᒉᓝᓑᓎᒉᓛᓎᓌᓘᓛᓍᒉᓝᓘᒉᓝᓑᓎᒉᓕᓒᓜᓝᒗᒉᒉᒹᓕᓎᓊᓜᓎᒉᓌᓑᓎᓌᓔᒉᓝᓑᓎᒉᓎᓛᓛᓘᓛᒉᓕᓘᓐᒉᓏᓘᓛᒉᓍᓎᓝᓊᓒᓕᓜᒗ"), _
                                                            UserCredentials, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly, _
-                                                           String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sMsg), _
+                                                           String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sEntityDisplayName), _
                                                            "", Nothing)
 
                             Exit Sub
@@ -369,7 +369,7 @@ Inherits System.Windows.Forms.UserControl
                         ZalleviaMessageBox.CultureMsgBox(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒼᓞᓌᓌᓎᓜᓏᓞᓕᓕᓢᒪᓍᓍᓎᓍ") _
                                                        , StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᓜᒉᓜᓞᓌᓌᓎᓜᓜᓏᓞᓕᓕᓢᒉᓊᓍᓍᓎᓍᒗ") _
                                                        , UserCredentials, MsgBoxStyle.Information Or MsgBoxStyle.OkOnly _
-                                                       , String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sMsg) _
+                                                       , String.Format(CultureUtility.GetCultureLocal(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᒮᓗᓝᓒᓝᓢᒵᓒᓜᓝᒿᓒᓎᓠᒗᓖᓗᓞᒪᓍᓍᒽᓘᒵᓒᓜᓝᓈᒬᓕᓒᓌᓔᒗᒪᓍᓍᒽᓘᒵᓒᓜᓝᒽᓒᓝᓕᓎ"), StringLookup.Decode("ᒪᓍᓍᒉᓤᒙᓦᒉᓝᓘᒉᒵᓒᓜᓝ"), _userCredentials), sEntityDisplayName) _
                                                        , "", Nothing)
 
                     End If
