@@ -111,10 +111,10 @@ Partial Friend Class EntityListForm
         ' Without credentials no query is possible, and Nothing is returned.
         If elvView.UserCredentials Is Nothing Then Exit Function
         Dim strSQL As String = elvView.UserCredentials.EntitiesDatabase & "..vwActions WHERE ID=" & LngRecordID
-        Dim dtAction As DataAction = New DataAction(elvView.UserCredentials)
+        Dim daAction As DataAction = New DataAction(elvView.UserCredentials)
         ' Rows(0) throws when no vwActions row has this ID.
-        Dim strString As String = CStr(dtAction.GetDataTable(strSQL).Rows(0).Item("Image"))
-        If Not strString Is Nothing AndAlso strString.Length > 0 Then
+        Dim strImage As String = CStr(daAction.GetDataTable(strSQL).Rows(0).Item("Image"))
+        If Not strImage Is Nothing AndAlso strImage.Length > 0 Then
         End If
         Return Nothing
     End Function

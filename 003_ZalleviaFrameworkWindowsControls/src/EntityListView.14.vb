@@ -20,9 +20,9 @@ Partial Public Class EntityListView
     ''' </summary>
     Private Sub ShowMessages()
         Dim dtData As DataTable
-        Dim [Continue] As Boolean
-        Dim Count As Integer
-        Dim p As Integer, strFilter As String = ""
+        Dim blnInToken As Boolean
+        Dim intOpenParens As Integer
+        Dim intKeywordPos As Integer, strFilter As String = ""
         Dim intOrderBy As Integer
         Dim strTemp As String = ""
         Dim strView As String
@@ -48,40 +48,40 @@ Partial Public Class EntityListView
                 ' Text from the first "INACTIVE" onward is dropped before keywords are searched.
                 ' All searches use the upper-cased copy, so they ignore case.
                 If InStr(1, strTemp.ToUpper, "INACTIVE") <> 0 Then strTemp = Mid(strTemp, 1, InStr(strTemp.ToUpper, "INACTIVE") - 1)
-                p = InStr(1, strTemp.ToUpper, "WHERE")
+                intKeywordPos = InStr(1, strTemp.ToUpper, "WHERE")
                 intOrderBy = InStr(1, strTemp.ToUpper, "ORDER BY")
                 ' The WHERE position is kept only when it comes after ORDER BY. With no ORDER BY,
                 ' intOrderBy is 0, so any WHERE found is dropped.
-                If p > intOrderBy Then
-                    p = 0
+                If intKeywordPos > intOrderBy Then
+                    intKeywordPos = 0
                 End If
-                If p = 0 Then
-                    p = InStr(1, strTemp.ToUpper, "ORDERBY")
-                    If p = 0 Then
-                        p = InStr(1, strTemp.ToUpper, "ORDERBY")
+                If intKeywordPos = 0 Then
+                    intKeywordPos = InStr(1, strTemp.ToUpper, "ORDERBY")
+                    If intKeywordPos = 0 Then
+                        intKeywordPos = InStr(1, strTemp.ToUpper, "ORDERBY")
                     End If
                 End If
-                If p = 0 Then
+                If intKeywordPos = 0 Then
                     strFilter = "INACTIVE_FILTER"
                 Else
                     ' Walks backwards from just before the keyword and builds the token one
                     ' character at a time. Leading blanks, tabs and quotes are skipped. After the
                     ' first other character, a blank, tab or quote ends the token, and a ")"
                     ' always ends it.
-                    For x As Integer = p - 1 To 1 Step -1
+                    For x As Integer = intKeywordPos - 1 To 1 Step -1
                         Select Case Mid(strTemp, x, 1)
                             Case " ", vbTab, "'"
-                                If [Continue] Then
+                                If blnInToken Then
                                     Exit For
                                 End If
                             Case ")"
                                 Exit For
                             Case Else
-                                [Continue] = True
+                                blnInToken = True
                                 If Mid(strTemp, x, 1) = "(" Then
-                                    Count = Count + 1
+                                    intOpenParens = intOpenParens + 1
                                 ElseIf Mid(strTemp, x, 1) = ")" Then
-                                    Count = Count - 1
+                                    intOpenParens = intOpenParens - 1
                                 End If
                                 strFilter = Mid(strTemp, x, 1) & strFilter
                         End Select
@@ -91,7 +91,7 @@ Partial Public Class EntityListView
                     If strFilter = "" Or strFilter.Trim.ToUpper = "WHERE" Then
                         strFilter = "WHERE_ORDER"
                     Else
-                        For i As Integer = 1 To Count
+                        For i As Integer = 1 To intOpenParens
                             strFilter = ")" & strFilter
                         Next
                         strFilter = "WHERE" & strFilter
@@ -107,25 +107,25 @@ Partial Public Class EntityListView
                 strView = _viewSql
             End If
 
-            Dim objEntityName As String
-            Dim objAssemblyName As String
+            Dim strMsgGUIObjectType As String
+            Dim strMsgGUIAssembly As String
             Dim strMsgGUIEntity As String
 
             ' The message GUI type, its assembly and the source GUI entity all come from
             ' attributes of the "Messages" entity.
-            objEntityName = _zalleviaApplication.GetEntityAttribute("Messages", "MessageSystemGUIObjectType")
-            objAssemblyName = _zalleviaApplication.GetEntityAttribute("Messages", "MessageSystemGUIAssemblyName")
+            strMsgGUIObjectType = _zalleviaApplication.GetEntityAttribute("Messages", "MessageSystemGUIObjectType")
+            strMsgGUIAssembly = _zalleviaApplication.GetEntityAttribute("Messages", "MessageSystemGUIAssemblyName")
             strMsgGUIEntity = _zalleviaApplication.GetEntityAttribute("Messages", "MessageSourcesGUIEntity")
 
             ' An empty GUI object type skips the repository lookup; the instance is still created
             ' at the next step.
-            If objEntityName <> "" Then
-                _objectRepository.RetrieveObjectByName(objEntityName)
+            If strMsgGUIObjectType <> "" Then
+                _objectRepository.RetrieveObjectByName(strMsgGUIObjectType)
             End If
 
             ' If the created type does not implement IMessageGUI2, CType throws
             ' InvalidCastException, which reaches the general handler below.
-            Dim vbMessageGUI As IMessageGUI2 = CType(InstanceCreator.CreateInstanceFromName(objAssemblyName, strMsgGUIEntity), IMessageGUI2)
+            Dim vbMessageGUI As IMessageGUI2 = CType(InstanceCreator.CreateInstanceFromName(strMsgGUIAssembly, strMsgGUIEntity), IMessageGUI2)
 
             Dim key As String = Me._zalleviaApplication.GetEntityAttribute("Messages", "Key")
 
@@ -330,14 +330,14 @@ Partial Public Class EntityListView
                     _objectRepository.RetrieveObjectByName(GenericWizardToolbarButton.ObjectName)
                 End If
 
-                Dim intWizardGUIObject As Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI = CType(InstanceCreator.CreateInstanceFromName(GenericWizardToolbarButton.AssemblyName, GenericWizardToolbarButton.ClassName), Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI)
+                Dim objWizardGUI As Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI = CType(InstanceCreator.CreateInstanceFromName(GenericWizardToolbarButton.AssemblyName, GenericWizardToolbarButton.ClassName), Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI)
                 ' The wizard to run comes from the button's RecordID2.
-                intWizardGUIObject.WizardId = GenericWizardToolbarButton.RecordID2
+                objWizardGUI.WizardId = GenericWizardToolbarButton.RecordID2
                 ' _isReadOnly stays True after a successful run; only the InvalidCastException
                 ' path sets it back to False.
                 _isReadOnly = True
 
-                intWizardGUIObject.DoAction(_zalleviaApplication, GenericWizardToolbarButton.SourceEntityID, Me.ViewID, Me.GetSelectedIDs(GetType(Long)).ToArray)
+                objWizardGUI.DoAction(_zalleviaApplication, GenericWizardToolbarButton.SourceEntityID, Me.ViewID, Me.GetSelectedIDs(GetType(Long)).ToArray)
 
 
             Catch icex As InvalidCastException

@@ -203,22 +203,22 @@ Partial Public Class EntityListView
         Dim nSaveEntityReportActionIndexInToolsCollection As Integer = -1
         nSaveEntityReportActionIndexInToolsCollection = Me.uToolbar.Tools.IndexOf(StringLookup.Decode("ᒬᒾᒼᒽᒸᒶᒬᒶᒭᓈᒮᒫᒸᓈᓀᒲᓃᒪᒻᒭ"))
 
-        Dim obj As DataTable = Nothing
+        Dim dt As DataTable = Nothing
 
         ' Each occurrence of the quoted character in the login is doubled before the login is
         ' embedded in the SQL literal.
         Dim sSql As String = StringLookup.Decode("ᒮᓁᒮᒬᒉ") & _zalleviaApplication.GetEntityBaseDatabase(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ")) & StringLookup.Decode("ᒗᓍᓋᓘᒗᓜᓙᒰᓎᓝᒾᓜᓎᓛᒮᓗᓝᓒᓝᓢᒫᓞᓕᓔᒸᓙᓜᒉᒩᒾᓜᓎᓛᒲᒭᒦᒐ") & _userCredentials.SQLLogin.Replace(StringLookup.Decode("ᒐ"), StringLookup.Decode("ᒐᒐ")) & StringLookup.Decode("ᒐᒕᒩᒮᓗᓝᓒᓝᓢᒲᒭᒦ") & CStr(Me.EntityID)
         Try
             ' The result may come from the data-action cache, so it can lag behind the database.
-            obj = GetDataAction().GetDataTable(sSql, IZalleviaDataAction.DSLCacheSetting.UseCache)
-            If obj.Rows.Count > 0 Then
+            dt = GetDataAction().GetDataTable(sSql, IZalleviaDataAction.DSLCacheSetting.UseCache)
+            If dt.Rows.Count > 0 Then
                 ' The tool is created only if it is not already present, because a second Add with
                 ' the same fixed key would collide. If it exists and rows are returned, nothing
                 ' changes.
                 If nSaveEntityReportActionIndexInToolsCollection = -1 Then
-                    Dim strReportTemplateID As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒸᓋᓓᓎᓌᓝ"))
-                    Dim strEntityDocumentID As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒪᓜᓜᓎᓖᓋᓕᓢ"))
-                    Dim strPrompterObjectID As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒬᓕᓊᓜᓜ"))
+                    Dim strObjectName As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒸᓋᓓᓎᓌᓝ"))
+                    Dim strAssemblyName As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒪᓜᓜᓎᓖᓋᓕᓢ"))
+                    Dim strClassName As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒬᓕᓊᓜᓜ"))
                     Dim strIcon As String = _zalleviaApplication.GetEntityAttribute(StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜ"), StringLookup.Decode("ᓀᓒᓣᓊᓛᓍᒲᓌᓘᓗ"))
 
                     Dim ea As ActionItem
@@ -231,9 +231,9 @@ Partial Public Class EntityListView
                         .SharedProps.Caption = StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜᒉᓀᓒᓣᓊᓛᓍ")
                         .SharedProps.ToolTipText = StringLookup.Decode("ᒮᓗᓝᓒᓝᓢᒉᒫᓞᓕᓔᒉᒸᓙᓎᓛᓊᓝᓒᓘᓗᓜᒉᓀᓒᓣᓊᓛᓍ")
                     End With
-                    ea.AssemblyName = strEntityDocumentID
-                    ea.ClassName = strPrompterObjectID
-                    ea.ObjectName = strReportTemplateID
+                    ea.AssemblyName = strAssemblyName
+                    ea.ClassName = strClassName
+                    ea.ObjectName = strObjectName
                     eaData.Data = ea
                     uToolbar.Tools.Add(ea.Tool)
                     uToolbar.Toolbars(StringLookup.Decode("ᒮᒵᒿᒶᓊᓒᓗᒽᓘᓘᓕᓋᓊᓛ")).Tools.AddTool(ea.Tool.Key)
@@ -258,8 +258,8 @@ Partial Public Class EntityListView
                 End If
             End If
         Finally
-            If obj IsNot Nothing Then
-                obj.Dispose()
+            If dt IsNot Nothing Then
+                dt.Dispose()
             End If
         End Try
     End Sub

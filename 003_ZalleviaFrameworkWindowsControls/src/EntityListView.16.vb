@@ -42,7 +42,7 @@ Partial Public Class EntityListView
             ' Sub.
             Me.OnDisableAutoRefresh(EventArgs.Empty)
             Dim ewx As Zallevia.Framework.WindowsForms.Excel.ExportWizardForm
-            Dim SQL As String
+            Dim IDFilter As String
             Dim SelectIDs As New ArrayList(fgMain.Rows.Selected.Count)
             ' With no saved view the export can only use the view SQL, so an empty one stops
             ' here with a message.
@@ -60,8 +60,8 @@ Partial Public Class EntityListView
             If SelectIDs.Count > 0 Then
                 ' For example, selected IDs 5 and 9 give "[ID] IN (5,9)". The WHERE or AND
                 ' prefix is added below.
-                SQL = "[ID] IN (" & String.Join(",", CType(SelectIDs.ToArray(GetType(String)), String())) & ")"
-                Dim index1, index2 As Integer
+                IDFilter = "[ID] IN (" & String.Join(",", CType(SelectIDs.ToArray(GetType(String)), String())) & ")"
+                Dim WhereIndex, OrderByIndex As Integer
 
                 ' Paged views rebuild the query from the stored count parts. When
                 ' _wherePosition is above zero, _whereSql is taken to already hold a WHERE
@@ -69,31 +69,31 @@ Partial Public Class EntityListView
                 If Me.EnablePaging Then
                     ' VI 18697: Section rewritten.
                     If Me._wherePosition > 0 Then
-                        SQL = SQL.Insert(0, "AND ")
+                        IDFilter = IDFilter.Insert(0, "AND ")
                     Else
-                        SQL = SQL.Insert(0, "WHERE ")
+                        IDFilter = IDFilter.Insert(0, "WHERE ")
                     End If
 
-                    ViewQuery = _selectSql & _fromSql & _whereSql & SQL & _orderByClause
+                    ViewQuery = _selectSql & _fromSql & _whereSql & IDFilter & _orderByClause
                 Else
                     'VI 15198 add id to end of column
                     ViewQuery = _viewSql.ToLower
-                    SQL = SQL.Insert(0, "WHERE ")
-                    index1 = ViewQuery.IndexOf("where")
-                    index2 = ViewQuery.IndexOf("order by")
+                    IDFilter = IDFilter.Insert(0, "WHERE ")
+                    WhereIndex = ViewQuery.IndexOf("where")
+                    OrderByIndex = ViewQuery.IndexOf("order by")
                     ' The view's own filter is replaced by the ID list, not combined with it.
                     ' Any ORDER BY is kept after the new filter.
-                    If index1 >= 0 Then
-                        If index2 >= 0 Then
-                            ViewQuery = ViewQuery.Remove(index1, index2 - index1)
+                    If WhereIndex >= 0 Then
+                        If OrderByIndex >= 0 Then
+                            ViewQuery = ViewQuery.Remove(WhereIndex, OrderByIndex - WhereIndex)
                         Else
-                            ViewQuery = ViewQuery.Substring(0, index1)
+                            ViewQuery = ViewQuery.Substring(0, WhereIndex)
                         End If
-                        ViewQuery = ViewQuery.Insert(index1, SQL)
-                    ElseIf index2 >= 0 Then
-                        ViewQuery = ViewQuery.Insert(index2, SQL)
+                        ViewQuery = ViewQuery.Insert(WhereIndex, IDFilter)
+                    ElseIf OrderByIndex >= 0 Then
+                        ViewQuery = ViewQuery.Insert(OrderByIndex, IDFilter)
                     Else
-                        ViewQuery += " " & SQL
+                        ViewQuery += " " & IDFilter
                     End If
                 End If
             Else
@@ -564,7 +564,7 @@ Partial Public Class EntityListView
         'Bug 23331
         'Only the user who created the view may change its sort order.
 
-        Dim reviewOrder As System.String = CStr(IIf(e.Order = SortFlags.Ascending, "Ascending", "Descending"))
+        Dim szSortOrder As System.String = CStr(IIf(e.Order = SortFlags.Ascending, "Ascending", "Descending"))
         Dim szColumnName As String = Me.fgMain.Cols(e.Col).Name
 
         If Me.ViewID > 0 Then
@@ -585,10 +585,10 @@ Partial Public Class EntityListView
                         ' sort column.
                         vdDetail.Clear()
 
-                        Dim vew As ZalleviaGenericEntityBase = vdDetail.Add()
+                        Dim vwSort As ZalleviaGenericEntityBase = vdDetail.Add()
 
-                        vew.SetValue(cFldvwdField, szColumnName)
-                        vew.SetValue(cFldvwdSortOrder, reviewOrder)
+                        vwSort.SetValue(cFldvwdField, szColumnName)
+                        vwSort.SetValue(cFldvwdSortOrder, szSortOrder)
                         vdDetail = Nothing
                         ' VI 14371: Unbound form will say no changes when it's save.  We must resave so that new detail rules are committed.
 

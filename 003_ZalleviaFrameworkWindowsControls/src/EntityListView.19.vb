@@ -131,20 +131,20 @@ Partial Public Class EntityListView
     ''' <param name="e">Event arguments</param>
     Private Sub OnSelectionRangeChanging(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgMain.BeforeRowColChange
         If InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode Then
-            Dim fieldnotafterroworcolumn As Boolean = False
+            Dim bStartEdit As Boolean = False
             If (e.NewRange.r1 <> e.OldRange.r1) Then
                 ' When the row changes, the old row's edits are saved first. If that returns
                 ' False, the move is cancelled and the cursor stays on the row that failed.
-                fieldnotafterroworcolumn = SavePendingChanges(fgMain, e.OldRange.r1)
-                If Not fieldnotafterroworcolumn Then
+                bStartEdit = SavePendingChanges(fgMain, e.OldRange.r1)
+                If Not bStartEdit Then
                     e.Cancel = True
                 End If
             ElseIf e.NewRange.c1 <> e.OldRange.c1 Then
                 If AllowInPlaceEditing Then
-                    fieldnotafterroworcolumn = True
+                    bStartEdit = True
                 End If
             End If
-            If fieldnotafterroworcolumn AndAlso AllowInPlaceEditing Then
+            If bStartEdit AndAlso AllowInPlaceEditing Then
                 Dim rowNew As C1.Win.C1FlexGrid.Row = fgMain.Rows(e.NewRange.r1)
                 ' Editing starts only on top-level or non-node rows, and only in the first
                 ' matching column that allows in-place edit.
@@ -171,9 +171,9 @@ Partial Public Class EntityListView
     ''' <param name="iRow">Index of the row to check</param>
     ''' <returns>True if the change was valid and saved, false if the change was invalid</returns>
     Private Function SavePendingChanges(ByVal objfg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal iRow As Integer) As Boolean
-        Dim displaySaving As Boolean = True
+        Dim bSaved As Boolean = True
         Dim lID As Long
-        Dim obj As ZalleviaGenericEntityBase
+        Dim entityObject As ZalleviaGenericEntityBase
         Dim childObject As ZalleviaGenericEntityBase
         Try
             If Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode Then
@@ -192,32 +192,32 @@ Partial Public Class EntityListView
                         ' Subtype records are reached through their parent. Values are set on
                         ' the child, but Save is called on the parent object, which holds the
                         ' child.
-                        obj = _zalleviaApplication.GetEntityObject(_parentEntityName, _parentRecordId)
-                        childObject = obj.SubTypes(Me.EntityName).Find("ID", lID)
+                        entityObject = _zalleviaApplication.GetEntityObject(_parentEntityName, _parentRecordId)
+                        childObject = entityObject.SubTypes(Me.EntityName).Find("ID", lID)
                         ' A missing child throws here. The Catch below publishes it and
                         ' returns False, so the row change is cancelled.
                         If childObject Is Nothing Then
-                            Throw New ApplicationException("Child Object " & obj.SubTypes(Me.EntityName).DisplayNameWithCulture & " with ID " & lID.ToString & " could not be found from parent " & obj.EntityDisplayNameWCulture & " with ID " & _parentRecordId.ToString & ".")
+                            Throw New ApplicationException("Child Object " & entityObject.SubTypes(Me.EntityName).DisplayNameWithCulture & " with ID " & lID.ToString & " could not be found from parent " & entityObject.EntityDisplayNameWCulture & " with ID " & _parentRecordId.ToString & ".")
                         End If
                     Else
-                        obj = _zalleviaApplication.GetEntityObject(_entityName, lID)
-                        childObject = obj
+                        entityObject = _zalleviaApplication.GetEntityObject(_entityName, lID)
+                        childObject = entityObject
                     End If
                     For Each field As ELVPendingDataChange In Me.PendingChanges
                         childObject.SetValue(field.Field, field.NewValue)
                     Next
-                    If obj.Save(sErrorText) Then
+                    If entityObject.Save(sErrorText) Then
                         Me.PendingChanges.Clear()
-                    ElseIf Not String.IsNullOrEmpty(obj.LastError) Then
-                        ZalleviaMessageBox.ShowMsgBox(obj.LastError, MsgBoxStyle.Information, ELVConstants.elvMessageCaption)
+                    ElseIf Not String.IsNullOrEmpty(entityObject.LastError) Then
+                        ZalleviaMessageBox.ShowMsgBox(entityObject.LastError, MsgBoxStyle.Information, ELVConstants.elvMessageCaption)
                         Me.PendingChanges.Clear()
                         Me.Refresh(False)
-                        displaySaving = False
+                        bSaved = False
                     ElseIf Not String.IsNullOrEmpty(sErrorText) Then
                         ZalleviaMessageBox.ShowMsgBox(sErrorText, MsgBoxStyle.Information, ELVConstants.elvMessageCaption)
                         Me.PendingChanges.Clear()
                         Me.Refresh(False)
-                        displaySaving = False
+                        bSaved = False
                     End If
                     ' The wait cursor set above is reset here only on the non-exception path.
                     Cursor.Current = Cursors.Default
@@ -225,11 +225,11 @@ Partial Public Class EntityListView
             End If
         Catch ex As Exception
             ExceptionManager.Publish(ex)
-            displaySaving = False
+            bSaved = False
         End Try
         ' True when nothing was pending or the save succeeded. False after an error message or
         ' an exception.
-        Return displaySaving
+        Return bSaved
     End Function
 
 

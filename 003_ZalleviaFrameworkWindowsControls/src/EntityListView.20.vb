@@ -346,16 +346,16 @@ Partial Public Class EntityListView
             Me.PageSize = CInt(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Page Size"))
         End If
 
-        Dim SType As String
+        Dim sPopupFormOnNew As String
         'NOTE :: Bug #7236 put in a check to make anything that !=0 into a form template show as a a popup
-        SType = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("PopupFormOnNew"))
+        sPopupFormOnNew = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("PopupFormOnNew"))
         ' Any nonzero number, such as "1" or "-1", makes the record open modally, but "0" does
         ' not. No branch sets the value back to False, so an earlier True is kept.
-        If IsNumeric(SType) AndAlso CDbl(SType) <> 0 Then
+        If IsNumeric(sPopupFormOnNew) AndAlso CDbl(sPopupFormOnNew) <> 0 Then
             Me.DisplayEntityRecordAsModal = True
         Else
             'do this for backward compatability.
-            If String.Compare(SType, "True", True) = 0 OrElse String.Compare(SType, "On", True) = 0 OrElse String.Compare(SType, "Yes", True) = 0 Then
+            If String.Compare(sPopupFormOnNew, "True", True) = 0 OrElse String.Compare(sPopupFormOnNew, "On", True) = 0 OrElse String.Compare(sPopupFormOnNew, "Yes", True) = 0 Then
                 Me.DisplayEntityRecordAsModal = True
             End If
         End If

@@ -144,7 +144,7 @@ Partial Public Class EntityListView
         Const SQL_GET_MESSAGE_SYSTEM_INFO As String = "SELECT ID, MessageSystemComponentType, MessageSystemComponentAssembly, MessageSystemComponentName FROM "
         Dim objectName As String = Nothing
         Dim typeName As String = Nothing
-        Dim friendlyName As String = Nothing
+        Dim assemblyName As String = Nothing
 
         Dim dt As DataTable
         Dim sql As String
@@ -160,17 +160,17 @@ Partial Public Class EntityListView
                 Dim dr As DataRow
                 dr = dt.Rows(0)
                 ' Columns are read by position and must follow the SELECT order: ID,
-                ' ComponentType, ComponentAssembly, ComponentName. Column 2 goes to friendlyName
+                ' ComponentType, ComponentAssembly, ComponentName. Column 2 goes to assemblyName
                 ' and column 3 to typeName.
                 messageTypeComponentID = Convert.ToInt64(dr(0))
                 objectName = Convert.ToString(dr(1))
-                friendlyName = Convert.ToString(dr(2))
+                assemblyName = Convert.ToString(dr(2))
                 typeName = Convert.ToString(dr(3))
                 dr = Nothing
             Else
-                Dim pt As New ViewExecutionException("No message system found for the selected message.")
-                pt.AdditionalInformation.Add("Message", MessageSystemName)
-                Throw pt
+                Dim exc As New ViewExecutionException("No message system found for the selected message.")
+                exc.AdditionalInformation.Add("Message", MessageSystemName)
+                Throw exc
             End If
         Finally
             ' The Finally block disposes the table even when no row was found and the exception is
@@ -183,7 +183,7 @@ Partial Public Class EntityListView
         End If
 
         ' CType throws if the created object does not implement IMessageSystem.
-        messageSystemToUse = CType(InstanceCreator.CreateInstance(friendlyName, typeName), IMessageSystem)
+        messageSystemToUse = CType(InstanceCreator.CreateInstance(assemblyName, typeName), IMessageSystem)
     End Sub
 
 #End Region
@@ -425,16 +425,16 @@ Partial Public Class EntityListView
             Dim EntityName As String = Me.EntityName
             ' ViewName stays Nothing, so the detail text always has an empty view parameter.
             Dim ViewName As String = Nothing
-            Dim FileName As String
+            Dim DetailText As String
             For Each row As C1.Win.C1FlexGrid.Row In Me.fgMain.Rows.Selected
                 ' To avoid Details and group rows it includes check for numric value
                 If IsNumeric(row(GRID_COL_ID)) Then
 
-                    FileName = BuildDetailText(ServerName, strUserDB, strUserName, EntityName, ViewName, row.Item(GRID_COL_ID).ToString)
+                    DetailText = BuildDetailText(ServerName, strUserDB, strUserName, EntityName, ViewName, row.Item(GRID_COL_ID).ToString)
 
                     ' Each attachment is named entity.id.txt and holds the detail text for that
                     ' record.
-                    AttachTextAsFile(Me.EntityName & "." & row.Item(GRID_COL_ID).ToString, "txt", FileName, mi)
+                    AttachTextAsFile(Me.EntityName & "." & row.Item(GRID_COL_ID).ToString, "txt", DetailText, mi)
 
                 End If
             Next

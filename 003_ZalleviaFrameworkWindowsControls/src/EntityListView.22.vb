@@ -77,21 +77,21 @@ Partial Public Class EntityListView
 
                             'disable autorefresh so the grid doesn't refresh
                             If Me.ViewID > 0 Then
-                                ' od is passed to the dialog, which may fill it. If it comes
+                                ' viewEntity is passed to the dialog, which may fill it. If it comes
                                 ' back Nothing, the caption falls back to this control's
                                 ' Caption.
-                                Dim od As ZalleviaGenericEntityBase = Nothing
+                                Dim viewEntity As ZalleviaGenericEntityBase = Nothing
 
                                 ' update the user-level settings for this view so that we don't 
                                 ' get a prompt to create them when saving the view.
                                 Me.UpdateUserSettings()
-                                If Me._zalleviaApplication.DisplayViewRecordDialog(Me.ViewID, od, Me.ParentForm) = DialogResult.OK Then
+                                If Me._zalleviaApplication.DisplayViewRecordDialog(Me.ViewID, viewEntity, Me.ParentForm) = DialogResult.OK Then
                                     Dim viewNode As NodeInfo = New NodeInfo(NodeType.View, Me.ViewID)
                                     viewNode.Loaded = True
 
                                     Dim entityCaption As String
-                                    If od IsNot Nothing Then
-                                        entityCaption = od.GetValue(StringLookup.Decode("ᒷᓊᓖᓎ")).ToString()
+                                    If viewEntity IsNot Nothing Then
+                                        entityCaption = viewEntity.GetValue(StringLookup.Decode("ᒷᓊᓖᓎ")).ToString()
                                     Else
                                         entityCaption = Me.Caption
                                     End If
@@ -236,7 +236,7 @@ Partial Public Class EntityListView
 
                 Dim msgInput As String
                 Dim defaultInput As String
-                Dim response As Integer
+                Dim nPage As Integer
                 Dim userInput As String
                 Dim msgBoxCaption As String
 
@@ -256,12 +256,12 @@ Partial Public Class EntityListView
                     Else
                         ' CInt rounds numeric text that is not a whole number. For example,
                         ' "2.5" becomes 2 and "3.5" becomes 4.
-                        response = CInt(userInput)
+                        nPage = CInt(userInput)
                         'check that userInput is a real page #
-                        If response <= 0 Or response > TotalPages Then
+                        If nPage <= 0 Or nPage > TotalPages Then
                             ZalleviaMessageBox.ShowMsgBox(msgInput, MsgBoxStyle.Exclamation, msgBoxCaption)
-                        ElseIf response <> Me.CurrentPage Then
-                            Me.CurrentPage = response
+                        ElseIf nPage <> Me.CurrentPage Then
+                            Me.CurrentPage = nPage
                         End If
                     End If
                 End If
@@ -281,17 +281,17 @@ Partial Public Class EntityListView
     Private Sub LoadColumnInfo(Optional ByVal SettingsOnly As Boolean = False)
         ' Each call replaces _columnInfo with a new table built from the current view
         ' definition.
-        Dim sInfo As Zallevia.Framework.Application.ViewInfo = Me._zalleviaApplication.View(Me._viewId, SettingsOnly)
-        Dim Fields As Zallevia.Framework.Application.ViewFields = sInfo.ViewFields
+        Dim vi As Zallevia.Framework.Application.ViewInfo = Me._zalleviaApplication.View(Me._viewId, SettingsOnly)
+        Dim Fields As Zallevia.Framework.Application.ViewFields = vi.ViewFields
 
         Me._columnInfo = New System.Collections.Hashtable(Fields.Count)
 
-        Dim cb As ColumnState = Nothing
+        Dim colState As ColumnState = Nothing
 
         'first, set the key column's width
-        cb.Height = Me.fgMain.Cols(0).Width
-        cb.Width = 0
-        Me._columnInfo.Add(StringLookup.Decode("ᒯᓒᓡᓎᓍᒉᒬᓘᓕᓞᓖᓗ"), cb)
+        colState.Height = Me.fgMain.Cols(0).Width
+        colState.Width = 0
+        Me._columnInfo.Add(StringLookup.Decode("ᒯᓒᓡᓎᓍᒉᒬᓘᓕᓞᓖᓗ"), colState)
         Dim nFieldIndex As Integer = 0
         Dim FieldName As String
         Dim viewField As ViewField
@@ -299,10 +299,10 @@ Partial Public Class EntityListView
         While nFieldIndex < Fields.Count
             viewField = Fields(nFieldIndex)
 
-            cb = New ColumnState()
+            colState = New ColumnState()
             ' In each entry, Height stores the field's width and Width stores its sequence.
-            cb.Height = viewField.Width
-            cb.Width = viewField.Sequence
+            colState.Height = viewField.Width
+            colState.Width = viewField.Sequence
 
 
             ' Field names are trimmed before being used as keys, so lookups must use trimmed
@@ -310,7 +310,7 @@ Partial Public Class EntityListView
             FieldName = viewField.FieldName.Trim
             ' Hashtable.Add throws ArgumentException on a duplicate key. This happens if two
             ' fields trim to the same name or a field matches the key-column entry's name.
-            Me._columnInfo.Add(FieldName, cb)
+            Me._columnInfo.Add(FieldName, colState)
             viewField = Nothing
             nFieldIndex = nFieldIndex + 1
         End While
