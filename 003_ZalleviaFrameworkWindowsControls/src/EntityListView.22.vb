@@ -289,8 +289,8 @@ Partial Public Class EntityListView
         Dim colState As ColumnState = Nothing
 
         'first, set the key column's width
-        colState.Height = Me.fgMain.Cols(0).Width
-        colState.Width = 0
+        colState.Width = Me.fgMain.Cols(0).Width
+        colState.Sequence = 0
         Me._columnInfo.Add(StringLookup.Decode("ᒯᓒᓡᓎᓍᒉᒬᓘᓕᓞᓖᓗ"), colState)
         Dim nFieldIndex As Integer = 0
         Dim FieldName As String
@@ -300,9 +300,9 @@ Partial Public Class EntityListView
             viewField = Fields(nFieldIndex)
 
             colState = New ColumnState()
-            ' In each entry, Height stores the field's width and Width stores its sequence.
-            colState.Height = viewField.Width
-            colState.Width = viewField.Sequence
+            ' In each entry, Width stores the field's width and Sequence stores its sequence.
+            colState.Width = viewField.Width
+            colState.Sequence = viewField.Sequence
 
 
             ' Field names are trimmed before being used as keys, so lookups must use trimmed

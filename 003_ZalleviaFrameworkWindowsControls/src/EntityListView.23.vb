@@ -153,8 +153,8 @@ Partial Public Class EntityListView
     Public Delegate Sub InnerELVResizeEventHandler(ByVal Width As Integer, ByVal Height As Integer)
 
     Private Structure ColumnState
+        Public Sequence As Integer
         Public Width As Integer
-        Public Height As Integer
     End Structure
 
 End Class

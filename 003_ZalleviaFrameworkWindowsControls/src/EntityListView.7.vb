@@ -151,7 +151,7 @@ Partial Public Class EntityListView
                             If Not _columnInfo Is Nothing AndAlso _columnInfo.Contains(col.Name) Then
                                 Dim cnfg As ColumnState = DirectCast(_columnInfo(col.Name), ColumnState)
                                 iSaveIndex = CInt(IIf(blnIncludeSequenceNumber, col.Index, IIf(col.Index > iFirstVisibleColumnIndex, col.Index - 1, col.Index)))
-                                If iSaveIndex <> cnfg.Width Then
+                                If iSaveIndex <> cnfg.Sequence Then
                                     HasColumnOrderChanged = True
                                     _layoutUnchanged = False
                                     Exit For
@@ -167,9 +167,9 @@ Partial Public Class EntityListView
                                 iSaveIndex = CInt(IIf(blnIncludeSequenceNumber, col.Index, IIf(col.Index > iFirstVisibleColumnIndex, col.Index - 1, col.Index)))
                                 'Case 1- Column Order changed
                                 'Case 2- Column Order or Column size changed for this column
-                                If (HasColumnOrderChanged OrElse ((iSaveIndex <> cnfg.Width) OrElse (Math.Abs(cnfg.Height - col.Width) > 1))) Then
+                                If (HasColumnOrderChanged OrElse ((iSaveIndex <> cnfg.Sequence) OrElse (Math.Abs(cnfg.Width - col.Width) > 1))) Then
                                     sb.AppendFormat(StringLookup.Decode("ᓎᓡᓎᓌᒉᓤᒙᓦᒗᓍᓋᓘᒗᓜᓙᒾᓙᓍᓊᓝᓎᒿᓒᓎᓠᒯᓒᓎᓕᓍᒉᒩᒿᓒᓎᓠᒲᒭᒦᓤᒚᓦᒕᒩᒼᓎᓚᓞᓎᓗᓌᓎᒦᓤᒛᓦᒕᒩᒷᓊᓖᓎᒦᒐᓤᒜᓦᒐᒕᒩᓀᓒᓍᓝᓑᒦᓤᒝᓦᒕᒩᒷᓎᓠᒼᓎᓚᒦ"), _
-                                        strViewsDatabase, ViewID, cnfg.Width, col.Name, col.Width)
+                                        strViewsDatabase, ViewID, cnfg.Sequence, col.Name, col.Width)
                                     _layoutUnchanged = False
                                     If HasColumnOrderChanged Then
                                         sb.Append(iSaveIndex + _columnInfo.Count)

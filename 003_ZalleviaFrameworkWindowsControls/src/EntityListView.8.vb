@@ -389,8 +389,8 @@ Partial Public Class EntityListView
         objdata = New ColumnState()
         ' The fixed column 0 gets its entry before the view fields, so it is always the first
         ' key added.
-        objdata.Height = fgMain.Cols(0).Width
-        objdata.Width = 0
+        objdata.Width = fgMain.Cols(0).Width
+        objdata.Sequence = 0
         _columnInfo.Add(StringLookup.Decode("ᒯᓒᓡᓎᓍᒉᒬᓘᓕᓞᓖᓗ"), objdata)
         For lngColLoop = 0 To viewFields.Count - 1
             CreateColumn(viewFields(lngColLoop), entityInfo, viewInfo, bAllowEditing, enableFieldSecurity)

@@ -22,8 +22,8 @@ Partial Public Class EntityListView
         Dim col As New ELVColumn(fieldEntity, _viewId)
         col.ViewField = field
         Dim v As ColumnState
-        v.Height = vf.Width
-        v.Width = vf.Sequence
+        v.Width = vf.Width
+        v.Sequence = vf.Sequence
         ' Hashtable.Add throws on a duplicate key, so two view fields whose trimmed names match
         ' stop here before the second column is added.
         _columnInfo.Add(vf.FieldName.Trim, v)
