@@ -331,8 +331,8 @@ Partial Public Class EntityListView
                 End If
 
                 Dim objWizardGUI As Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI = CType(InstanceCreator.CreateInstanceFromName(GenericWizardToolbarButton.AssemblyName, GenericWizardToolbarButton.ClassName), Zallevia.Framework.GenericWizard.WindowsControls.GenericWizardGUI)
-                ' The wizard to run comes from the button's RecordID2.
-                objWizardGUI.WizardId = GenericWizardToolbarButton.RecordID2
+                ' The wizard to run comes from the button's WizardID.
+                objWizardGUI.WizardId = GenericWizardToolbarButton.WizardID
                 ' _isReadOnly stays True after a successful run; only the InvalidCastException
                 ' path sets it back to False.
                 _isReadOnly = True

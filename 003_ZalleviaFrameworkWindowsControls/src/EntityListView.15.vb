@@ -79,7 +79,7 @@ Partial Public Class EntityListView
                 EA.AssemblyName = StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒰᓎᓗᓎᓛᓒᓌᓀᓒᓣᓊᓛᓍᒰᒾᒲ")
                 EA.ClassName = StringLookup.Decode("ᒪᓙᓝᓒᓏᓢᒗᒯᓛᓊᓖᓎᓠᓘᓛᓔᒗᒰᓎᓗᓎᓛᓒᓌᓀᓒᓣᓊᓛᓍᒗᓀᓒᓗᓍᓘᓠᓜᒬᓘᓗᓝᓛᓘᓕᓜᒗᒰᓎᓗᓎᓛᓒᓌᓀᓒᓣᓊᓛᓍᒰᒾᒲ")
                 EA.SourceEntityID = Me.EntityID
-                EA.RecordID2 = CLng(dr(StringLookup.Decode("ᒲᒭ")))
+                EA.WizardID = CLng(dr(StringLookup.Decode("ᒲᒭ")))
                 EAData.Data = EA
                 uToolbar.Tools.Add(EA.Tool)
                 ' The tool must be in the manager's Tools collection before the toolbar can add an

@@ -94,7 +94,7 @@ Partial Public Class EntityListView
         Public _count As Long = 0
         Public Tool As ToolBase
         Public ObjectName, AssemblyName, ClassName As String
-        Public SourceEntityID, RecordID2 As Long
+        Public SourceEntityID, WizardID As Long
     End Class
     ''' <summary>
     ''' Orders rows by the text of one cell, not by its typed value, so "10" sorts before "9" and
