@@ -54,16 +54,16 @@ Public Class ELVConstants
     ' same literals that the other pieces use for the same setting, view field or status panel (Designer).
     Public Shared ReadOnly ELVExtendScreenWidth As String = StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ")
     Public Shared ReadOnly ELVDelimeter As String = StringLookup.Decode("ᓈ")
-    Public Shared ReadOnly ELViewCategory As String = StringLookup.Decode("ᒽᒻᒾᒮ")
+    Public Shared ReadOnly ELVTrueString As String = StringLookup.Decode("ᒽᒻᒾᒮ")
     Public Shared ReadOnly ELVFalseString As String = StringLookup.Decode("ᒯᒪᒵᒼᒮ")
     Public Shared ReadOnly StartWithRecordID As String = StringLookup.Decode("ᒽᓘᓙᒻᓘᓠ")
     Public Shared ReadOnly lMessage As String = StringLookup.Decode("ᒶᓎᓜᓜᓊᓐᓎ")
-    Public Shared ReadOnly lCount As String = StringLookup.Decode("ᒯᓒᓛᓜᓝ")
-    Public Shared ReadOnly lPageNumber As String = StringLookup.Decode("ᒫᓊᓌᓔ")
-    Public Shared ReadOnly lTotalRecords As String = StringLookup.Decode("ᒬᓞᓛᓛᓎᓗᓝᒹᓊᓐᓎ")
-    Public Shared ReadOnly lLabel As String = StringLookup.Decode("ᒷᓎᓡᓝ")
-    Public Shared ReadOnly lPageCount As String = StringLookup.Decode("ᒵᓊᓜᓝ")
-    Public Shared ReadOnly lGrandTotal As String = StringLookup.Decode("ᒽᓘᓝᓊᓕᒹᓊᓐᓎᓜ")
+    Public Shared ReadOnly lFirstPage As String = StringLookup.Decode("ᒯᓒᓛᓜᓝ")
+    Public Shared ReadOnly lPreviousPage As String = StringLookup.Decode("ᒫᓊᓌᓔ")
+    Public Shared ReadOnly lCurrentPage As String = StringLookup.Decode("ᒬᓞᓛᓛᓎᓗᓝᒹᓊᓐᓎ")
+    Public Shared ReadOnly lNextPage As String = StringLookup.Decode("ᒷᓎᓡᓝ")
+    Public Shared ReadOnly lLastPage As String = StringLookup.Decode("ᒵᓊᓜᓝ")
+    Public Shared ReadOnly lTotalPages As String = StringLookup.Decode("ᒽᓘᓝᓊᓕᒹᓊᓐᓎᓜ")
     Public Shared ReadOnly lRowCount As String = StringLookup.Decode("ᒻᓎᓌᓘᓛᓍᒬᓘᓞᓗᓝ")
     Public Const Binding As String = "Binding"
     Public Const RetrievingData As String = "RetrievingData"

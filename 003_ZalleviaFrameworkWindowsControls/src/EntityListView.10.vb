@@ -83,7 +83,7 @@ Private Sub PopulateGrid(ByRef rsEntities As IDataReader)
 
         ' The setting is stored per SQL login and per view.
         Dim ExtendScreenWidth As String = _zalleviaApplication.GetUserValue(-1, -1, ELVConstants.ELVExtendScreenWidth & UserCredentials.SQLLogin.ToString & _
-                                                                   ELVConstants.ELVDelimeter & ViewID, ELVConstants.ELViewCategory)
+                                                                   ELVConstants.ELVDelimeter & ViewID, ELVConstants.ELVTrueString)
 
         ' Only the stored false string turns resizing off. A missing or any other value means
         ' ResizeColumns.
@@ -377,26 +377,26 @@ SkipRecordID:
                 If _pagingEnabled AndAlso _totalRecordCount >= _pageRowCount Then
                     _statusBarVisible = True
                     Me.sBar.Visible = True
-                    SetStatusPanelText(ELVConstants.lTotalRecords, CStr(_currentPage))
+                    SetStatusPanelText(ELVConstants.lCurrentPage, CStr(_currentPage))
                     With sBar.Panels
-                        .Item(ELVConstants.lCount).Visible = True
-                        .Item(ELVConstants.lPageNumber).Visible = True
-                        .Item(ELVConstants.lLabel).Visible = True
-                        .Item(ELVConstants.lPageCount).Visible = True
-                        .Item(ELVConstants.lTotalRecords).Visible = True
-                        .Item(ELVConstants.lGrandTotal).Visible = True
+                        .Item(ELVConstants.lFirstPage).Visible = True
+                        .Item(ELVConstants.lPreviousPage).Visible = True
+                        .Item(ELVConstants.lNextPage).Visible = True
+                        .Item(ELVConstants.lLastPage).Visible = True
+                        .Item(ELVConstants.lCurrentPage).Visible = True
+                        .Item(ELVConstants.lTotalPages).Visible = True
                     End With
 
-                    SetStatusPanelText(ELVConstants.lGrandTotal, String.Format(CultureUtility.GetCultureLocal(ELVConstants.maxRecordsLoaded_FMT, ELVConstants.ResultsFromResourceFile, UserCredentials), CStr(TotalPages)).Trim)
+                    SetStatusPanelText(ELVConstants.lTotalPages, String.Format(CultureUtility.GetCultureLocal(ELVConstants.maxRecordsLoaded_FMT, ELVConstants.ResultsFromResourceFile, UserCredentials), CStr(TotalPages)).Trim)
                     UpdateRecordCountLabel()
                 ElseIf _currentPage = 1 Then
                     With Me.sBar.Panels
-                        .Item(ELVConstants.lCount).Visible = False
-                        .Item(ELVConstants.lPageNumber).Visible = False
-                        .Item(ELVConstants.lLabel).Visible = False
-                        .Item(ELVConstants.lPageCount).Visible = False
-                        .Item(ELVConstants.lTotalRecords).Visible = False
-                        .Item(ELVConstants.lGrandTotal).Visible = False
+                        .Item(ELVConstants.lFirstPage).Visible = False
+                        .Item(ELVConstants.lPreviousPage).Visible = False
+                        .Item(ELVConstants.lNextPage).Visible = False
+                        .Item(ELVConstants.lLastPage).Visible = False
+                        .Item(ELVConstants.lCurrentPage).Visible = False
+                        .Item(ELVConstants.lTotalPages).Visible = False
                     End With
                     UpdateRecordCountLabel()
                 End If
