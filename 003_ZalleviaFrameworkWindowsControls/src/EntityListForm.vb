@@ -133,9 +133,7 @@ Partial Friend Class EntityListForm
     Private Sub AppLogOutRequest(ByVal MessageName As String, ByVal MessageValue As String) Handles m_UnloadMessageObject.MessageReceived
         ' The message value, not the name, is matched. Both sides are upper-cased, so the match
         ' ignores case.
-        Dim strTranslatedMessageName As String = UCase(MessageValue)
-
-        Select Case strTranslatedMessageName
+        Select Case UCase(MessageValue)
             Case UCase(ZalleviaMessage.ZalleviaMessagingConstants.LOGOUT)
                 Me.Close()
 

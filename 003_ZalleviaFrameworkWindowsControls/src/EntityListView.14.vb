@@ -179,13 +179,9 @@ Partial Public Class EntityListView
     Private Sub ShowAlertManager()
         Dim dlg As New AlertManagerForm
         Try
-            Dim AlertLinkID As Long
-
             Me.OnDisableAutoRefresh(EventArgs.Empty)
 
-            AlertLinkID = _viewId
-
-            dlg.Config(_zalleviaApplication, _entityId, AlertLinkID, -1)
+            dlg.Config(_zalleviaApplication, _entityId, _viewId, -1)
             dlg.Show()
             Return
         Catch ex As Exception

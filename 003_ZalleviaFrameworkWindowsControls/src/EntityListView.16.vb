@@ -393,8 +393,7 @@ Partial Public Class EntityListView
     Private Sub OnShowHistoryClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuRecordHistory.Click
         ' Nothing happens when the current row has no numeric ID cell.
         If IsNumeric(fgMain(fgMain.Row, "ID")) Then
-            Dim RecordID As Long = CLng(fgMain(fgMain.Row, "ID"))
-            _zalleviaApplication.ShowRecordHistory(_entityName, RecordID, Me.ParentForm)
+            _zalleviaApplication.ShowRecordHistory(_entityName, CLng(fgMain(fgMain.Row, "ID")), Me.ParentForm)
         End If
     End Sub
 
@@ -644,10 +643,8 @@ Partial Public Class EntityListView
     ''' <remarks>
     ''' </remarks>
     Private Sub SetToolEnabled(key As String, Enabled As Boolean)
-        Dim vl As EntityListView
-        vl = GetTopLevelELV()
         ' Nested views share the toolbar of the outermost view.
-        vl.uToolbar.Tools(key).SharedProps.Enabled = Enabled
+        GetTopLevelELV().uToolbar.Tools(key).SharedProps.Enabled = Enabled
     End Sub
 
 

@@ -30,11 +30,9 @@ Partial Public Class EntityListView
                 & KeyValue.Replace("'", "''") _
                 & "'"
             Dim ds As New DataAction(UserCredentials)
-            Dim objResult As Object
-            objResult = ds.ExecuteScalar(strSQL)
             ' A numeric scalar counts as a match. No row, a non-numeric value or an exception
             ' gives False.
-            If IsNumeric(objResult) Then
+            If IsNumeric(ds.ExecuteScalar(strSQL)) Then
                 Return True
             Else
                 Return False

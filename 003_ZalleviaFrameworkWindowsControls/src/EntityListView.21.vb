@@ -374,10 +374,9 @@ Partial Public Class EntityListView
     ''' Writes the text to a temporary file, attaches the file to the mail and deletes the file.
     ''' </summary>
     Private Sub AttachTextAsFile(ByVal FileName As String, ByVal FileExtension As String, ByVal MailBody As String, ByVal mi As Microsoft.Office.Interop.Outlook.MailItem)
-        Dim strTempPath As String = GetTempDirPath()
         ' Path.GetTempPath returns a path ending in a separator, which plain concatenation relies
         ' on. Overrides of GetTempDirPath must keep that form.
-        Dim FullFilePath As String = strTempPath & FileName & "." & FileExtension
+        Dim FullFilePath As String = GetTempDirPath() & FileName & "." & FileExtension
         ' CreateText overwrites an existing file with the same name.
         Dim w As StreamWriter = System.IO.File.CreateText(FullFilePath)
         w.WriteLine(MailBody)

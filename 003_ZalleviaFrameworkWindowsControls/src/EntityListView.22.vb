@@ -188,9 +188,7 @@ Partial Public Class EntityListView
     ''' </summary>
     Private Sub NudgeCursor(ByVal nClickCount As Integer)
 
-        Dim nMod2 As Integer = nClickCount Mod 2
-
-        If (nMod2 = 0) Then
+        If (nClickCount Mod 2 = 0) Then
 
             System.Windows.Forms.Cursor.Position = New Point(System.Windows.Forms.Control.MousePosition.X + 1, System.Windows.Forms.Control.MousePosition.Y + 1)
 
@@ -281,8 +279,7 @@ Partial Public Class EntityListView
     Private Sub LoadColumnInfo(Optional ByVal SettingsOnly As Boolean = False)
         ' Each call replaces _columnInfo with a new table built from the current view
         ' definition.
-        Dim vi As Zallevia.Framework.Application.ViewInfo = Me._zalleviaApplication.View(Me._viewId, SettingsOnly)
-        Dim Fields As Zallevia.Framework.Application.ViewFields = vi.ViewFields
+        Dim Fields As Zallevia.Framework.Application.ViewFields = Me._zalleviaApplication.View(Me._viewId, SettingsOnly).ViewFields
 
         Me._columnInfo = New System.Collections.Hashtable(Fields.Count)
 
