@@ -293,7 +293,7 @@ Partial Public Class EntityListView
 
         Finally
             If rp IsNot Nothing Then
-                CType(rp, IDisposable).Dispose()
+                rp.Dispose()
             End If
         End Try
     End Sub

@@ -246,7 +246,7 @@ Partial Public Class EntityListView
                 If vi.IsEntityBaseView Then
                     sFieldName = fgMain.Cols(e.Col).Name
                 Else
-                    sFieldName = CType(_zalleviaApplication.Entity(_entityName).EntityMetaData.BaseViews(_baseViewName).Fields(fgMain.Cols(e.Col).Name), Zallevia.Framework.BusinessLogic.EntityBaseViewFieldMetaData).EntityField
+                    sFieldName = _zalleviaApplication.Entity(_entityName).EntityMetaData.BaseViews(_baseViewName).Fields(fgMain.Cols(e.Col).Name).EntityField
                 End If
                 vi = Nothing
 

@@ -98,7 +98,7 @@ Partial Public Class EntityListView
                     exporter.Export(_zalleviaApplication, ViewID, lRecordID, 0, f.FullName)
                 Finally
                     If Not (exporter Is Nothing) Then
-                        CType(exporter, IDisposable).Dispose()
+                        exporter.Dispose()
                     End If
                 End Try
         End Select
@@ -240,7 +240,7 @@ Partial Public Class EntityListView
                     'taken the object from the SplitControl of Related Data Mode
                     Dim FTLayout As FormTemplateLayout = TryCast(Me.Controls("TableControl").Controls("SplitControl").Controls(1).Controls(0), FormTemplateLayout)
                     Dim comp As IFormComponent
-                    comp = CType(FTLayout, IFormComponent)
+                    comp = FTLayout
                     ' comp is Nothing when the first child of the split panel is not a
                     ' FormTemplateLayout, because the TryCast above returns Nothing.
                     If Not IsNothing(comp) Then
@@ -313,8 +313,7 @@ Partial Public Class EntityListView
         _zalleviaApplication = New Zallevia.Framework.Application.ZalleviaApplication(FormTemplateContext.GE.UserCredentials)
         Me.UserCredentials = FormTemplateContext.GE.UserCredentials
 
-        ' The context must also be a ZalleviaContext, or this cast throws.
-        With CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties
+        With FormTemplateContext.Properties
             ' A missing or blank viewTitle falls back to the "name" property.
             If Not .GetProperty("viewTitle") Is Nothing AndAlso .GetProperty("viewTitle").ToString.Trim.Length > 0 Then
                 Me.Caption = CStr(.GetProperty("viewTitle"))
@@ -327,28 +326,28 @@ Partial Public Class EntityListView
         Me._captionLocked = True
 
         ' Convert.ToString turns a missing property into an empty string, not Nothing.
-        Me.NewRecordParameters = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("AddRecordPresetValues"))
-        Me.EntityName = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Entity"))
-        Me.ExtraFilterSQL = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("SQLFilter"))
+        Me.NewRecordParameters = Convert.ToString(FormTemplateContext.Properties.Item("AddRecordPresetValues"))
+        Me.EntityName = Convert.ToString(FormTemplateContext.Properties.Item("Entity"))
+        Me.ExtraFilterSQL = Convert.ToString(FormTemplateContext.Properties.Item("SQLFilter"))
         Me.EnableHierarchy = True
 
         '-- Related Entities Enhancement
         '-- set the Enable Paging setting to the value set in the Form properties window
-        If Not IsNothing(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Enable Paging")) Then
-            Me.EnablePaging = CBool(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Enable Paging"))
+        If Not IsNothing(FormTemplateContext.Properties.Item("Enable Paging")) Then
+            Me.EnablePaging = CBool(FormTemplateContext.Properties.Item("Enable Paging"))
         Else
             ' Paging defaults to on when the property is absent.
             Me.EnablePaging = True
         End If
 
         ' When Page Size is absent, the current PageSize is kept.
-        If Not IsNothing(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Page Size")) Then
-            Me.PageSize = CInt(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("Page Size"))
+        If Not IsNothing(FormTemplateContext.Properties.Item("Page Size")) Then
+            Me.PageSize = CInt(FormTemplateContext.Properties.Item("Page Size"))
         End If
 
         Dim sPopupFormOnNew As String
         'NOTE :: Bug #7236 put in a check to make anything that !=0 into a form template show as a a popup
-        sPopupFormOnNew = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("PopupFormOnNew"))
+        sPopupFormOnNew = Convert.ToString(FormTemplateContext.Properties.Item("PopupFormOnNew"))
         ' Any nonzero number, such as "1" or "-1", makes the record open modally, but "0" does
         ' not. No branch sets the value back to False, so an earlier True is kept.
         If IsNumeric(sPopupFormOnNew) AndAlso CDbl(sPopupFormOnNew) <> 0 Then
@@ -364,13 +363,13 @@ Partial Public Class EntityListView
 
         'Issue 13544 In an ELV control, perform a design time rebuild if the columns are set
         'in the property page and viewID is not set
-        If (String.Compare(Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("ViewType")), "View", True) = 0) Then
+        If (String.Compare(Convert.ToString(FormTemplateContext.Properties.Item("ViewType")), "View", True) = 0) Then
 
             ' The ViewType match is case-insensitive. A missing View property gives 0.
-            _viewId = Convert.ToInt32(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("View"))
+            _viewId = Convert.ToInt32(FormTemplateContext.Properties.Item("View"))
         Else
 
-            Dim strNewElvColumnsProperty As String = Convert.ToString(DirectCast(CType(FormTemplateContext, Zallevia.Framework.Application.ZalleviaContext).Properties, Zallevia.Framework.Application.ZalleviaCollection).Item("ELVColumns"))
+            Dim strNewElvColumnsProperty As String = Convert.ToString(FormTemplateContext.Properties.Item("ELVColumns"))
 
             If (Me.Columns.Count > 0) Then
 

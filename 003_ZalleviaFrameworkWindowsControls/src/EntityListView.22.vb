@@ -159,11 +159,11 @@ Partial Public Class EntityListView
                         ' kinds runs as an action item. CType throws InvalidCastException if
                         ' the tag is not a ListItem. The outer Catch then handles it.
                         If e.Tool.Key.IndexOf(StringLookup.Decode("ᒬᒾᒼᒽᒸᒶᒬᒶᒭᓈᒪᒬᒽᒲᒸᒷ")) >= 0 OrElse e.Tool.Key.IndexOf(StringLookup.Decode("ᒬᒾᒼᒽᒸᒶᒬᒶᒭᓈᒮᒫᒸ")) >= 0 Then
-                            Me.ExecuteActionItem(CType(CType(e.Tool.SharedProps, SubObjectBase).Tag, ListItem))
+                            Me.ExecuteActionItem(CType(e.Tool.SharedProps.Tag, ListItem))
                         ElseIf e.Tool.Key.IndexOf(StringLookup.Decode("ᒬᒾᒼᒽᒸᒶᒬᒶᒭᓈᒰᒮᒷᒮᒻᒲᒬᓀᒲᓃᒪᒻᒭ")) >= 0 Then
                             ' TryCast passes Nothing to ExecuteWizardItem when the tag is not
                             ' a ListItem.
-                            Me.ExecuteWizardItem(TryCast(CType(e.Tool.SharedProps, SubObjectBase).Tag, ListItem))
+                            Me.ExecuteWizardItem(TryCast(e.Tool.SharedProps.Tag, ListItem))
                         End If
 
                 End Select
