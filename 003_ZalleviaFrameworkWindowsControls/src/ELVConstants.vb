@@ -50,8 +50,7 @@ Public Class ELVConstants
     Public Const ELV_EDIT_EXIT_CONFIRMATION As String = "ELV_EDIT_EXIT_CONFIRMATION"
     Public Const ELV_VIEW_EXTENSION_MENU_TEXT As String = "ELV_VIEW_EXTENSION_MENU_TEXT"
 
-    ' Keys, column names and numbers used by the list view (.10) and DeleteFailureDialog. Hidden values are the
-    ' same literals that the other pieces use for the same setting, view field or status panel (Designer).
+    ' Keys, column names and numbers used by the list view and DeleteFailureDialog.
     Public Shared ReadOnly ELVExtendScreenWidth As String = StringLookup.Decode("ᒪᒾᒽᒸᒻᒮᒼᒲᓃᒮᒿᒲᒮᓀᓈ")
     Public Shared ReadOnly ELVDelimeter As String = StringLookup.Decode("ᓈ")
     Public Shared ReadOnly ELVTrueString As String = StringLookup.Decode("ᒽᒻᒾᒮ")

@@ -22,7 +22,7 @@ Partial Public Class EntityListView
     Private Const cCannotRunReportNoSQL As String = "cCannotRunReportNoSQL"
     Private Const cCannotRunViewNoIDOrSQL As String = "cCannotRunViewNoIDOrSQL"
     Private Const cCouldNotSortSystemView As String = "cCouldNotSortSystemView"
-    ' The Views entity, its sort sub-type and fields (as 001's header sort and .2 use them).
+    ' The Views entity, its sort sub-type and fields.
     Private Const cViews As String = "Views"
     Private Const cViewDetail As String = "ViewSorts"
     Private Const cFldCreatedBy As String = "UserID"
