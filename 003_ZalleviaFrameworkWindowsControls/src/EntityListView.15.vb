@@ -18,7 +18,7 @@ Partial Public Class EntityListView
     Private Sub LoadRecordTools()
         ' Both filters are read once before the loop. A view ID of zero or below switches on the
         ' run-from-temporary-view filter.
-        Dim blnExcludeExcludedFlagActions As Boolean = Me._columnsLoaded
+        Dim blnExcludeRunFromPromptedView As Boolean = Me._columnsLoaded
         Dim blnExcludeRunFromTemporaryView As Boolean = Me._viewId <= 0
         Dim blnExclude As Boolean = False
 
@@ -47,7 +47,7 @@ Partial Public Class EntityListView
             ' The two checks are exclusive branches. If the first filter is on and the row's flag
             ' is true, the second filter is still tested.
             blnExclude = False
-            If blnExcludeExcludedFlagActions AndAlso dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒹᓛᓘᓖᓙᓝᓎᓍᒿᓒᓎᓠ")) IsNot Nothing AndAlso Not CBool(dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒹᓛᓘᓖᓙᓝᓎᓍᒿᓒᓎᓠ")).ToString) Then
+            If blnExcludeRunFromPromptedView AndAlso dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒹᓛᓘᓖᓙᓝᓎᓍᒿᓒᓎᓠ")) IsNot Nothing AndAlso Not CBool(dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒹᓛᓘᓖᓙᓝᓎᓍᒿᓒᓎᓠ")).ToString) Then
                 blnExclude = True
             ElseIf blnExcludeRunFromTemporaryView AndAlso dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒽᓎᓖᓙᓘᓛᓊᓛᓢᒿᓒᓎᓠ")) IsNot Nothing AndAlso Not CBool(dr(StringLookup.Decode("ᒻᓞᓗᒯᓛᓘᓖᒽᓎᓖᓙᓘᓛᓊᓛᓢᒿᓒᓎᓠ")).ToString) Then
                 blnExclude = True
@@ -111,7 +111,7 @@ Partial Public Class EntityListView
     End Sub
 
     Private Sub LoadEntityActionTools()
-        Dim blnExcludeExcludedFlagActions As Boolean = Me._columnsLoaded
+        Dim blnExcludeRunFromPromptedView As Boolean = Me._columnsLoaded
         Dim blnExcludeRunFromTemporaryView As Boolean = Me._viewId <= 0
         Dim blnExclude As Boolean = False
         Dim nIcon As Integer
@@ -133,7 +133,7 @@ Partial Public Class EntityListView
             ' later action gets IsFirstInGroup.
             nIcon += 1
             blnExclude = False
-            If blnExcludeExcludedFlagActions AndAlso ext.RunFromPromptedView = False Then
+            If blnExcludeRunFromPromptedView AndAlso ext.RunFromPromptedView = False Then
                 blnExclude = True
             ElseIf blnExcludeRunFromTemporaryView AndAlso ext.RunFromTemporaryView = False Then
                 blnExclude = True

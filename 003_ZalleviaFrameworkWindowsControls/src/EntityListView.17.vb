@@ -17,14 +17,14 @@ Partial Public Class EntityListView
             TogglePreviewPaneButtonVisible(Me.AllowTogglePreview, AddressOf ApplyPreviewToggle)
 
             ' get the column:
-            Dim p As HitTestInfo = fgMain.HitTest(e.X, e.Y)
+            Dim hitInfo As HitTestInfo = fgMain.HitTest(e.X, e.Y)
             ' Stored even when editing does not start.
-            _findColumnIndex = p.Column
+            _findColumnIndex = hitInfo.Column
 
 
             ' Index 0 and below are skipped, so clicks on the first row or column or outside any
             ' cell never start editing.
-            If Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode AndAlso Me.AllowInPlaceEditing AndAlso _findColumnIndex > 0 AndAlso p.Row > 0 Then
+            If Me.InPlaceEditMode = ELVInPlaceEditMode.AllowEditMode AndAlso Me.AllowInPlaceEditing AndAlso _findColumnIndex > 0 AndAlso hitInfo.Row > 0 Then
                 ' see if editing on this type of column is allowed
                 ' we need to also check if the row isn't a group row
 
