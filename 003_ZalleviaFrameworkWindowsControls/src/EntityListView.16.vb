@@ -483,7 +483,7 @@ Partial Public Class EntityListView
                 ' This might have gotten triggered by a column header column click.  If so, ensure that the rows are moved
                 ' to the top-most level.
                 fgMain.Tree.Sort(0, e.Order, e.Col, e.Col)
-                ' While a cell is being edited, the grid's own sort is always cancelled. With
+                ' While the view's sort order is applied, the grid's own sort is always cancelled. With
                 ' sub-views only the top-level nodes are sorted, so child rows stay under
                 ' their parents.
                 e.Handled = True

@@ -95,7 +95,7 @@ Partial Public Class EntityListView
                     fgMain.SetCellImage(_expandedRowIndex, 0, imgELV.Images("HEADR"))
                 End If
             End If
-            ' Find state is reset to -1 whenever the mouse leaves a grid that has sub-views.
+            ' The last mouse cell is reset to -1 whenever the mouse leaves a grid that has sub-views.
             _lastMouseRow = -1
             _lastMouseCol = -1
         End If
