@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # Starts the project's MariaDB on 127.0.0.1 with the port, database, user and password that
-# example/App.config names, and loads the schema in 000_ZalleviaFramework/db (then any SQL files given).
+# example/App.config names, and loads the schema in Zallevia.Framework/db (then any SQL files given).
 set -euo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
 conn=$(sed -n 's/.*connectionString="\([^"]*\)".*/\1/p' "$root/example/App.config" | head -1)
@@ -19,4 +19,4 @@ fi
 mariadb -S "$sock" -e "CREATE DATABASE IF NOT EXISTS \`$db\` CHARACTER SET utf8mb4 COLLATE utf8mb4_general_ci;
   CREATE USER IF NOT EXISTS '$user'@'127.0.0.1' IDENTIFIED BY '$pass';
   GRANT ALL ON \`$db\`.* TO '$user'@'127.0.0.1';"
-for f in "$root"/000_ZalleviaFramework/db/*.sql "$@"; do mariadb -S "$sock" "$db" < "$f"; done
+for f in "$root"/Zallevia.Framework/db/*.sql "$@"; do mariadb -S "$sock" "$db" < "$f"; done
